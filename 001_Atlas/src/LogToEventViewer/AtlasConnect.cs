@@ -1,0 +1,61 @@
+using System;
+using Atlas.LogToPort;
+using Atlas.LogToEmail;
+using Atlas.LogToSqlCe;
+using Atlas.Common;
+
+namespace Atlas.LogToEventViewer
+{
+    /// <summary>
+    /// Event-log target for client messages. entity.Message must hold an ACEntity, and the client's
+    /// process name becomes the event source.
+    /// </summary>
+    internal sealed class AtlasConnect : LogToEventViewerHelper, ILogToEventViewerBehavior
+    {
+        private ACEntity acEntity = null;
+        private string Delimitter = "\r\n";
+        public bool Log(LogEntity entity)
+        {
+            try
+            {
+                this.acEntity = (Atlas.Common.ACEntity)entity.Message;
+                // An empty name is rejected because it is used as the source. A source not yet
+                // registered makes WriteEntry try to create it, which needs administrative rights.
+                if (this.acEntity.ProcessName.Trim() == string.Empty) throw new Exception("Process name not found");
+                this.EventSource = this.acEntity.ProcessName;
+                // The client's text comes first, followed by CRLF-separated context lines. LogTime
+                // is printed as MM/dd/yyyy HH:mm:ss:fff, with a colon before the milliseconds.
+                string message = Convert.ToString(this.acEntity.Message)
+                                 + "\r\n\r\nLogTime: " + string.Format("{0:MM/dd/yyyy HH:mm:ss:fff}", this.acEntity.LogTime)
+                                 + this.Delimitter + "TimeZone: " + this.acEntity.TimeZone
+                                 + this.Delimitter + "EventCode: " + this.acEntity.EventCode
+                                 + this.Delimitter + "Severity: " + this.acEntity.Severity
+                                 + this.Delimitter + "Shuttle: " + this.acEntity.Shuttle
+                                 + this.Delimitter + "TransferMode: " + this.acEntity.TransferMode
+                                 + this.Delimitter + "ProcessName: " + this.acEntity.ProcessName
+                                 + this.Delimitter + "\r\nSystem Info:-"
+                                 + this.Delimitter + "Computer Name: " + this.acEntity.ComputerName
+                                 + this.Delimitter + "IP Address: " + this.acEntity.IPAddress
+                                 + this.Delimitter + "Manufacturer: " + this.acEntity.Manufacturer
+                                 + this.Delimitter + "Model: " + this.acEntity.Model
+                                 + this.Delimitter + "OS Name: " + this.acEntity.OSName
+                                 + this.Delimitter + "OS Version: " + this.acEntity.OSVersion
+                                 + this.Delimitter + "System Type: " + this.acEntity.SystemType
+                                 + this.Delimitter + "Total Physical Memory: " + this.acEntity.TotalPhysicalMemory
+                                 + this.Delimitter + "Windows Directory: " + this.acEntity.WindowsDirectory;
+
+                // Event type and ID come from the outer entity's code, not from
+                // acEntity.EventCode.
+                bool ret = this.LogToEventViewer(entity.EventCode, entity.Severity, entity.Component, message);
+                return ret;
+            }
+            catch (Exception ex)
+            {
+                // Failures, including a Message that is not an ACEntity, go to the event log under
+                // the "ALog" source and are returned as false.
+                Helper.EventLogging("Atlas.LogToEventViewer notification exception:\r\n" + ex.Message + "\r\n" + ex.StackTrace + "\r\n\r\nLog Message: " + Convert.ToString(this.acEntity == null ? null : this.acEntity.Message));
+                return false;
+            }
+        }
+    }
+}

@@ -1,0 +1,375 @@
+using NorteTor.Config;
+using System;
+using System.IO;
+using System.IO.Compression;
+using System.Reflection;
+using System.Diagnostics;
+using System.Threading;
+using System.Threading.Tasks;
+using System.Globalization;
+using System.Security.Cryptography;
+using System.Text;
+using CyveLor;
+
+namespace AtlasMaintenanceHost
+{
+    public class TaskClientUpdate
+    {
+        private CancellationTokenSource scheduleCancellationToken;
+        private IServiceConfig serviceConfig;
+        private UpdateApi apiProxy;
+        private ClientAuthData clienAuthData;
+        private DateTime scheduledUpdateTime;
+        private bool isClientInfoUpdated;
+        private bool isAutoUpdateExecutionInProgress;
+        private bool isAutoUpdateStatusSendToServer = true;
+
+        private string applicationPath;
+        public TaskClientUpdate(IServiceConfig serviceConfiguration)
+        {
+            scheduleCancellationToken = new CancellationTokenSource();
+            applicationPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
+            serviceConfig = serviceConfiguration;
+            apiProxy = new UpdateApi(serviceConfiguration);
+            clienAuthData = new ClientAuthData();
+            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Client service name : " + serviceConfig.ACClientServiceName + ";" +
+                "Client version : "+ serviceConfig.ACClientVersion + ";" +
+                "AutoUpdate url : " + serviceConfig.AutoUpdateURL, "19020101", applicationPath);
+        }
+
+        public void MaintenanceCheck()
+        {
+            try
+            {
+                SendClientInfo();
+                SendAutoUpdateLog();
+                CheckForUpdateSchedule();
+            }
+            catch (Exception ex)
+            {
+                try
+                {
+                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(Utils.GetExceptionString(ex), "19010101", applicationPath);
+                }
+                catch (Exception exep)
+                {
+                    using (EventLog eventLog = new EventLog())
+                    {
+                        eventLog.Source = "ACAutoUpdate";
+                        eventLog.WriteEntry(exep.Message + "\n\n" + Utils.GetExceptionString(ex), EventLogEntryType.Error, 1800);
+                    }
+                }
+            }
+        }
+
+        private void SendClientInfo()
+        {
+            if (!isClientInfoUpdated)
+            {
+                ClientSystemInfoData clientInfo = new ClientSystemInfoData();
+                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("isClientInfoUpdated is : " + isClientInfoUpdated.ToString(), "19020302", applicationPath);
+                if (apiProxy.SendClientSystemInfoToServer(clientInfo))
+                {
+                    isClientInfoUpdated = true;
+                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("isClientInfoUpdated : " + isClientInfoUpdated.ToString(), "19020303", applicationPath);
+                }
+                clientInfo = null;
+            }
+        }
+
+        private void SendAutoUpdateLog()
+        {
+            if (isAutoUpdateStatusSendToServer)
+            {
+                AutoUpdateStatusData autoUpdateStatus = new AutoUpdateStatusData();
+                if (File.Exists(applicationPath + @"\Logs\Update\AutoUpdateLogs.log"))
+                {
+                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Sending log file: " + applicationPath + @"\Logs\Update\AutoUpdateLogs.log" + " to server", "19020402", applicationPath);
+                    autoUpdateStatus.CancelledBy = string.Empty;
+                    string updateLog = File.ReadAllText(applicationPath + @"\Logs\Update\AutoUpdateLogs.log");
+                    autoUpdateStatus.UpdateLog = updateLog;
+
+                    if (updateLog.Contains("Auto update completed successfully."))
+                    {
+                        autoUpdateStatus.ClientUpdateStatus = true;
+                    }
+                    else
+                    {
+                        autoUpdateStatus.ClientUpdateStatus = false;
+                    }
+
+                    apiProxy.SendAutoUpdateStatusToServer(autoUpdateStatus);
+
+                    if (File.Exists(applicationPath + @"\Logs\Update\AutoUpdateLogs_" + System.DateTime.Now.ToString("yyyyMMdd_HHmm") + ".log"))
+                    {
+                        File.Delete(applicationPath + @"\Logs\Update\AutoUpdateLogs_" + System.DateTime.Now.ToString("yyyyMMdd_HHmm") + ".log");
+                    }
+
+                    File.Move(applicationPath + @"\Logs\Update\AutoUpdateLogs.log", applicationPath + @"\Logs\Update\AutoUpdateLogs_" + System.DateTime.Now.ToString("yyyyMMdd_HHmm") + ".log");
+                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("AutoUpdateLogs.log has been renamed from " + applicationPath + @"\Logs\Update\AutoUpdateLogs.log to " + applicationPath + @"\Logs\Update\AutoUpdateLogs_" + System.DateTime.Now.ToString("yyyyMMdd_HHmm") + ".log", "19020403", applicationPath);
+                }
+                autoUpdateStatus = null;
+                isAutoUpdateStatusSendToServer = false;
+            }
+
+        }
+
+        private void CheckForUpdateSchedule()
+        {
+            if (isClientInfoUpdated)
+            {
+                AutoUpdateScheduleData updateSchedule = GetAndValidateSchedule(false);
+                if (updateSchedule != null)
+                {
+                    scheduledUpdateTime = DateTime.ParseExact(updateSchedule.ScheduledUpdateTime, @"yyyyMMddTHHmm", CultureInfo.InvariantCulture);
+
+                    if (scheduledUpdateTime.Date == DateTime.Today && (!isAutoUpdateExecutionInProgress))
+                    {
+                        SetUpTimer(ExecuteUpdate, new TimeSpan(scheduledUpdateTime.Hour, scheduledUpdateTime.Minute, scheduledUpdateTime.Second));
+                    }
+                }
+            }
+        }
+
+        private AutoUpdateScheduleData GetAndValidateSchedule(bool isPreUpdateCheck)
+        {
+            AutoUpdateScheduleData updateSchedule;
+            StringBuilder prerequisiteLog = new StringBuilder();
+            Version currentFrameWorkVersion;
+
+            updateSchedule = apiProxy.GetUpdateScheduleAndPrerequisite(clienAuthData);
+
+            if (updateSchedule.ScheduledUpdateTime != string.Empty)
+            {
+                currentFrameWorkVersion = new Version(Utils.GetInstalledDotNetVersion());
+                bool isPreRequisiteMet = new Version(updateSchedule.FrameworkPrerequisite) <= currentFrameWorkVersion;
+
+                if (!isPreRequisiteMet)
+                {
+                    prerequisiteLog.AppendLine("Prerequisite check failed;Prerequisite : " + updateSchedule.FrameworkPrerequisite + ";Installed .NET version : " + currentFrameWorkVersion);
+                }
+
+                if (isPreRequisiteMet)
+                {
+                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("ScheduledUpdateTime : " + updateSchedule.ScheduledUpdateTime + " Framework prerequisite: " + updateSchedule.FrameworkPrerequisite, "19020602", applicationPath);
+                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Framework prerequisite check success.", "19020603", applicationPath);
+                    prerequisiteLog.AppendLine("Framework prerequisite check successful.");
+                    isPreRequisiteMet = CheckFreeDiskSpace(ref prerequisiteLog);
+                }
+
+                if (!isPreRequisiteMet)
+                {
+                    if (isPreUpdateCheck)
+                    {
+                        MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(prerequisiteLog.ToString() ,applicationPath);
+                    }
+                    else
+                    {
+                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Prerequisite check failed. Cancelling the autoupdate schedule in server.", "19020604", applicationPath);
+                        AutoUpdateStatusData autoUpdateStatus = new AutoUpdateStatusData();
+                        autoUpdateStatus.CancelledBy = "System";
+                        autoUpdateStatus.ClientUpdateStatus = false;
+                        autoUpdateStatus.UpdateLog = prerequisiteLog.ToString();
+                        apiProxy.SendAutoUpdateStatusToServer(autoUpdateStatus);
+                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Cancelled the autoupdate schedule in server.", "19020605", applicationPath);
+                    }
+                    updateSchedule = null;
+                }
+            }
+            else
+            {
+                scheduleCancellationToken.Cancel();
+                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Cancelled internal update schedule.", "19020606", applicationPath);
+                updateSchedule = null;
+            }
+            return updateSchedule;
+        }
+
+        private bool CheckFreeDiskSpace(ref StringBuilder prerequisiteLog)
+        {
+            DriveInfo drive = new DriveInfo(applicationPath.Split(Convert.ToChar(":"))[0].Trim());
+            double freeDiskSpaceInMB = (drive.AvailableFreeSpace / 1024f) / 1024f;
+
+            if (freeDiskSpaceInMB > 100)
+            {
+                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Disk free space check successful; Free space: " + freeDiskSpaceInMB + " MB", "19020605", applicationPath);
+                prerequisiteLog.AppendLine("Disk free space check successful; Free space: " + freeDiskSpaceInMB + " MB");
+                return true;
+            }
+            else
+            {
+                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Disk free space check Failed.Minimum free space required is 100 MB; Free space: " + freeDiskSpaceInMB + " MB", "19020605", applicationPath);
+                prerequisiteLog.AppendLine("Disk free space check Failed. Minimum free space required is 100 MB; Free space: " + freeDiskSpaceInMB + " MB");
+                return false;
+            }
+        }
+
+        private void SetUpTimer(Action action, TimeSpan alertTime)
+        {
+            DateTime current = DateTime.Now;
+            TimeSpan timeToGo = alertTime - current.TimeOfDay;
+            DateTime updateScheduleWithDate = DateTime.Today.Add(alertTime);
+
+            string updateScheduleToDisplay = updateScheduleWithDate.ToString("hh:mm tt");
+
+            if (timeToGo < TimeSpan.Zero)
+            {
+                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Time already passed.", "19020702", applicationPath);
+                AutoUpdateStatusData autoUpdateStatus = new AutoUpdateStatusData();
+                autoUpdateStatus.CancelledBy = "System";
+                autoUpdateStatus.ClientUpdateStatus = false;
+                autoUpdateStatus.UpdateLog = "Time already passed;Scheduled time : " + updateScheduleToDisplay + ";Current time :" + current;
+                apiProxy.SendAutoUpdateStatusToServer(autoUpdateStatus);
+                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Cancelled the autoupdate schedule in server.", "19020703", applicationPath);
+                return;
+            }
+            scheduleCancellationToken.Cancel();
+            scheduleCancellationToken = new CancellationTokenSource();
+            Task.Delay(timeToGo).ContinueWith(x => { action(); }, scheduleCancellationToken.Token);
+            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Update will trigger in " + timeToGo.ToString(), "19020704", applicationPath);
+        }
+
+        public void ExecuteUpdate()
+        {
+            isAutoUpdateExecutionInProgress = true;
+
+            try
+            {
+                AutoUpdateScheduleData updateSchedule = GetAndValidateSchedule(true);
+
+                if (updateSchedule != null && DateTime.ParseExact(updateSchedule.ScheduledUpdateTime, @"yyyyMMddTHHmm", CultureInfo.InvariantCulture) == scheduledUpdateTime)
+                {
+                    int retryCount = 0;
+
+                    while (retryCount <= 3)
+                    {
+                        try
+                        {
+                            UpdatedFileData updateFileData = apiProxy.GetUpdateFileFromServer(clienAuthData);
+                            CreateZipFromByteArray(updateFileData.UpdateContentAsBase64, updateFileData.updateFileName);
+                            HashVerifyZipFile(updateFileData);
+                            StartSelfUpdate(updateFileData.updateFileName, updateFileData.updateType);
+                            break;
+                        }
+                        catch (InvalidDataException ex)
+                        {
+                            if (retryCount == 3)
+                            {
+                                throw;
+                            }
+                            else
+                            {
+                                MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(Utils.GetExceptionString(ex), applicationPath);
+                                retryCount++;
+                                Thread.Sleep(serviceConfig.LoopWaitTime);
+                            }
+                        }
+                    }
+                }
+            }
+            catch (Exception ex)
+            {
+                isAutoUpdateStatusSendToServer = true;
+                MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(Utils.GetExceptionString(ex), applicationPath);
+                SendAutoUpdateLog();
+                throw;
+            }
+            finally
+            {
+                isAutoUpdateExecutionInProgress = false;
+            }
+        }
+
+        private string GetUpdateFilePath(string fileName)
+        {
+            string basePath = Path.GetFullPath(applicationPath).TrimEnd('\\') + @"\";
+            string fullPath = Path.GetFullPath(applicationPath + @"\" + fileName);
+            if (!fullPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase))
+            {
+                throw new InvalidDataException("Invalid update file name: " + fileName);
+            }
+            return fullPath;
+        }
+
+        private void CreateZipFromByteArray(string fileContentAsBase64, string fileName)
+        {
+            string filePath = GetUpdateFilePath(fileName);
+            byte[] fileAsBytes = Convert.FromBase64String(fileContentAsBase64);
+
+            // File may be already present. Delete it if exists
+            if (File.Exists(filePath))
+            {
+                File.Delete(filePath);
+
+                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(@"File exists. Deleted file : " + applicationPath + @"\" + fileName, "19020902", applicationPath);
+                MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(@"File exists. Deleted file : " + applicationPath + @"\" + fileName, applicationPath);
+            }
+
+            using (FileStream fileStream = new FileStream(filePath, FileMode.Create))
+            {
+                MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(@"Started writing to zip file: " + applicationPath + @"\" + fileName, applicationPath);
+                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(@"Started writing to zip file: " + applicationPath + @"\" + fileName, "19020903", applicationPath);
+                fileStream.Write(fileAsBytes, 0, fileAsBytes.Length);
+                fileStream.Close();
+                MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(@"Completed writing to zip file: " + applicationPath + @"\" + fileName, applicationPath);
+                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(@"Completed writing to zip file: " + applicationPath + @"\" + fileName, "19020904", applicationPath);
+            }
+        }
+
+        private void HashVerifyZipFile(UpdatedFileData updateFileData)
+        {
+            byte[] fileAsBytes = null;
+
+            using (FileStream fileStream = new FileStream(GetUpdateFilePath(updateFileData.updateFileName), FileMode.Open))
+            {
+                if (fileStream.Length == 0)
+                {
+                    throw new InvalidDataException("Invalid zip file. 0 KB file found.");
+                }
+                else
+                {
+                    fileAsBytes = new byte[fileStream.Length];
+                    fileStream.Read(fileAsBytes, 0, Convert.ToInt32(fileStream.Length));
+                }
+            }
+
+            string sha512Hash = null;
+
+            using (SHA512 sha512Hasher = new SHA512Managed())
+            {
+                if (fileAsBytes != null)
+                {
+                    byte[] fileHashAsBytes = sha512Hasher.ComputeHash(fileAsBytes);
+                    sha512Hash = Encoding.UTF8.GetString(fileHashAsBytes);
+                }
+            }
+
+            if (updateFileData.FileHash.Trim() != sha512Hash.Trim())
+            {
+                throw new InvalidDataException("Hash verification failed for file " + updateFileData.updateFileName + ". " +
+                "Expected Hash:" + updateFileData.FileHash + "; " +
+                "Original Hash:" + sha512Hash);
+            }
+            MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile("Hash verification succeeded", applicationPath);
+            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Hash verification succeeded", "19021001", applicationPath);
+        }
+
+        private void StartSelfUpdate(string updateFileName, string updateType)
+        {
+            string safeUpdateType = (updateType ?? string.Empty).Replace("\"", string.Empty);
+            string safeUpdateFileName = (updateFileName ?? string.Empty).Replace("\"", string.Empty);
+            ProcessStartInfo startInfo = new ProcessStartInfo(applicationPath + @"\" + "SelfUpdate.exe", "\"" + safeUpdateType + "\"" + " " + "\"" + safeUpdateFileName + "\"");
+            startInfo.RedirectStandardOutput = true;
+            startInfo.RedirectStandardError = true;
+            startInfo.WindowStyle = ProcessWindowStyle.Normal;
+            startInfo.UseShellExecute = false;
+            MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile("Starting SelfUpdate. FileName: " + updateFileName + ";Update Type: " + updateType, applicationPath);
+            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Starting SelfUpdate. FileName: " + updateFileName + ";Update Type: " + updateType, "19021002", applicationPath);
+            Process.Start(startInfo).WaitForExit();
+            MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile("AutoUpdate failed.", applicationPath);
+            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("AutoUpdate failed.", "19021003", applicationPath);
+            isAutoUpdateStatusSendToServer = true;
+            SendAutoUpdateLog();
+        }
+    }
+}

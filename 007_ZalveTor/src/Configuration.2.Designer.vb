@@ -1,0 +1,57 @@
+Partial Class Configuration
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents cboShuttles As System.Windows.Forms.ComboBox
+    Friend WithEvents lblInstallID As System.Windows.Forms.Label
+    Friend WithEvents txtInstallID As System.Windows.Forms.TextBox
+    Friend WithEvents lblVersion As System.Windows.Forms.Label
+    Friend WithEvents lblCopyright As System.Windows.Forms.Label
+    Friend WithEvents cmdSave As System.Windows.Forms.Button
+    Friend WithEvents btnDelete As System.Windows.Forms.Button
+    Friend WithEvents btnNew As System.Windows.Forms.Button
+    Friend WithEvents fbdDialog As System.Windows.Forms.FolderBrowserDialog
+    Friend WithEvents tbpPowerSett As System.Windows.Forms.TabPage
+    Friend WithEvents gbPowerUser As System.Windows.Forms.GroupBox
+    Friend WithEvents btnDefaults As System.Windows.Forms.Button
+    Friend WithEvents cboRemPushFldr As System.Windows.Forms.ComboBox
+    Friend WithEvents cboRemPullFldr As System.Windows.Forms.ComboBox
+    Friend WithEvents Label17 As System.Windows.Forms.Label
+    Friend WithEvents Label18 As System.Windows.Forms.Label
+    Friend WithEvents tbpClientInfo As System.Windows.Forms.TabPage
+    Friend WithEvents gbClientInfo As System.Windows.Forms.GroupBox
+    Friend WithEvents txtSitePhoneNo As System.Windows.Forms.TextBox
+    Friend WithEvents txtPrimSiteContact As System.Windows.Forms.TextBox
+    Friend WithEvents txtSiteID As System.Windows.Forms.TextBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents tbpPullSett As System.Windows.Forms.TabPage
+    Friend WithEvents gbPull As System.Windows.Forms.GroupBox
+    Friend WithEvents Label22 As System.Windows.Forms.Label
+    Friend WithEvents txtPullHoldDownLoop As System.Windows.Forms.TextBox
+    Friend WithEvents chkEnableXdsPull As System.Windows.Forms.CheckBox
+    Friend WithEvents txtPullFileExpr As System.Windows.Forms.TextBox
+    Friend WithEvents chkDecompressAfterPull As System.Windows.Forms.CheckBox
+    Friend WithEvents btnRegexHelp4 As System.Windows.Forms.Button
+    Friend WithEvents btnRegexHelp3 As System.Windows.Forms.Button
+    Friend WithEvents txtInterval As System.Windows.Forms.TextBox
+    Friend WithEvents txtPullSearchPattern As System.Windows.Forms.TextBox
+    Friend WithEvents txtPullExt As System.Windows.Forms.TextBox
+    Friend WithEvents txtPullMatchPattern As System.Windows.Forms.TextBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents cmdPullDirectory As System.Windows.Forms.Button
+    Friend WithEvents txtPullDir As System.Windows.Forms.TextBox
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents tbpPushSett As System.Windows.Forms.TabPage
+    Friend WithEvents gbPushSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents txtPushHoldDownLoop As System.Windows.Forms.TextBox
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents chkEnableXdsPush As System.Windows.Forms.CheckBox
+    Friend WithEvents txtMaxFilesToCompress As System.Windows.Forms.TextBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+End Class

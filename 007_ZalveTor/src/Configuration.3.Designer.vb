@@ -1,0 +1,55 @@
+Partial Class Configuration
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents chkCompressBeforePush As System.Windows.Forms.CheckBox
+    Friend WithEvents txtThresholdLimitToArchive As System.Windows.Forms.TextBox
+    Friend WithEvents cboArchiveMode As System.Windows.Forms.ComboBox
+    Friend WithEvents btnRegexHelp2 As System.Windows.Forms.Button
+    Friend WithEvents btnRegexHelp As System.Windows.Forms.Button
+    Friend WithEvents txtPushMatchPattern As System.Windows.Forms.TextBox
+    Friend WithEvents txtPushInterval As System.Windows.Forms.TextBox
+    Friend WithEvents txtPushSearchPattern As System.Windows.Forms.TextBox
+    Friend WithEvents txtPushFileExpr As System.Windows.Forms.TextBox
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents lblPushInterval As System.Windows.Forms.Label
+    Friend WithEvents lblSearchPattern As System.Windows.Forms.Label
+    Friend WithEvents cmdPushDirectory As System.Windows.Forms.Button
+    Friend WithEvents txtPushDirectory As System.Windows.Forms.TextBox
+    Friend WithEvents lblPushDirectory As System.Windows.Forms.Label
+    Friend WithEvents tbpConnSett As System.Windows.Forms.TabPage
+    Friend WithEvents btnConfigProxySettings As System.Windows.Forms.Button
+    Friend WithEvents gbGeneralSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents txtRSQUrl As System.Windows.Forms.TextBox
+    Friend WithEvents lblRSQUrl As System.Windows.Forms.Label
+    Friend WithEvents txtRDSUrl As System.Windows.Forms.TextBox
+    Friend WithEvents lblRDSUrl As System.Windows.Forms.Label
+    Friend WithEvents txtPARUrl As System.Windows.Forms.TextBox
+    Friend WithEvents lblPARUrl As System.Windows.Forms.Label
+    Friend WithEvents chkDebug As System.Windows.Forms.CheckBox
+    Friend WithEvents chkPushFiles As System.Windows.Forms.CheckBox
+    Friend WithEvents chkExcepLog As System.Windows.Forms.CheckBox
+    Friend WithEvents chkPullFiles As System.Windows.Forms.CheckBox
+    Friend WithEvents chkTransExLog As System.Windows.Forms.CheckBox
+    Friend WithEvents cboLogMode As System.Windows.Forms.ComboBox
+    Friend WithEvents lblLoggingMode As System.Windows.Forms.Label
+    Friend WithEvents txtTransferUrl As System.Windows.Forms.TextBox
+    Friend WithEvents lblURL As System.Windows.Forms.Label
+    Friend WithEvents txtChunkSize As System.Windows.Forms.TextBox
+    Friend WithEvents lblChunkSize As System.Windows.Forms.Label
+    Friend WithEvents txtPassword As System.Windows.Forms.TextBox
+    Friend WithEvents lblPassword As System.Windows.Forms.Label
+    Friend WithEvents txtUserName As System.Windows.Forms.TextBox
+    Friend WithEvents lblUserName As System.Windows.Forms.Label
+    Friend WithEvents tbpExHand As System.Windows.Forms.TabPage
+    Friend WithEvents gbException As System.Windows.Forms.GroupBox
+    Friend WithEvents lblDelim As System.Windows.Forms.Label
+    Friend WithEvents txtExceptionMailTo As System.Windows.Forms.TextBox
+    Friend WithEvents lblMailTo As System.Windows.Forms.Label
+    Friend WithEvents txtExceptionMailFrom As System.Windows.Forms.TextBox
+    Friend WithEvents lblMailFrom As System.Windows.Forms.Label
+    Friend WithEvents txtExceptionMailServer As System.Windows.Forms.TextBox
+    Friend WithEvents lblMailServer As System.Windows.Forms.Label
+    Friend WithEvents tbcServiceConf As System.Windows.Forms.TabControl
+End Class
