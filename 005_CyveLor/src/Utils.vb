@@ -36,9 +36,24 @@ Public Class Utils
         ServiceStop = 9002
         ShuttleBegin = 9003
         ShuttleEnd = 9004
+        ' An alias is declared before the name it shares its value with, so that ToString, which
+        ' the log entries carry, gives the plain name.
+        _9005_GET_AC_USER_ROLE = 9005
         Information = 9005
+        _9006_ACCLIENT_SERVICE_INFO = 9006
         Warning = 9006
         Exception = 9007
+        AtlasConnect_Activities
+        AtlasConnect_Exceptions
+        AtlasConnect_env
+        Atlas_Auto_Update_Information
+        NoBytesTransferred
+        PUSH_EMPTY_FILE_SKIPPING
+        PUSH_ERROR_OCCURED_CONTINUE_PUSH
+        PullDecryptionError
+        ServiceStatusChanged
+        Unhandled_Exception_Encountered
+        UnknownTransferError
     End Enum
     Public Enum LogTypes
         TransferLog
@@ -48,6 +63,13 @@ Public Class Utils
         AtnaLog
         AuditLog
         AutoUpdateLog
+        ShuttleLog
+        WithoutFile
+        GeneralPull
+        Normal
+        [Error]
+        Information
+        Exception
     End Enum
     Public Enum LoggingMode As Integer
         ExceptionsOnly
@@ -56,9 +78,19 @@ Public Class Utils
     End Enum
     Public Enum Severity_Level As Integer
         Low = 0
+        _20_AC_SERVICE = 20
         Medium = 20
+        _40_AC_SERVICE = 40
         High = 40
         Critical = 60
+        ' The sign-in, sign-out and audit branch of WriteToALog passes Severity on as the
+        ' TraceEventType, so these names carry its values.
+        [Error] = TraceEventType.Error
+        Warn = TraceEventType.Warning
+        Warning = TraceEventType.Warning
+        Info = TraceEventType.Information
+        Information = TraceEventType.Information
+        Informational = TraceEventType.Information
     End Enum
     Public Enum LogCategory
         [General]
@@ -69,6 +101,12 @@ Public Class Utils
         Push
         Pull
         Common
+        Others
+        NotSpecified
+        NA
+        File
+        Temp
+        None
     End Enum
 
     ''' <summary>
@@ -95,6 +133,9 @@ Public Class Utils
     Private Shared disableServerLogging As Boolean = False
     Private Shared currentDotNetVersion As String = String.Empty
     Public Shared rootFolderPath As String = String.Empty
+    Public Shared LibProcessName As String = String.Empty
+    Public Shared LibShuttle As String = String.Empty
+    Public Shared LibSiteID As String = String.Empty
 
     Public Declare Function FindWindow Lib "user32" Alias "FindWindowA" (lpClassName As String, lpWindowName As String) As Integer
     Public Declare Function ShowWindow Lib "user32" Alias "ShowWindow" (hwnd As Integer, nCmdShow As Integer) As Integer
@@ -133,6 +174,12 @@ Public Class Utils
         Catch ex As Exception
             Return 1
         End Try
+    End Function
+    ''' <summary>
+    ''' Short name of CountDelimitedPieces.
+    ''' </summary>
+    Public Shared Function L(ByVal InString As String, ByVal InDelim As String) As Integer
+        Return CountDelimitedPieces(InString, InDelim)
     End Function
     ''' <summary>
     ''' ServiceName is matched case-sensitively against the service name, not the display name.
@@ -242,6 +289,12 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
         Catch
             Return ""
         End Try
+    End Function
+    ''' <summary>
+    ''' Short name of GetDelimitedPiece.
+    ''' </summary>
+    Public Shared Function P(ByVal InString As String, ByVal InDelim As String, ByVal Piece As Integer, Optional ByVal EndPiece As Integer = 0) As String
+        Return GetDelimitedPiece(InString, InDelim, Piece, EndPiece)
     End Function
     ''' <summary>
     ''' One message is sent per recipient, each through a new SmtpClient, and nothing is sent unless

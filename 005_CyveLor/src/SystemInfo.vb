@@ -1,7 +1,7 @@
 Imports System.Management
 Imports System.Text
 
-Friend Class SystemInfo
+Public Class SystemInfo
     Implements IDisposable
 
 
@@ -22,6 +22,8 @@ Friend Class SystemInfo
     Private m_strWindowsDir As String
     Private getIPAddress() As String
     Private m_strIPAddress As String
+    Private m_strProcessor As String
+    Private m_strTIM As String
 
     Public Function FormattedInfo(Optional ByVal m_ShuttleName As String = "") As String
         Dim sb As New StringBuilder
@@ -71,6 +73,12 @@ Friend Class SystemInfo
                 m_strTPM = objMgmt("totalphysicalmemory").ToString
             Next
 
+            For Each objMgmt In New ManagementObjectSearcher("SELECT * FROM Win32_Processor").Get()
+                m_strProcessor = objMgmt("name").ToString
+            Next
+            ' Installed memory is the sum of the memory modules' capacities, in bytes.
+            m_strTIM = New ManagementObjectSearcher("SELECT * FROM Win32_PhysicalMemory").Get().Sum(Function(m) CDec(m("capacity"))).ToString
+
             Dim mc As New ManagementClass("Win32_NetworkAdapterConfiguration")
             Using mc
                 For Each mo As ManagementObject In mc.GetInstances()
@@ -101,6 +109,27 @@ Friend Class SystemInfo
     Public ReadOnly Property ComputerName()
         Get
             Return m_strComputerName
+        End Get
+    End Property
+
+
+    Public ReadOnly Property IPAddress()
+        Get
+            Return m_strIPAddress
+        End Get
+    End Property
+
+
+    Public ReadOnly Property Processor()
+        Get
+            Return m_strProcessor
+        End Get
+    End Property
+
+
+    Public ReadOnly Property TotalInstalledMemory()
+        Get
+            Return m_strTIM
         End Get
     End Property
 

@@ -1,0 +1,47 @@
+Imports System.IO
+Imports System.Xml
+Imports AtlasConnectEncryption
+Imports Xunit
+
+Public Class ConfigTests
+    Private Shared Function Load(fileName As String) As XmlDocument
+        Dim doc As New XmlDocument
+        doc.Load(Path.Combine(BaseDirectory, fileName))
+        Return doc
+    End Function
+
+    <Fact>
+    Public Sub UpgradeAddsTheDefaultUserAndDecryptsTheShuttle()
+        WriteServiceConfig(Encrypted("ID-1"), "<add key=""PUSH_DIRECTORY"" value=""" & Encrypted("C:\push") & """ /><add key=""ARCHIVE_DIRECTORY"" value="""" /><add key=""USER_PASSWORD"" value=""" & Encrypted("pw") & """ />")
+        Assert.True(Utils.UpgradeConfig(ServiceConfigPath, False, "test"))
+
+        Dim doc = Load("atlasconnectservice.exe.config")
+        Dim user = doc.SelectSingleNode("configuration/Users/User")
+        Assert.Equal(Encryption.Encrypt("root"), user("UserName").InnerText)
+        Assert.Equal(Encryption.ComputeHash("CHANGE_ME"), user("Password").InnerText)
+        Assert.NotNull(doc.SelectSingleNode("configuration/configSections/section[@name='Users']"))
+        Assert.Equal("C:\push", doc.SelectSingleNode("configuration/S1/add[@key='PUSH_DIRECTORY']/@value").Value)
+        Assert.Equal("C:\push\Archive", doc.SelectSingleNode("configuration/S1/add[@key='ARCHIVE_DIRECTORY']/@value").Value)
+        Assert.Equal(Encrypted("pw"), doc.SelectSingleNode("configuration/S1/add[@key='USER_PASSWORD']/@value").Value)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateConfigurationRewritesTheConfigsInTheMappingsOrder()
+        WriteServiceConfig(Encrypted("ID-1"), "<add key=""URL"" value=""http://localhost/ac"" /><add key=""ARCHIVE_MODE"" value=""4"" />")
+        File.WriteAllText(Path.Combine(BaseDirectory, "ZalveTor.exe.config"), "<configuration><appSettings><add key=""NO_PROXY"" value=""False"" /></appSettings></configuration>")
+
+        Dim updater As New UpdateConfiguration("test")
+        updater.UpdateConfigWithCurrentVersion(BaseDirectory, True)
+
+        Dim service = Load("atlasconnectservice.exe.config")
+        Dim keys = service.SelectNodes("configuration/appSettings/add/@key").Cast(Of XmlNode).Select(Function(n) n.Value).ToArray()
+        Assert.Equal({"SHUTTLES", "AtlasServiceKey", "SHUTTLE_INSTALL_ID"}, keys.Take(3).ToArray())
+        Assert.DoesNotContain("OLD_KEY", keys)
+        Assert.Equal("S1", service.SelectSingleNode("configuration/appSettings/add[@key='SHUTTLES']/@value").Value)
+        ' Shuttle values are encrypted on request, and the old archive mode 4 becomes 3.
+        Assert.Equal("http://localhost/ac", Encryption.Decrypt(service.SelectSingleNode("configuration/S1/add[@key='URL']/@value").Value))
+        Assert.Equal("3", Encryption.Decrypt(service.SelectSingleNode("configuration/S1/add[@key='ARCHIVE_MODE']/@value").Value))
+        Assert.Equal("False", Load("ZalveTor.exe.config").SelectSingleNode("configuration/appSettings/add[@key='NO_PROXY']/@value").Value)
+        Assert.NotNull(Load("ZalveTor.exe.config").SelectSingleNode("configuration/appSettings/add[@key='PROXYADDRESS']"))
+    End Sub
+End Class
