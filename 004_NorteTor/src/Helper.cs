@@ -102,7 +102,7 @@ namespace NorteTor
                 {
                     // The suffix is appended, so a.txt becomes a.txt.enc.creating. Any leftover
                     // file from an earlier run is removed first.
-                    case EncryptDecrypt.eEncrypt: outputFilePath = (inputFilePath + ".enc.creating");
+                    case EncryptDecrypt.Encrypt: outputFilePath = (inputFilePath + ".enc.creating");
                         if (File.Exists(outputFilePath))
                         {
                             File.Delete(outputFilePath);
@@ -111,7 +111,7 @@ namespace NorteTor
                         Encryption.EncryptFile(inputFilePath, outputFilePath, acShuttleConfig.PushEncryptionLevel); 
                         acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Information, 14080102, "Encrypted file to " + outputFilePath);
                         break; 
-                    case EncryptDecrypt.eDecrypt:
+                    case EncryptDecrypt.Decrypt:
                         outputFilePath = (inputFilePath + ".dec.creating");
                         if (File.Exists(outputFilePath))
                         {
@@ -154,7 +154,7 @@ namespace NorteTor
                 {
                     // ChangeExtension replaces the last extension, so a.txt.tmp becomes
                     // a.txt.enc.creating. This differs from the push side, which appends.
-                    case EncryptDecrypt.eEncrypt: outputFilePath = (System.IO.Path.ChangeExtension(inputFilePath, ".enc.creating"));
+                    case EncryptDecrypt.Encrypt: outputFilePath = (System.IO.Path.ChangeExtension(inputFilePath, ".enc.creating"));
                         if (File.Exists(outputFilePath))
                         {
                             File.Delete(outputFilePath);
@@ -163,7 +163,7 @@ namespace NorteTor
                         Encryption.EncryptFile(inputFilePath, outputFilePath, acShuttleConfig.PullEncryptionLevel);
                         acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Information, 14080202, "Encrypted file to " + outputFilePath);
                         break;
-                    case EncryptDecrypt.eDecrypt: outputFilePath = (System.IO.Path.ChangeExtension(inputFilePath, ".dec.creating"));
+                    case EncryptDecrypt.Decrypt: outputFilePath = (System.IO.Path.ChangeExtension(inputFilePath, ".dec.creating"));
                         if (File.Exists(outputFilePath))
                         {
                             File.Delete(outputFilePath);

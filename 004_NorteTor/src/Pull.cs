@@ -474,14 +474,14 @@ namespace NorteTor
         }
         /// <summary>
         /// Both paths are normalised with GetFullPath and compared ignoring case. The trailing
-        /// backslash stops a sibling such as "C:\PullX" from matching "C:\Pull". The length check
+        /// separator stops a sibling such as "C:\PullX" from matching "C:\Pull". The length check
         /// rejects the directory itself.
         /// </summary>
         private bool IsInsidePullDirectory(string filePath)
         {
             string basePath = Path.GetFullPath(acShuttleConfig.PullDirectory + "\\");
-            if (!basePath.EndsWith("\\"))
-                basePath += "\\";
+            if (!basePath.EndsWith(Path.DirectorySeparatorChar.ToString()))
+                basePath += Path.DirectorySeparatorChar;
             string fullPath = Path.GetFullPath(filePath);
             return fullPath.Length > basePath.Length && fullPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase);
         }

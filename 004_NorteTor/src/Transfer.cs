@@ -228,7 +228,7 @@ namespace NorteTor
             {
                 transfer.Proxy = Helper.GetProxy(acServiceConfig, acShuttleConfig);
                 transfer.Url = acShuttleConfig.URL;
-                transfer.WriteToEventLog(acShuttleConfig.UserName, acShuttleConfig.Password, string.Empty, combinedXML.ToString(), EventLogEntryType.Information, acShuttleConfig.SectionName);
+                transfer.WriteToEventLog(acShuttleConfig.UserName, acShuttleConfig.Password, string.Empty, combinedXML.ToString(), System.Diagnostics.EventLogEntryType.Information, acShuttleConfig.SectionName);
             }
             return true;
         }

@@ -2,7 +2,7 @@ using System;
 using System.Configuration;
 using System.Reflection;
 using System.Xml;
-using CyveLor.Interfaces;
+using NorteTor.Config;
 
 namespace NorteTor.Config
 {

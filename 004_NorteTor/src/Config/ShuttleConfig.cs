@@ -1,4 +1,4 @@
-using SyteFenEncryption;
+using AtlasConnectEncryption;
 using CyveLor;
 using static CyveLor.Utils;
 using System;
@@ -94,7 +94,7 @@ namespace NorteTor.Config
             // The path is fixed to the service's own config file in the application base
             // directory, not to whichever config the host process uses. A missing file makes
             // XDocument.Load throw here.
-            var xml = XDocument.Load(AppDomain.CurrentDomain.BaseDirectory + "\\SyteFenService.exe.config");
+            var xml = XDocument.Load(AppDomain.CurrentDomain.BaseDirectory + "\\AtlasConnectService.exe.config");
 
             settings = new NameValueCollection();
 

@@ -1,7 +1,7 @@
 using System;
 using System.Configuration;
 using System.Diagnostics;
-using CyveLor.Interfaces;
+using NorteTor.Config;
 
 namespace NorteTor.Config
 {
@@ -241,13 +241,12 @@ namespace NorteTor.Config
         {
             get
             {
-                // This getter works on pullHoldDownLoop, not pushHoldDownLoop, so both hold-down
-                // properties share one value. It is always 1, because the setters throw.
-                if (!this.pullHoldDownLoop.HasValue)
+                // It is always 1, because the setters throw.
+                if (!this.pushHoldDownLoop.HasValue)
                 {
-                    pullHoldDownLoop = 1;
+                    pushHoldDownLoop = 1;
                 }
-                return this.pullHoldDownLoop.Value;
+                return this.pushHoldDownLoop.Value;
             }
             set
             {
