@@ -39,7 +39,7 @@ namespace AtlasConnectServer
 {
     [WebService(Namespace = Ns)]
     [WebServiceBinding(Name = "FileTransferSoap", Namespace = Ns)]
-    public class FileTransfer : WebService
+    public partial class FileTransfer : WebService
     {
         private const string Ns = "http://tempuri.org/AtlasConnect/Service1";
         private const string HeartBeatFile = "|NoFile|";
