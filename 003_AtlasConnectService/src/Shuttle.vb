@@ -789,7 +789,7 @@ Public Class Shuttle
         ' Settings come from atlasconnectservice.exe.config in the application base directory. At
         ' least one appSettings element must exist, and every element child of the first one must
         ' carry a key attribute, or this loop throws.
-        s.Load(System.AppDomain.CurrentDomain.BaseDirectory & "atlasconnectservice.exe.config")
+        s.Load(System.AppDomain.CurrentDomain.BaseDirectory & "\atlasconnectservice.exe.config")
         Dim dNodeEnum As System.Xml.XmlNodeList = s.GetElementsByTagName("appSettings")
 
         For Each dNode As XmlNode In dNodeEnum(0).ChildNodes

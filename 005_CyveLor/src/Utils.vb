@@ -36,24 +36,23 @@ Public Class Utils
         ServiceStop = 9002
         ShuttleBegin = 9003
         ShuttleEnd = 9004
-        ' An alias is declared before the name it shares its value with, so that ToString, which
-        ' the log entries carry, gives the plain name.
         _9005_GET_AC_USER_ROLE = 9005
         Information = 9005
         _9006_ACCLIENT_SERVICE_INFO = 9006
         Warning = 9006
         Exception = 9007
-        AtlasConnect_Activities
-        AtlasConnect_Exceptions
-        AtlasConnect_env
-        Atlas_Auto_Update_Information
-        NoBytesTransferred
-        PUSH_EMPTY_FILE_SKIPPING
-        PUSH_ERROR_OCCURED_CONTINUE_PUSH
-        PullDecryptionError
-        ServiceStatusChanged
-        Unhandled_Exception_Encountered
-        UnknownTransferError
+        ' The codes the parts log with share the value of the level they are written at.
+        AtlasConnect_Activities = Information
+        AtlasConnect_env = Information
+        Atlas_Auto_Update_Information = Information
+        ServiceStatusChanged = Information
+        NoBytesTransferred = Warning
+        PUSH_EMPTY_FILE_SKIPPING = Warning
+        PUSH_ERROR_OCCURED_CONTINUE_PUSH = Warning
+        AtlasConnect_Exceptions = Exception
+        PullDecryptionError = Exception
+        Unhandled_Exception_Encountered = Exception
+        UnknownTransferError = Exception
     End Enum
     Public Enum LogTypes
         TransferLog
@@ -1560,7 +1559,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                 Do While nLoop <= HoldDownLoop
                     Try
                         'Delete the target file if exists
-                        Dim archiveFileName As String = folderNameDirectory & "\" & GetDelimitedPiece(FilePath, "\", CountDelimitedPieces(FilePath, "\"), 0)
+                        Dim archiveFileName As String = folderNameDirectory & "\" & Path.GetFileName(FilePath)
                         If File.Exists(archiveFileName) Then
                             File.Delete(archiveFileName)
                         End If

@@ -315,7 +315,7 @@ Public Class CompressServiceConfig
         ' This reads the client service's config file from this service's own base directory, so
         ' both executables must share a folder. The path is joined without a separator, so
         ' BaseDirectory is relied on to end with one.
-        myConfig.Load(System.AppDomain.CurrentDomain.BaseDirectory & "atlasconnectservice.exe.config")
+        myConfig.Load(System.AppDomain.CurrentDomain.BaseDirectory & "\atlasconnectservice.exe.config")
 
         ' Only the first element named SectionName is read. If no element has that name, the index
         ' yields Nothing and the loop throws, so the constructor fails instead of returning

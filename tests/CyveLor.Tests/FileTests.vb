@@ -54,7 +54,7 @@ Public Class FileTests
         Utils.ArchiveFile("S1", "AtlasConnect", Path.Combine(archive, "six.txt"), kept, "6")
         Assert.True(File.Exists(kept))
 
-        Utils.ArchiveFile("S1", "AtlasConnect", archive & "\three.txt", folder & "\" & Path.GetFileName(Touch(folder, "three.txt")), "0")
+        Utils.ArchiveFile("S1", "AtlasConnect", archive & "\three.txt", Touch(folder, "three.txt"), "0")
         Assert.True(File.Exists(Path.Combine(archive, Date.Today.ToString("yyyyMMdd"), "three.txt")))
     End Sub
 

@@ -19,7 +19,7 @@ Public Class LoggingTests
     End Sub
 
     <Fact>
-    Public Sub AnExceptionIsLoggedWithItsTextAndAnActivityCodeOutsideTheWebBranchIsNot()
+    Public Sub AnExceptionIsLoggedWithItsTextAndAShuttleCodeOutsideTheWebBranchIsNot()
         Utils.InitializeLogger("AtlasConnect", "test")
         Dim shuttle = New LogShuttleParams("user", "S1")
         Utils.WriteToALog(New LogLocalParams("Pull failed", New IOException("disk gone"), Utils.LogTypes.EventLog, Utils.FileTransferMode.Pull, "", "", "", 0, Utils.Event_Code.Exception, Utils.Severity_Level.High), shuttle)
@@ -27,7 +27,7 @@ Public Class LoggingTests
         Assert.StartsWith("Exception", line.Split(ControlChars.Tab)(1))
         Assert.Contains("System.IO.IOException disk gone", line)
 
-        Utils.WriteToALog(New LogLocalParams("Timer started", Nothing, Utils.LogTypes.ShuttleLog, Utils.FileTransferMode.Pull, "", "", "", 0, Utils.Event_Code.AtlasConnect_Activities, Utils.Severity_Level.Info), shuttle)
+        Utils.WriteToALog(New LogLocalParams("Shuttle began", Nothing, Utils.LogTypes.ShuttleLog, Utils.FileTransferMode.Pull, "", "", "", 0, Utils.Event_Code.ShuttleBegin, Utils.Severity_Level.Info), shuttle)
         Assert.Equal(line, LastLine("AtlasConnect.log"))
     End Sub
 End Class
