@@ -169,10 +169,17 @@ Public Class Utils
     Public Shared Function CountDelimitedPieces(ByVal InString As String, ByVal InDelim As String) As Integer
 
         Try
-            Return InString.Split(CType(InDelim, Char)).Length
+            Return InString.Split(PathDelimiters(InDelim)).Length
         Catch ex As Exception
             Return 1
         End Try
+    End Function
+    ''' <summary>
+    ''' The first character of InDelim; a "\" also splits at "/", the path separator of the files
+    ''' Mono lists on Linux.
+    ''' </summary>
+    Private Shared Function PathDelimiters(ByVal InDelim As String) As Char()
+        Return If(InDelim = "\", {"\"c, "/"c}, {CType(InDelim, Char)})
     End Function
     ''' <summary>
     ''' Short name of CountDelimitedPieces.
@@ -270,14 +277,14 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
     Public Shared Function GetDelimitedPiece(ByVal InString As String, ByVal InDelim As String, ByVal Piece As Integer, Optional ByVal EndPiece As Integer = 0) As String
         Try
             If EndPiece = 0 Then
-                Return (InString.Split(CType(InDelim, Char))(Piece - 1))
+                Return (InString.Split(PathDelimiters(InDelim))(Piece - 1))
             Else
                 Dim strtmp As New StringBuilder
                 Dim tmpArray As String()
 
-                tmpArray = InString.Split(CType(InDelim, Char))
+                tmpArray = InString.Split(PathDelimiters(InDelim))
                 For i As Integer = 0 To EndPiece - 1
-                    If strtmp.Length = 0 Then
+                    If i = 0 Then
                         strtmp.Append(tmpArray(i))
                     Else
                         strtmp.Append("\" & tmpArray(i))

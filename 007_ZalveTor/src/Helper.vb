@@ -170,7 +170,7 @@ Public Class Helper
                 Dim processlist = System.Diagnostics.Process.GetProcesses()
                 ' WMI reports ProcessId as an unsigned 32-bit value, so it is converted to Integer
                 ' to join with Process.Id.
-                For Each p In From pr In processlist Join prs As ManagementObject In vatlasConnectcollection.Cast(Of ManagementObject)() On pr.Id Equals CInt(CUInt(prs("ProcessId"))) Select New With {.Process = pr, .Path = CStr(prs("ExecutablePath")), .CommandLine = CStr(prs("CommandLine"))}
+                For Each p As Object In From pr In processlist Join prs As ManagementObject In vatlasConnectcollection.Cast(Of ManagementObject)() On pr.Id Equals CInt(CUInt(prs("ProcessId"))) Select New With {.Process = pr, .Path = CStr(prs("ExecutablePath")), .CommandLine = CStr(prs("CommandLine"))}
                     ' Splits the anonymous object's ToString text on commas. The value returned is
                     ' the text after the first "=" in the matching segment, so it can carry
                     ' surrounding spaces or braces.

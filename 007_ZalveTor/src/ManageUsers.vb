@@ -223,7 +223,7 @@ Public Class ManageUsers
             dtUser = GetUserTable()
 
             Dim xMLDoc As XmlDocument = New XmlDocument
-            xMLDoc.Load(Application.StartupPath & "\sytefenservice.exe.config")
+            xMLDoc.Load(Application.StartupPath & "\atlasconnectservice.exe.config")
             ' Item(0) is Nothing when the file has no Users element, so this throws. CreateUser
             ' adds the section first, but loading and editing do not.
             For Each REG As XmlNode In xMLDoc.GetElementsByTagName("Users").Item(0).ChildNodes
@@ -233,9 +233,9 @@ Public Class ManageUsers
                         If xNode.LocalName = "UserID" Then
                             dr("UserID") = xNode.InnerText
                         ElseIf xNode.LocalName = "UserName" Then
-                            dr("UserName") = SyteFenEncryption.Encryption.Decrypt(xNode.InnerText)
+                            dr("UserName") = AtlasConnectEncryption.Encryption.Decrypt(xNode.InnerText)
                         ElseIf xNode.LocalName = "ISActive" Then
-                            Dim data As String = SyteFenEncryption.Encryption.Decrypt(xNode.InnerText)
+                            Dim data As String = AtlasConnectEncryption.Encryption.Decrypt(xNode.InnerText)
                             ' The decrypted ISActive value is the user name followed by a
                             ' one-character flag, e.g. "adminY", so the last character ("Y") is
                             ' the state.
@@ -353,7 +353,7 @@ Public Class ManageUsers
             End If
 
             Dim xMLDoc As XmlDocument = New XmlDocument
-            xMLDoc.Load(Application.StartupPath & "\sytefenservice.exe.config")
+            xMLDoc.Load(Application.StartupPath & "\atlasconnectservice.exe.config")
             For Each REG As XmlNode In xMLDoc.GetElementsByTagName("Users").Item(0).ChildNodes
                 If REG.LocalName = "User" Then
                     Dim foundUser As Boolean = False
@@ -362,7 +362,7 @@ Public Class ManageUsers
                             ' Matching compares ciphertext, so a user is found only if Encrypt
                             ' returns the same text for the same name every time; otherwise
                             ' nothing is edited and no error is raised.
-                            If xNode.InnerText = SyteFenEncryption.Encryption.Encrypt(_User.Trim) Then
+                            If xNode.InnerText = AtlasConnectEncryption.Encryption.Encrypt(_User.Trim) Then
                                 foundUser = True
                                 Exit For
                             End If
@@ -371,22 +371,22 @@ Public Class ManageUsers
                     If foundUser = True Then
                         For Each xNode As XmlNode In REG
                             If xNode.LocalName = "UserName" Then
-                                xNode.InnerText = SyteFenEncryption.Encryption.Encrypt(userName.Trim)
+                                xNode.InnerText = AtlasConnectEncryption.Encryption.Encrypt(userName.Trim)
                             ElseIf xNode.LocalName = "Password" Then
                                 ' Leading and trailing spaces are dropped before hashing.
-                                xNode.InnerText = SyteFenEncryption.Encryption.ComputeHash(password.Trim)
+                                xNode.InnerText = AtlasConnectEncryption.Encryption.ComputeHash(password.Trim)
                             ElseIf xNode.LocalName = "ISActive" Then
                                 Dim strValue As String = "N"
                                 If isActive = True Then strValue = "Y"
                                 ' The flag is stored with the name prepended, so a rename also
                                 ' rewrites ISActive with the new name.
                                 strValue = userName.Trim & strValue
-                                xNode.InnerText = SyteFenEncryption.Encryption.Encrypt(strValue)
+                                xNode.InnerText = AtlasConnectEncryption.Encryption.Encrypt(strValue)
                             End If
                         Next
                         ' The file is saved once for the first matching user, and the loop then
                         ' stops.
-                        xMLDoc.Save(Application.StartupPath & "\sytefenservice.exe.config")
+                        xMLDoc.Save(Application.StartupPath & "\atlasconnectservice.exe.config")
                         Exit For
                     End If
                 End If
@@ -413,7 +413,7 @@ Public Class ManageUsers
             userString = userName.Trim & userString
 
             Dim xmlDoc As XmlDocument = New XmlDocument
-            xmlDoc.Load(Application.StartupPath & "\sytefenservice.exe.config")
+            xmlDoc.Load(Application.StartupPath & "\atlasconnectservice.exe.config")
             Dim xmlUser As XmlElement = xmlDoc.CreateElement("User")
 
 
@@ -422,21 +422,21 @@ Public Class ManageUsers
             xmlUser.AppendChild(xmlUserID)
 
             Dim xmlUserName As XmlElement = xmlDoc.CreateElement("UserName")
-            xmlUserName.InnerText = SyteFenEncryption.Encryption.Encrypt(userName.Trim)
+            xmlUserName.InnerText = AtlasConnectEncryption.Encryption.Encrypt(userName.Trim)
             xmlUser.AppendChild(xmlUserName)
 
             Dim xmlPassword As XmlElement = xmlDoc.CreateElement("Password")
-            xmlPassword.InnerText = SyteFenEncryption.Encryption.ComputeHash(password.Trim)
+            xmlPassword.InnerText = AtlasConnectEncryption.Encryption.ComputeHash(password.Trim)
             xmlUser.AppendChild(xmlPassword)
 
             Dim xmlIsActive As XmlElement = xmlDoc.CreateElement("ISActive")
-            xmlIsActive.InnerText = SyteFenEncryption.Encryption.Encrypt(userString.Trim)
+            xmlIsActive.InnerText = AtlasConnectEncryption.Encryption.Encrypt(userString.Trim)
             xmlUser.AppendChild(xmlIsActive)
 
             ' This works because ValidateUserConfigSection has already saved the section to the
             ' file that was just loaded.
             xmlDoc.SelectSingleNode("configuration/Users").AppendChild(xmlUser)
-            xmlDoc.Save(Application.StartupPath & "\sytefenservice.exe.config")
+            xmlDoc.Save(Application.StartupPath & "\atlasconnectservice.exe.config")
             LoadUserGrid(userName)
             MsgBox("Successfully created the User.")
         Catch
@@ -448,19 +448,19 @@ Public Class ManageUsers
         Try
             Dim Found As Boolean = False
             Dim xmlDoc As XmlDocument = New XmlDocument
-            xmlDoc.Load(Application.StartupPath & "\sytefenservice.exe.config")
+            xmlDoc.Load(Application.StartupPath & "\atlasconnectservice.exe.config")
             For Each REG As XmlNode In xmlDoc.GetElementsByTagName("Users").Item(0).ChildNodes
                 If REG.LocalName = "User" Then
                     For Each xNode As XmlNode In REG
                         If xNode.LocalName = "UserName" Then
                             ' Same ciphertext comparison as in EditUser: a name whose stored
                             ' encryption differs is silently not deleted.
-                            If xNode.InnerText = SyteFenEncryption.Encryption.Encrypt(userName.Trim) Then
+                            If xNode.InnerText = AtlasConnectEncryption.Encryption.Encrypt(userName.Trim) Then
                                 ' The node is removed while ChildNodes is being enumerated, so
                                 ' both loops exit right after the first match.
                                 REG.ParentNode.RemoveChild(REG)
                                 Found = True
-                                xmlDoc.Save(Application.StartupPath & "\sytefenservice.exe.config")
+                                xmlDoc.Save(Application.StartupPath & "\atlasconnectservice.exe.config")
                                 Exit For
                             End If
                         End If
@@ -533,14 +533,14 @@ Public Class ManageUsers
     Private Sub ValidateUserConfigSection()
         Try
             Dim xmlDoc As XmlDocument = New XmlDocument
-            xmlDoc.Load(Application.StartupPath & "\sytefenservice.exe.config")
+            xmlDoc.Load(Application.StartupPath & "\atlasconnectservice.exe.config")
             If xmlDoc.SelectSingleNode("configuration/Users") Is Nothing Then
                 Dim root As XmlNode = xmlDoc.SelectSingleNode("configuration")
                 ' An empty namespace keeps the element matchable by the unprefixed path
                 ' "configuration/Users".
                 Dim xNode1 As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, "Users", "")
                 root.AppendChild(xNode1)
-                xmlDoc.Save(Application.StartupPath & "\sytefenservice.exe.config")
+                xmlDoc.Save(Application.StartupPath & "\atlasconnectservice.exe.config")
             End If
         Catch
             Throw

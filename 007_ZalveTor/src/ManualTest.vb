@@ -655,7 +655,7 @@ Public Class ManualTest
                 ' A missing setting gives False, and a non-boolean value throws, which skips the
                 ' whole dialog.
                 Dim toEncrypt As Boolean = Convert.ToBoolean(ConfigurationManager.AppSettings("ENCRYPT_CONFIGURATION"))
-                Dim configUpdater = New UpdateConfiguration(m_ClientConfig.ACClientServiceName)
+                Dim configUpdater = New CyveLor.UpdateConfiguration(m_ClientConfig.ACClientServiceName)
                 configUpdater.UpdateConfigWithCurrentVersion(System.AppDomain.CurrentDomain.BaseDirectory, toEncrypt)
                 Utils.UpgradeConfig(System.AppDomain.CurrentDomain.BaseDirectory & "\atlasconnectservice.exe.config", toEncrypt, "client")
             End If

@@ -150,7 +150,7 @@ Public Class ProxySettings
                   ' rewritten.
                   m_ConfigDoc.Load(Application.StartupPath & "\zalvetor.exe.config")
             ElseIf Owner.Name.ToLower = "configuration" Then
-                  m_ConfigDoc.Load(Application.StartupPath & "\sytefenservice.exe.config")
+                  m_ConfigDoc.Load(Application.StartupPath & "\atlasconnectservice.exe.config")
             End If
 
             ' Only the first appSettings element is edited. Keys match case-sensitively, and a key
@@ -180,7 +180,7 @@ Public Class ProxySettings
             If Owner.Name.ToLower = "manualtest" Then
                   m_ConfigDoc.Save(Application.StartupPath & "\zalvetor.exe.config")
             ElseIf Owner.Name.ToLower = "configuration" Then
-                  m_ConfigDoc.Save(Application.StartupPath & "\sytefenservice.exe.config")
+                  m_ConfigDoc.Save(Application.StartupPath & "\atlasconnectservice.exe.config")
             End If
       End Sub
 #End Region
