@@ -86,7 +86,11 @@ Namespace Global.System.ServiceProcess
         ''' <summary>The running service's process id from mono-service's lock file, or 0.</summary>
         Private Function ProcessId() As Integer
             Dim id As Integer
-            If File.Exists(LockFile) AndAlso Integer.TryParse(File.ReadAllText(LockFile).Trim(), id) AndAlso Directory.Exists("/proc/" & id) Then Return id
+            Try
+                If Integer.TryParse(File.ReadAllText(LockFile).Trim(), id) AndAlso Directory.Exists("/proc/" & id) Then Return id
+            Catch ex As IOException
+                ' No lock file: mono-service removes it as the service stops.
+            End Try
             Return 0
         End Function
 

@@ -97,6 +97,12 @@ Public NotInheritable Class ServerFixture
 
     Public ReadOnly Server As New Server("4.1.0.0")
 
+    ''' <summary>The client programs read the service's config beside them.</summary>
+    Public Sub New()
+        File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AtlasConnectService.exe.config"),
+            "<configuration><appSettings><add key=""SHUTTLES"" value="""" /><add key=""SHUTTLE_INSTALL_ID"" value=""" & Encryption.Encrypt("ID-1") & """ /></appSettings></configuration>")
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Server.Dispose()
     End Sub
