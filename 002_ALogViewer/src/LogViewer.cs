@@ -555,9 +555,9 @@ namespace ALogViewer
                 {
                     string timeStamp = string.Format("{0:MM/dd/yyyy HH:mm:ss:fff}", Convert.ToDateTime(DataGridViewFileLog.Rows[ctr].Cells["LogTime"].Value));
                     string msg = DataGridViewFileLog.Rows[ctr].Cells["Message"].Value.ToString();
-                    // Each message must contain "---"; only the text before it is kept, with its
-                    // line breaks turned into tabs so each entry stays on one output line.
-                    msg = msg.Substring(0, msg.IndexOf("---", 0)).Replace("\r\n","\t");
+                    // Only the text before the first "---" is kept (all of a message without one),
+                    // with its line breaks turned into tabs so each entry stays on one output line.
+                    msg = msg.Substring(0, msg.IndexOf("---", 0) > -1 ? msg.IndexOf("---", 0) : msg.Length).Replace("\r\n","\t");
                     logText.Append(timeStamp + "\t" + msg + "\r\n");
                 }
                 FormTextLog.LogContent = logText.ToString();

@@ -3,6 +3,7 @@ using System;
 using System.IO;
 using System.IO.Compression;
 using System.Reflection;
+using System.Runtime.Versioning;
 using System.Diagnostics;
 using System.Threading;
 using System.Threading.Tasks;
@@ -141,7 +142,9 @@ namespace AtlasMaintenanceHost
 
             if (updateSchedule.ScheduledUpdateTime != string.Empty)
             {
-                currentFrameWorkVersion = new Version(Utils.GetInstalledDotNetVersion());
+                string installedDotNetVersion = Utils.GetInstalledDotNetVersion();
+                // Without the .NET Framework setup key (as under Mono) the runtime is at least the framework this program targets.
+                currentFrameWorkVersion = new Version(installedDotNetVersion != string.Empty ? installedDotNetVersion : new FrameworkName(typeof(TaskClientUpdate).Assembly.GetCustomAttribute<TargetFrameworkAttribute>().FrameworkName).Version.ToString());
                 bool isPreRequisiteMet = new Version(updateSchedule.FrameworkPrerequisite) <= currentFrameWorkVersion;
 
                 if (!isPreRequisiteMet)
@@ -282,7 +285,7 @@ namespace AtlasMaintenanceHost
 
         private string GetUpdateFilePath(string fileName)
         {
-            string basePath = Path.GetFullPath(applicationPath).TrimEnd('\\') + @"\";
+            string basePath = Path.GetFullPath(applicationPath).TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar;
             string fullPath = Path.GetFullPath(applicationPath + @"\" + fileName);
             if (!fullPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase))
             {
@@ -358,7 +361,7 @@ namespace AtlasMaintenanceHost
         {
             string safeUpdateType = (updateType ?? string.Empty).Replace("\"", string.Empty);
             string safeUpdateFileName = (updateFileName ?? string.Empty).Replace("\"", string.Empty);
-            ProcessStartInfo startInfo = new ProcessStartInfo(applicationPath + @"\" + "SelfUpdate.exe", "\"" + safeUpdateType + "\"" + " " + "\"" + safeUpdateFileName + "\"");
+            ProcessStartInfo startInfo = new ProcessStartInfo(Path.Combine(applicationPath, "SelfUpdate.exe"), "\"" + safeUpdateType + "\"" + " " + "\"" + safeUpdateFileName + "\"");
             startInfo.RedirectStandardOutput = true;
             startInfo.RedirectStandardError = true;
             startInfo.WindowStyle = ProcessWindowStyle.Normal;

@@ -71,11 +71,69 @@ Partial Public Class AtlasCompressService
     End Sub
 
     ''' <summary>
-    ''' This returns False only when the state is exactly 0. Every other value, negative ones
-    ''' included, allows the stop.
+    ''' Reads the AtlasConnect service's key and shuttles from its config beside this program; each
+    ''' shuttle's work starts on the first tick of mTimer that finds the AtlasConnect service running.
+    ''' </summary>
+    Protected Overrides Sub OnStart(ByVal args() As String)
+        Dim config As New System.Xml.XmlDocument
+        config.Load(System.AppDomain.CurrentDomain.BaseDirectory & "\atlasconnectservice.exe.config")
+        ACServiceKey = config.SelectSingleNode("configuration/appSettings/add[@key='AtlasServiceKey']/@value").Value.Trim()
+        mShuttleList = config.SelectSingleNode("configuration/appSettings/add[@key='SHUTTLES']/@value").Value.Split(","c)
+        ACClientServiceName &= ACServiceKey
+        ACCompressServiceName &= ACServiceKey
+        shuttleParams = New LogShuttleParams("", "", "", ACCompressServiceName, False, "")
+
+        For Each shuttleName As String In mShuttleList
+            If shuttleName.Trim() <> String.Empty Then
+                Try
+                    mShuttleCollection.Add(New CompressShuttle(shuttleName.Trim(), ACServiceKey), shuttleName.Trim())
+                Catch ex As Exception
+                    localParams = New LogLocalParams("Shuttle " & shuttleName & " could not start.", ex, Utils.LogTypes.ShuttleLog, Utils.FileTransferMode.Common, "", "", "", 0, Utils.Event_Code.AtlasConnect_Exceptions, Utils.Severity_Level.Error)
+                    Utils.WriteToALog(localParams, shuttleParams, 2000)
+                End Try
+            End If
+        Next
+        mTimer.Start()
+    End Sub
+
+    Protected Overrides Sub OnStop()
+        mTimer.Stop()
+        For Each shuttle As CompressShuttle In mShuttleCollection
+            shuttle.mServiceStopped = True
+            shuttle.StopShuttle()
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Starts the shuttles' work while the AtlasConnect service runs and stops it, once no compression
+    ''' is under way, while that service is stopped or paused.
+    ''' </summary>
+    Private Sub mTimer_Elapsed(ByVal sender As Object, ByVal e As ElapsedEventArgs) Handles mTimer.Elapsed
+        mTimer.Stop()
+        Try
+            Dim clientRunning As Boolean = Utils.WindowsServiceStatus(ACClientServiceName, ".") = ServiceControllerStatus.Running
+            For Each shuttle As CompressShuttle In mShuttleCollection
+                If clientRunning And shuttle.mServiceStopped Then
+                    shuttle.mServiceStopped = False
+                    shuttle.StartShuttle()
+                ElseIf Not clientRunning And Not shuttle.mServiceStopped AndAlso SafetoStopShuttle(shuttle.mCompressServiceConfig.SectionName) Then
+                    shuttle.mServiceStopped = True
+                    shuttle.StopShuttle()
+                End If
+            Next
+        Catch ex As Exception
+            localParams = New LogLocalParams("", ex, Utils.LogTypes.ShuttleLog, Utils.FileTransferMode.Common, "", "", "", 0, Utils.Event_Code.AtlasConnect_Exceptions, Utils.Severity_Level.Error)
+            Utils.WriteToALog(localParams, shuttleParams, 2000)
+        Finally
+            mTimer.Start()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A shuttle may stop only while its compress state is 0, that is while no compression runs.
     ''' </summary>
     Private Function SafetoStopShuttle(ByVal shuttle As String) As Boolean
-        If Utils.GetCompressServiceState(shuttle) = 0 Then
+        If Utils.GetCompressServiceState(shuttle) <> 0 Then
             Return False
         End If
 
@@ -121,6 +179,8 @@ Public Class CompressServiceConfig
 
     Private mAlwaysSequential As Boolean
     Private mSiteId As String
+    Private mArchiveDirectory As String
+    Private mUserName As String
 
     Public ReadOnly Property PullSearchPattern() As String
         Get
@@ -309,12 +369,24 @@ Public Class CompressServiceConfig
         End Get
     End Property
 
+    Public ReadOnly Property ArchiveDirectory() As String
+        Get
+            Return mArchiveDirectory
+        End Get
+    End Property
+
+    Public ReadOnly Property UserName() As String
+        Get
+            Return mUserName
+        End Get
+    End Property
+
     Public Sub New(ByVal SectionName As String)
         Dim myConfig As System.Xml.XmlDocument = New System.Xml.XmlDocument
 
         ' This reads the client service's config file from this service's own base directory, so
-        ' both executables must share a folder. The path is joined without a separator, so
-        ' BaseDirectory is relied on to end with one.
+        ' both executables must share a folder. BaseDirectory has no trailing separator under
+        ' mono-service, so one is added.
         myConfig.Load(System.AppDomain.CurrentDomain.BaseDirectory & "\atlasconnectservice.exe.config")
 
         ' Only the first element named SectionName is read. If no element has that name, the index
@@ -535,6 +607,26 @@ Public Class CompressServiceConfig
                     mThresholdLimitToArchive = CInt(AtlasConnectEncryption.Encryption.Decrypt(mynode.Attributes("value").Value))
                 Catch
                     mThresholdLimitToArchive = CInt(mynode.Attributes("value").Value)
+                End Try
+
+                Continue For
+            End If
+
+            If (mynode.Attributes("key").Value = "ARCHIVE_DIRECTORY") Then
+                Try
+                    mArchiveDirectory = AtlasConnectEncryption.Encryption.Decrypt(mynode.Attributes("value").Value)
+                Catch
+                    mArchiveDirectory = mynode.Attributes("value").Value
+                End Try
+
+                Continue For
+            End If
+
+            If (mynode.Attributes("key").Value = "USER_NAME") Then
+                Try
+                    mUserName = AtlasConnectEncryption.Encryption.Decrypt(mynode.Attributes("value").Value)
+                Catch
+                    mUserName = mynode.Attributes("value").Value
                 End Try
 
                 Continue For

@@ -24,12 +24,12 @@ Public NotInheritable Class ServiceHost
             {"Xds", Shuttle("acpower", "acpower1", "Xds", {"REMOTE_PUSH_FOLDER", "XDS", "REMOTE_PULL_FOLDER", "XDS", "ENABLE_XDS_PUSH", "True", "ENABLE_XDS_PULL", "True",
                 "PROVIDE_AND_REGISTER_DOCUMENTSET", XdsUrl, "REGISTRY_STORED_QUERY", XdsUrl, "RETRIEVE_DOCUMENTSET", XdsUrl})},
             {"BadPassword", Shuttle("acuser", "wrong", "BadPassword", {})},
-            {"NoFolder", Shuttle("acuser", "acpass", "NoFolder", {"PUSH_DIRECTORY", Path.Combine(Root, "missing")})}}
+            {"NoFolder", Shuttle("acother", "acother1", "NoFolder", {"PUSH_DIRECTORY", Path.Combine(Root, "missing")})}}
         Dim adds = Function(values As IEnumerable(Of KeyValuePair(Of String, String))) String.Concat(values.Select(Function(v) "<add key=""" & v.Key & """ value=""" & Security.SecurityElement.Escape(v.Value) & """ />"))
         Dim appSettings As New Dictionary(Of String, String) From {
             {"SHUTTLES", String.Join(",", shuttles.Keys)}, {"AtlasServiceKey", "Test"}, {"SHUTTLE_INSTALL_ID", Encryption.Encrypt("INSTALL-7")},
             {"LOOP_WAIT_TIME", "1"}, {"Activate_IHE_ITI", "True"}, {"NO_PROXY", "True"}, {"DEFAULT_PROXY", "False"}, {"MANUAL_PROXY", "False"}}
-        File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AtlasConnectService.exe.config"),
+        File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "atlasconnectservice.exe.config"),
             "<?xml version=""1.0"" encoding=""utf-8""?><configuration><configSections>" &
             String.Concat(shuttles.Keys.Select(Function(s) "<section name=""" & s & """ type=""System.Configuration.NameValueSectionHandler"" />")) &
             "</configSections><appSettings>" & adds(appSettings) & "</appSettings>" &

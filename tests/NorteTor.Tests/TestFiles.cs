@@ -32,7 +32,7 @@ namespace NorteTor.Tests
                 ["SHUTTLE_INSTALL_ID"] = Encryption.Encrypt("INSTALL-1"), ["NO_PROXY"] = (proxyAddress == "").ToString(),
                 ["DEFAULT_PROXY"] = "False", ["MANUAL_PROXY"] = (proxyAddress != "").ToString(), ["PROXYADDRESS"] = proxyAddress, ["PROXY_PORT"] = "",
             };
-            File.WriteAllText(Path.Combine(BaseDirectory, "AtlasConnectService.exe.config"),
+            File.WriteAllText(Path.Combine(BaseDirectory, "atlasconnectservice.exe.config"),
                 "<?xml version=\"1.0\" encoding=\"utf-8\"?><configuration><configSections>" +
                 string.Concat(shuttles.Keys.Select(s => $"<section name=\"{s}\" type=\"System.Configuration.NameValueSectionHandler\" />")) +
                 "</configSections><appSettings>" + Adds(appSettings) + "</appSettings>" +

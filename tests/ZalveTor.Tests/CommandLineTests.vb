@@ -75,7 +75,7 @@ Public Class CommandLineTests
         Dim values = {"URL", server.Url, "USER_NAME", "acuser", "USER_PASSWORD", Encryption.Encrypt("acpass"), "FILE_CHUNK_SIZE", "1000", "PUSH_FILES", "True",
                       "PUSH_DIRECTORY", push, "PUSH_SEARCH_PATTERN", "*.*", "ARCHIVE_MODE", "2", "ARCHIVE_DIRECTORY", push & "\Archive", "PULL_FILES", "True", "PULL_DIRECTORY", pull, "PULL_SEARCH_PATTERN", "*.*", "PULL_TEMP_EXT", ".creating", "PULL_MATCH_EXPR", "^([\w-]+)(\.)(\w+)", "PULL_FILE_EXPR", "$1$2$3"}
         Dim adds = String.Concat(Enumerable.Range(0, values.Length \ 2).Select(Function(i) "<add key=""" & values(2 * i) & """ value=""" & values(2 * i + 1) & """ />"))
-        File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AtlasConnectService.exe.config"),
+        File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "atlasconnectservice.exe.config"),
             "<configuration><appSettings><add key=""SHUTTLES"" value=""S1"" /><add key=""SHUTTLE_INSTALL_ID"" value=""" & Encryption.Encrypt("ID-1") & """ /></appSettings><S1>" & adds & "</S1></configuration>")
 
         Assert.Contains("Shuttle S1 executed successfully.", Run("/MODE", "TESTSHUTTLE", "/SHUTTLE", "S1"))
@@ -99,7 +99,7 @@ Public NotInheritable Class ServerFixture
 
     ''' <summary>The client programs read the service's config beside them.</summary>
     Public Sub New()
-        File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AtlasConnectService.exe.config"),
+        File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "atlasconnectservice.exe.config"),
             "<configuration><appSettings><add key=""SHUTTLES"" value="""" /><add key=""SHUTTLE_INSTALL_ID"" value=""" & Encryption.Encrypt("ID-1") & """ /></appSettings></configuration>")
     End Sub
 

@@ -1,0 +1,101 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.ServiceProcess;
+using CyveLor;
+using NorteTor.Config;
+using Xunit;
+
+namespace AtlasMaintenanceHost.Tests
+{
+    /// <summary>TaskClientUpdate as ACUpdateService runs it; SelfUpdate.exe and the AtlasConnect service of this folder.</summary>
+    [Collection("client")]
+    public class UpdateTests
+    {
+        private const string AtlasConnect = "AtlasConnectTest";
+        private readonly UpdateServer server;
+
+        public UpdateTests(UpdateServer server)
+        {
+            this.server = server;
+        }
+
+        private static string MaintenanceLog => Path.Combine(UpdateServer.UpdateLogs, "MaintenanceLog_" + DateTime.Now.ToString("yyyyMMdd") + ".log");
+
+        /// <summary>With a schedule of today 23:59 fetched, ExecuteUpdate runs as its timer would run it.</summary>
+        private static void ExecuteScheduledUpdate()
+        {
+            var task = new TaskClientUpdate(new ServiceConfig());
+            task.MaintenanceCheck();
+            task.ExecuteUpdate();
+        }
+
+        [Fact]
+        public void TheUpdateIsDownloadedCheckedAndAppliedWithTheServicesRestarted()
+        {
+            Utils.ManageWindowsService(AtlasConnect, ServiceControllerStatus.Running);
+            Utils.WaitForWindowsService(AtlasConnect, ServiceControllerStatus.Running);
+            string lockFile = Path.Combine(UpdateServer.Folder, "AtlasConnectService.lock");
+            string firstProcess = File.ReadAllText(lockFile).Trim();
+            try
+            {
+                server.Settings(DateTime.Today.ToString("yyyyMMdd") + "T2359");
+                UpdateServer.InService(ExecuteScheduledUpdate);
+
+                Assert.Equal("version 1.1", File.ReadAllText(Path.Combine(UpdateServer.Folder, "UpdateReadme.txt")));
+                Assert.Equal("notes 1.1", File.ReadAllText(Path.Combine(UpdateServer.Folder, "Docs", "notes.txt")));
+                string backup = Assert.Single(Directory.GetDirectories(UpdateServer.Folder, "ACBackup_*"));
+                Assert.True(File.Exists(Path.Combine(backup, "AtlasConnectService.exe")));
+                Assert.False(File.Exists(Path.Combine(backup, "UpdateReadme.txt")));
+                Assert.Equal(ServiceControllerStatus.Running, Utils.WindowsServiceStatus(AtlasConnect));
+                Assert.NotEqual(firstProcess, File.ReadAllText(lockFile).Trim());
+                string log = server.Received("SendAutoUpdateLogs").Last();
+                Assert.Contains("Hash verification succeeded", log);
+                Assert.Contains("Stopped services: " + AtlasConnect, log);
+                Assert.Contains("Auto update completed successfully.", log);
+                Assert.Contains("\"ClientUpdateStatus\":true", log);
+            }
+            finally
+            {
+                Utils.ManageWindowsService(AtlasConnect, ServiceControllerStatus.Stopped);
+                Utils.WaitForWindowsService(AtlasConnect, ServiceControllerStatus.Stopped);
+                foreach (string backup in Directory.GetDirectories(UpdateServer.Folder, "ACBackup_*")) Directory.Delete(backup, true);
+                if (Directory.Exists(Path.Combine(UpdateServer.Folder, "Docs"))) Directory.Delete(Path.Combine(UpdateServer.Folder, "Docs"), true);
+                File.Delete(Path.Combine(UpdateServer.Folder, "UpdateReadme.txt"));
+            }
+        }
+
+        [Fact]
+        public void AWrongHashIsRefusedRetriedAndReported()
+        {
+            server.Settings(DateTime.Today.ToString("yyyyMMdd") + "T2359", fileHash: "not the hash");
+            Assert.Throws<InvalidDataException>(() => UpdateServer.InService(ExecuteScheduledUpdate));
+
+            string log = server.Received("SendAutoUpdateLogs").Last();
+            Assert.Equal(4, log.Split(new[] { "Hash verification failed" }, StringSplitOptions.None).Length - 1);
+            Assert.Contains("\"ClientUpdateStatus\":false", log);
+            Assert.Empty(Directory.GetDirectories(UpdateServer.Folder, "ACBackup_*"));
+        }
+
+        [Fact]
+        public void AWrongPasswordStopsTheRetriesAndIsLogged()
+        {
+            server.Settings("", password: "changed");
+            int sent = server.Received("SendClientSystemInfo").Length;
+            long logged = File.Exists(MaintenanceLog) ? new FileInfo(MaintenanceLog).Length : 0;
+            try
+            {
+                UpdateServer.InService(() => new TaskClientUpdate(new ServiceConfig()).MaintenanceCheck());
+            }
+            finally
+            {
+                server.Settings("");
+            }
+
+            string log = File.ReadAllText(MaintenanceLog).Substring((int)logged);
+            Assert.Contains("Invalid user credentials", log);
+            Assert.DoesNotContain("| 19020705 |", log);
+            Assert.Equal(sent, server.Received("SendClientSystemInfo").Length);
+        }
+    }
+}
