@@ -16,8 +16,8 @@ Partial Public Class Configuration
     Private Sub cboArchiveMode_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboArchiveMode.SelectedIndexChanged
         CyveLor.Utils.AtlasTraceDebug("Entered cboArchiveMode_SelectedIndexChanged: Configuration")
 
-        ' The threshold box is used only by the mode at index 4; when disabled it keeps its text.
-        If cboArchiveMode.SelectedIndex = 4 Then
+        ' The threshold box is used only by the mode at index 3; when disabled it keeps its text.
+        If cboArchiveMode.SelectedIndex = 3 Then
             txtThresholdLimitToArchive.Enabled = True
         Else
             txtThresholdLimitToArchive.Enabled = False

@@ -80,7 +80,11 @@ Partial Public Class Configuration
                                     End If
                                 End If
                             Case "EXCEPTION_EMAIL_SERVER_PORT"
-                                mchild.Attributes("smtpPort").Value = value
+                                If Not LoadOnly Then
+                                    mchild.Attributes("smtpPort").Value = value
+                                Else
+                                    txtMailServerPort.Value = CInt(mchild.Attributes("smtpPort").Value)
+                                End If
                             Case "EXCEPTION_EMAIL_USERNAME"
                                 If Not LoadOnly Then
                                     mchild.Attributes("userName").Value = value

@@ -148,7 +148,7 @@ Public Class ProxySettings
             If Owner.Name.ToLower = "manualtest" Then
                   ' The file name must match the one saved below, so the same file is read and
                   ' rewritten.
-                  m_ConfigDoc.Load(Application.StartupPath & "\zalvetor.exe.config")
+                  m_ConfigDoc.Load(Application.StartupPath & "\ZalveTor.exe.config")
             ElseIf Owner.Name.ToLower = "configuration" Then
                   m_ConfigDoc.Load(Application.StartupPath & "\atlasconnectservice.exe.config")
             End If
@@ -157,28 +157,28 @@ Public Class ProxySettings
             ' absent from the file is not added.
             For Each nd As XmlNode In m_ConfigDoc.GetElementsByTagName("appSettings")(0).ChildNodes
                   If nd.LocalName.ToLower = "add" Then
-                        If nd.Attributes.Item("key").Value = "NO_PROXY" Then
+                        If nd.Attributes("key").Value = "NO_PROXY" Then
                               ' Flags are stored as the text "True" or "False".
-                              nd.Attributes.Item("value").Value = noProxy
-                        ElseIf nd.Attributes.Item("key").Value = "DEFAULT_PROXY" Then
-                              nd.Attributes.Item("value").Value = dProxy
-                        ElseIf nd.Attributes.Item("key").Value = "MANUAL_PROXY" Then
-                              nd.Attributes.Item("value").Value = mProxy
-                        ElseIf nd.Attributes.Item("key").Value = "PROXYADDRESS" Then
-                              nd.Attributes.Item("value").Value = mAddress
-                        ElseIf nd.Attributes.Item("key").Value = "PROXY_PORT" Then
-                              nd.Attributes.Item("value").Value = mPort
-                        ElseIf nd.Attributes.Item("key").Value = "PROXY_USERNAME" Then
-                              nd.Attributes.Item("value").Value = pUser
-                        ElseIf nd.Attributes.Item("key").Value = "PROXY_PASSWORD" Then
-                              nd.Attributes.Item("value").Value = pPassword
+                              nd.Attributes("value").Value = noProxy
+                        ElseIf nd.Attributes("key").Value = "DEFAULT_PROXY" Then
+                              nd.Attributes("value").Value = dProxy
+                        ElseIf nd.Attributes("key").Value = "MANUAL_PROXY" Then
+                              nd.Attributes("value").Value = mProxy
+                        ElseIf nd.Attributes("key").Value = "PROXYADDRESS" Then
+                              nd.Attributes("value").Value = mAddress
+                        ElseIf nd.Attributes("key").Value = "PROXY_PORT" Then
+                              nd.Attributes("value").Value = mPort
+                        ElseIf nd.Attributes("key").Value = "PROXY_USERNAME" Then
+                              nd.Attributes("value").Value = pUser
+                        ElseIf nd.Attributes("key").Value = "PROXY_PASSWORD" Then
+                              nd.Attributes("value").Value = pPassword
                         End If
                   End If
 
             Next
 
             If Owner.Name.ToLower = "manualtest" Then
-                  m_ConfigDoc.Save(Application.StartupPath & "\zalvetor.exe.config")
+                  m_ConfigDoc.Save(Application.StartupPath & "\ZalveTor.exe.config")
             ElseIf Owner.Name.ToLower = "configuration" Then
                   m_ConfigDoc.Save(Application.StartupPath & "\atlasconnectservice.exe.config")
             End If
