@@ -1566,7 +1566,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                 Do While nLoop <= HoldDownLoop
                     Try
                         'Delete the target file if exists
-                        Dim archiveFileName As String = folderNameDirectory & "\" & Path.GetFileName(FilePath)
+                        Dim archiveFileName As String = folderNameDirectory & "\" & GetDelimitedPiece(FilePath, "\", CountDelimitedPieces(FilePath, "\"), 0)
                         If File.Exists(archiveFileName) Then
                             File.Delete(archiveFileName)
                         End If
