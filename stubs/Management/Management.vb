@@ -133,11 +133,14 @@ Namespace Global.System.Management
                     Dim machineId As String = ReadText("/etc/machine-id")
                     result.Add(Instance("DeviceID", "C:", "VolumeSerialNumber", If(machineId.Length >= 8, machineId.Substring(0, 8).ToUpperInvariant(), Nothing)))
                 Case "win32_process"
+                    Dim runtime As String = ReadLink("/proc/self/exe")
                     For Each p In Process.GetProcesses()
                         Dim commandLine As String = ReadText("/proc/" & p.Id & "/cmdline").Replace(ControlChars.NullChar, " "c).Trim()
-                        ' A managed program runs inside mono: its path is the first .exe on the command line.
-                        Dim exePath As String = commandLine.Split(" "c).FirstOrDefault(Function(a) a.EndsWith(".exe", StringComparison.OrdinalIgnoreCase))
-                        If exePath Is Nothing Then exePath = commandLine.Split(" "c)(0)
+                        Dim exePath As String = ReadLink("/proc/" & p.Id & "/exe")
+                        ' A managed program runs inside mono: its path is the first .exe on the command line,
+                        ' from the folder the process was started in.
+                        Dim program As String = commandLine.Split(" "c).FirstOrDefault(Function(a) a.EndsWith(".exe", StringComparison.OrdinalIgnoreCase))
+                        If exePath = runtime AndAlso program IsNot Nothing Then exePath = Path.GetFullPath(Path.Combine(ReadLink("/proc/" & p.Id & "/cwd"), program))
                         result.Add(Instance("ProcessId", CUInt(p.Id), "ExecutablePath", exePath, "CommandLine", commandLine))
                     Next
             End Select
@@ -150,6 +153,15 @@ Namespace Global.System.Management
                 values(CStr(namesAndValues(i))) = namesAndValues(i + 1)
             Next
             Return values
+        End Function
+
+        Private Declare Function ReadSymbolicLink Lib "libc" Alias "readlink" (path As String, buffer As Byte(), size As IntPtr) As IntPtr
+
+        ''' <summary>The target of a symbolic link, such as a process's /proc/ID/cwd; empty when it can't be read.</summary>
+        Private Function ReadLink(link As String) As String
+            Dim buffer(4095) As Byte
+            Dim length As Integer = ReadSymbolicLink(link, buffer, New IntPtr(buffer.Length)).ToInt32()
+            Return If(length > 0, Text.Encoding.UTF8.GetString(buffer, 0, length), String.Empty)
         End Function
 
         Private Function ReadText(fileName As String) As String

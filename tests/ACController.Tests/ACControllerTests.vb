@@ -83,4 +83,21 @@ Public Class ACControllerTests
             Assert.Equal(ServiceControllerStatus.Running, Utils.WindowsServiceStatus(ServiceHost.ServiceName))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ASecondCopyEndsItself()
+        Dim start = Function() Process.Start(New ProcessStartInfo("mono", "ACController.exe") With {.UseShellExecute = False, .WorkingDirectory = ServiceHost.Folder})
+        Using first = start()
+            Try
+                ' The first copy's own check is over by then.
+                Threading.Thread.Sleep(5000)
+                Using second = start()
+                    Assert.True(second.WaitForExit(20000))
+                End Using
+                Assert.False(first.HasExited)
+            Finally
+                first.Kill()
+            End Try
+        End Using
+    End Sub
 End Class
