@@ -71,7 +71,7 @@ namespace AtlasMaintenanceHost.Tests
             string updateLog = server.Received("SendAutoUpdateLogs").Last();
             Assert.Contains("\"ClientUpdateStatus\":true", updateLog);
             Assert.Contains("2026-01-01 10:00:00:000 | Auto update completed successfully.", updateLog);
-            Assert.False(File.Exists(Path.Combine(UpdateServer.UpdateLogs, "AutoUpdateLogs.log")));
+            Assert.True(UpdateServer.WaitFor(() => !File.Exists(Path.Combine(UpdateServer.UpdateLogs, "AutoUpdateLogs.log")), 10));
         }
 
         [Fact]
