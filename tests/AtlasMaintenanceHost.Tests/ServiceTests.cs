@@ -19,6 +19,7 @@ namespace AtlasMaintenanceHost.Tests
         public readonly string OldLog = Path.Combine(UpdateServer.UpdateLogs, "AutoUpdateLogs_20000101_0000.log");
         public readonly string NewLog = Path.Combine(UpdateServer.UpdateLogs, "AutoUpdateLogs_" + DateTime.Now.AddDays(-1).ToString("yyyyMMdd") + "_0000.log");
         public readonly int SystemInfosBefore = UpdateServer.Current.Received("SendClientSystemInfo").Length;
+        public readonly int SchedulesBefore = UpdateServer.Current.Received("CheckUpdateSchedule").Length;
         private readonly int processId;
 
         public ServiceRun()
@@ -63,7 +64,7 @@ namespace AtlasMaintenanceHost.Tests
         [Fact]
         public void SystemInfoAndTheUpdateLogReachTheServerAndTheScheduleIsFetched()
         {
-            Assert.True(UpdateServer.WaitFor(() => server.Received("CheckUpdateSchedule").Length > 0 && server.Received("SendClientSystemInfo").Length > run.SystemInfosBefore, 90));
+            Assert.True(UpdateServer.WaitFor(() => server.Received("CheckUpdateSchedule").Length > run.SchedulesBefore && server.Received("SendClientSystemInfo").Length > run.SystemInfosBefore, 90));
 
             string systemInfo = server.Received("SendClientSystemInfo").Last();
             Assert.Contains("\"ClientInstallId\":\"INSTALL-7\"", systemInfo);
