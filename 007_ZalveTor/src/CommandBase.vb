@@ -113,6 +113,9 @@ Public MustInherit Class CommandBase
         Dim requiredParams As String() = Nothing
 
         Try
+            ' Built before validation so the catch block below has shuttle details to log.
+            ' UserConfig must already be set.
+            shuttleParams = New LogShuttleParams(UserConfig.UserName, UserConfig.SectionName)
             ' This type skips logging, timing and version detection. If a required parameter is
             ' missing it returns without running or throwing.
             If Me.GetType().Name = "ShuttleCommandBehaviour" Then
@@ -123,9 +126,6 @@ Public MustInherit Class CommandBase
                 Return
             End If
 
-            ' Built before validation so the catch block below has shuttle details to log.
-            ' UserConfig must already be set.
-            shuttleParams = New LogShuttleParams(UserConfig.UserName, UserConfig.SectionName)
             GetRequiredParamItems()
             'If command executed by power users all params are optional
             'Else validate if all required parameters are provided or not
@@ -154,7 +154,7 @@ Public MustInherit Class CommandBase
             Throw
 
         Catch ex As Exception
-            localParams = New LogLocalParams("", ex, LogTypes.Exception, GetModeFromString(ParamsAndValues(Param_Mode)), "", "", "", 0, Utils.Event_Code.Unhandled_Exception_Encountered, Severity_Level.High)
+            localParams = New LogLocalParams("", ex, LogTypes.Exception, GetModeFromString(If(ParamsAndValues?(Param_Mode), "TESTSHUTTLE")), "", "", "", 0, Utils.Event_Code.Unhandled_Exception_Encountered, Severity_Level.High)
 
             WriteToALog(localParams, shuttleParams)
 

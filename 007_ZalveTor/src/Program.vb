@@ -41,7 +41,7 @@ Public Class Program
             behaviour.UserConfig = userConfig
             AddHandler behaviour.WriteLog, AddressOf Console.WriteLine
             behaviour.Execute()
-        Catch ex As ACHandledException
+        Catch ex As Exception
             Console.WriteLine(ex.Message)
         End Try
     End Sub

@@ -285,7 +285,7 @@ namespace AtlasConnectServer
                     string password = table.Columns.Contains("Password") ? Convert.ToString(row["Password"]) : string.Empty;
                     AcUser user = FindUser(Convert.ToString(row["UserName"]));
                     if (user == null || (password.Length > 0 && password != user.Password))
-                        throw Fault("Invalid user name or password for user \"" + Convert.ToString(row["UserName"]) + "\".", true);
+                        throw Fault("Invalid Password for the User \"" + Convert.ToString(row["UserName"]) + "\".", true);
                     if (table.Columns.Contains("Password"))
                         row["Password"] = string.Empty;
                 }
@@ -401,7 +401,7 @@ namespace AtlasConnectServer
         {
             AcUser user = FindUser(userName);
             if (user == null || password == null || password != user.Password)
-                throw Fault("Invalid user name or password for user \"" + userName + "\".", true);
+                throw Fault("Invalid Password for the User \"" + userName + "\".", true);
             return user;
         }
 

@@ -51,7 +51,7 @@ Public Class ServiceTests
     <Fact>
     Public Sub FailingShuttlesAreLoggedAndTheOthersRun()
         Dim log = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Logs", "AtlasConnect.log")
-        Assert.True(Server.WaitFor(Function() File.Exists(log) AndAlso File.ReadAllText(log).Contains("Invalid user name or password") AndAlso File.ReadAllText(log).Contains("missing does not exist for Shuttle: NoFolder"), 60))
+        Assert.True(Server.WaitFor(Function() File.Exists(log) AndAlso File.ReadAllText(log).Contains("Invalid Password for the User") AndAlso File.ReadAllText(log).Contains("missing does not exist for Shuttle: NoFolder"), 60))
         Assert.Equal(ServiceControllerStatus.Running, Utils.WindowsServiceStatus(ServiceHost.ServiceName))
     End Sub
 End Class

@@ -75,12 +75,16 @@ Public Class CommandLineTests
         Dim values = {"URL", server.Url, "USER_NAME", "acuser", "USER_PASSWORD", Encryption.Encrypt("acpass"), "FILE_CHUNK_SIZE", "1000", "PUSH_FILES", "True",
                       "PUSH_DIRECTORY", push, "PUSH_SEARCH_PATTERN", "*.*", "ARCHIVE_MODE", "2", "ARCHIVE_DIRECTORY", push & "\Archive", "PULL_FILES", "True", "PULL_DIRECTORY", pull, "PULL_SEARCH_PATTERN", "*.*", "PULL_TEMP_EXT", ".creating", "PULL_MATCH_EXPR", "^([\w-]+)(\.)(\w+)", "PULL_FILE_EXPR", "$1$2$3"}
         Dim adds = String.Concat(Enumerable.Range(0, values.Length \ 2).Select(Function(i) "<add key=""" & values(2 * i) & """ value=""" & values(2 * i + 1) & """ />"))
-        File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "atlasconnectservice.exe.config"),
-            "<configuration><appSettings><add key=""SHUTTLES"" value=""S1"" /><add key=""SHUTTLE_INSTALL_ID"" value=""" & Encryption.Encrypt("ID-1") & """ /></appSettings><S1>" & adds & "</S1></configuration>")
+        Dim config = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "atlasconnectservice.exe.config")
+        File.WriteAllText(config, "<configuration><appSettings><add key=""SHUTTLES"" value=""S1"" /><add key=""SHUTTLE_INSTALL_ID"" value=""" & Encryption.Encrypt("ID-1") & """ /></appSettings><S1>" & adds & "</S1></configuration>")
 
         Assert.Contains("Shuttle S1 executed successfully.", Run("/MODE", "TESTSHUTTLE", "/SHUTTLE", "S1"))
         Assert.Equal("s", File.ReadAllText(Path.Combine(pull, "shuttled.txt")))
         Assert.Empty(Directory.GetFiles(push))
+
+        ' A failing shuttle reports the server's own message.
+        File.WriteAllText(config, File.ReadAllText(config).Replace(Encryption.Encrypt("acpass"), Encryption.Encrypt("wrong")))
+        Assert.Contains("Invalid Password for the User", Run("/MODE", "TESTSHUTTLE", "/SHUTTLE", "S1"))
     End Sub
 
     <Fact>
@@ -89,6 +93,8 @@ Public Class CommandLineTests
         Assert.Contains("Error in parsing parameters and values", Run("/MODE", "LIST", "/URL"))
         Assert.Contains("One or more required parameters are missing", Run("/MODE", "PULL", "/URL", server.Url))
         Assert.Contains("does not have access to ""\ACOTHER\INBOX""", Transfer("PUSH", "/FILEPATH", "x.txt", "/REMOTEFOLDER", "\ACOTHER\INBOX"))
+        Assert.Contains("Invalid mode selected.", Run("/MODE", "FOO"))
+        Assert.Contains("Invalid Password for the User", Run("/MODE", "LIST", "/URL", server.Url, "/USERID", "acuser", "/USERPWD", "wrong"))
     End Sub
 End Class
 

@@ -44,6 +44,10 @@ Public Class ManualTestWindowTests
             Find(Of TextBox)(form, "txtLocalReceiveDir").Text = pulled
             Find(Of Button)(form, "btnTest").PerformClick()
             Assert.Equal("from the window", File.ReadAllText(Path.Combine(pulled, "window.txt")))
+
+            Find(Of TextBox)(form, "txtUserPWD").Text = "wrong"
+            Find(Of Button)(form, "btnTest").PerformClick()
+            Assert.EndsWith("Invalid Credentials.", results.Text)
         End Using
     End Sub
 
