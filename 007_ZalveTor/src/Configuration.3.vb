@@ -517,6 +517,9 @@ Partial Public Class Configuration
         Else
             ShuttleChanged = True
         End If
+        ' Mono raises SelectedIndexChanged before this event, so the pick is loaded here; the load
+        ' clears ShuttleChanged, so a SelectedIndexChanged after it loads nothing again.
+        If ShuttleChanged Then cboShuttles_SelectedIndexChanged(sender, e)
     End Sub
 
 End Class

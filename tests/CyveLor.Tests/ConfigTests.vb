@@ -43,5 +43,13 @@ Public Class ConfigTests
         Assert.Equal("3", Encryption.Decrypt(service.SelectSingleNode("configuration/S1/add[@key='ARCHIVE_MODE']/@value").Value))
         Assert.Equal("False", Load("ZalveTor.exe.config").SelectSingleNode("configuration/appSettings/add[@key='NO_PROXY']/@value").Value)
         Assert.NotNull(Load("ZalveTor.exe.config").SelectSingleNode("configuration/appSettings/add[@key='PROXYADDRESS']"))
+        Assert.Equal("2", Load("ZalveTor.exe.config").SelectSingleNode("configuration/appSettings/add[@key='LOOP_WAIT_TIME']/@value").Value)
+        Assert.NotNull(service.SelectSingleNode("configuration/S1/add[@key='SITE_PHONE']"))
+        ' Keys the old shuttle lacked get values the service reads as before.
+        Dim shuttle As New NorteTor.Config.ShuttleConfig("S1")
+        Assert.True(shuttle.TempExtensionAppend)
+        Assert.False(shuttle.PullFiles Or shuttle.DecompressAfterPull Or shuttle.DebugMode)
+        Assert.Equal(60, shuttle.IntervalPull)
+        Assert.Equal(".creating", shuttle.PullTempExt)
     End Sub
 End Class

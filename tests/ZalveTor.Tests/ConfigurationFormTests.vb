@@ -136,9 +136,9 @@ Public Class ConfigurationFormTests
             Dim form = zalvetor.Driver
             form.Open(Cfg, "ManualTest")
             form.SetValue(Cfg, "txtSiteID", "Switched")
-            ' A choice in the list: SelectionChangeCommitted, then the new index.
-            form.Raise(Cfg, "cboShuttles", "OnSelectionChangeCommitted")
+            ' A choice in the list, as Mono raises it: the new index, then SelectionChangeCommitted.
             form.SetValue(Cfg, "cboShuttles", 1, "SelectedIndex")
+            form.Raise(Cfg, "cboShuttles", "OnSelectionChangeCommitted")
             Assert.Equal("Do you want to save the changes made to this Shuttle?" & vbLf & "Shuttled Saved", form.TakeMessages())
             form.SetValue(Cfg, "txtSiteID", "Left")
             form.Close(Cfg)
