@@ -76,20 +76,21 @@ Public Class Utils
         DebugMode
     End Enum
     Public Enum Severity_Level As Integer
+        ' Info/Information/Informational, Warn/Warning and Error, the names the parts log with, are
+        ' Low, Medium and High. Among equal values Mono's ToString finds the one at this place in
+        ' the declaration order, so each level's own name stands there.
+        Info = 0
+        Information = 0
         Low = 0
+        Informational = 0
         _20_AC_SERVICE = 20
         Medium = 20
-        _40_AC_SERVICE = 40
+        Warn = 20
+        Warning = 20
         High = 40
+        _40_AC_SERVICE = 40
+        [Error] = 40
         Critical = 60
-        ' The sign-in, sign-out and audit branch of WriteToALog passes Severity on as the
-        ' TraceEventType, so these names carry its values.
-        [Error] = TraceEventType.Error
-        Warn = TraceEventType.Warning
-        Warning = TraceEventType.Warning
-        Info = TraceEventType.Information
-        Information = TraceEventType.Information
-        Informational = TraceEventType.Information
     End Enum
     Public Enum LogCategory
         [General]

@@ -176,6 +176,9 @@ Public Class ACController
         SCTimer = New Timers.Timer
         With SCTimer
             .AutoReset = True
+            ' Elapsed runs on the form's thread: Mono makes the tray window on the thread that first
+            ' sets the icon, and only this one has a message loop.
+            .SynchronizingObject = Me
             ' Every 5000 ms the status is polled again, which also bounds how stale the menu state
             ' can be.
             .Interval = 5000

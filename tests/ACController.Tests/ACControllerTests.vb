@@ -29,6 +29,8 @@ Public Class ACControllerTests
     Public Sub TheIconTooltipAndMenuFollowTheService()
         Ensure(ServiceControllerStatus.Running)
         Using controller As New Controller
+            ' The program's own first tick makes the tray window.
+            Assert.True(ServiceHost.WaitFor(Function() controller.Driver.TrayOnFormThread, 10))
             controller.Driver.Tick()
             Assert.Equal(Running, controller.Driver.Shown())
             Ensure(ServiceControllerStatus.Stopped)

@@ -99,6 +99,14 @@ Public Class FormDriver
         End Get
     End Property
 
+    ''' <summary>Whether the tray icon's window was made on the form's thread, whose message loop opens its menu.</summary>
+    Public ReadOnly Property TrayOnFormThread As Boolean
+        Get
+            Dim window = CType(GetType(NotifyIcon).GetField("window", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(TrayIcon), Control)
+            Return CBool(Form.Invoke(New Func(Of Boolean)(Function() window.IsHandleCreated AndAlso Not window.InvokeRequired)))
+        End Get
+    End Property
+
     ''' <summary>One tick of the program's 5-second status timer.</summary>
     Public Sub Tick()
         Form.mobTimer_Elapsed(Nothing, Nothing)

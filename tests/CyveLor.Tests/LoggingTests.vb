@@ -22,9 +22,11 @@ Public Class LoggingTests
     Public Sub AnExceptionIsLoggedWithItsTextAndAShuttleCodeOutsideTheWebBranchIsNot()
         Utils.InitializeLogger("AtlasConnect", "test")
         Dim shuttle = New LogShuttleParams("user", "S1")
-        Utils.WriteToALog(New LogLocalParams("Pull failed", New IOException("disk gone"), Utils.LogTypes.EventLog, Utils.FileTransferMode.Pull, "", "", "", 0, Utils.Event_Code.Exception, Utils.Severity_Level.High), shuttle)
+        Utils.WriteToALog(New LogLocalParams("Pull failed", New IOException("disk gone"), Utils.LogTypes.EventLog, Utils.FileTransferMode.Pull, "", "", "", 0, Utils.Event_Code.Exception, Utils.Severity_Level.Error), shuttle)
         Dim line = LastLine("AtlasConnect.log")
         Assert.StartsWith("Exception", line.Split(ControlChars.Tab)(1))
+        ' Error is logged as the level the log viewer offers.
+        Assert.Equal("High", line.Split(ControlChars.Tab)(2))
         Assert.Contains("System.IO.IOException disk gone", line)
 
         Utils.WriteToALog(New LogLocalParams("Shuttle began", Nothing, Utils.LogTypes.ShuttleLog, Utils.FileTransferMode.Pull, "", "", "", 0, Utils.Event_Code.ShuttleBegin, Utils.Severity_Level.Info), shuttle)
