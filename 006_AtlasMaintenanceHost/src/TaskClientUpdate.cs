@@ -270,7 +270,8 @@ namespace AtlasMaintenanceHost
                     }
                 }
             }
-            catch (Exception ex)
+            // The abort of a stop (the service's domain unloading) is not an update failure to report.
+            catch (Exception ex) when (!(ex is ThreadAbortException))
             {
                 isAutoUpdateStatusSendToServer = true;
                 MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(Utils.GetExceptionString(ex), applicationPath);

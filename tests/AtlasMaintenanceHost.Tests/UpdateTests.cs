@@ -30,6 +30,15 @@ namespace AtlasMaintenanceHost.Tests
             task.ExecuteUpdate();
         }
 
+        private static string UpdateLog => Path.Combine(UpdateServer.UpdateLogs, "AutoUpdateLogs.log");
+
+        /// <summary>The update above, left once SelfUpdate runs: the domain is then unloaded, as the stop of ACUpdateService that SelfUpdate makes unloads it.</summary>
+        private static void StartScheduledUpdate()
+        {
+            new System.Threading.Thread(ExecuteScheduledUpdate).Start();
+            UpdateServer.WaitFor(() => File.Exists(UpdateLog) && File.ReadAllText(UpdateLog).Contains("Starting SelfUpdate"), 60);
+        }
+
         [Fact]
         public void TheUpdateIsDownloadedCheckedAndAppliedWithTheServicesRestarted()
         {
@@ -37,10 +46,17 @@ namespace AtlasMaintenanceHost.Tests
             Utils.WaitForWindowsService(AtlasConnect, ServiceControllerStatus.Running);
             string lockFile = Path.Combine(UpdateServer.Folder, "AtlasConnectService.lock");
             string firstProcess = File.ReadAllText(lockFile).Trim();
+            int logsSent = server.Received("SendAutoUpdateLogs").Length;
+            File.Delete(UpdateLog);
             try
             {
                 server.Settings(DateTime.Today.ToString("yyyyMMdd") + "T2359");
-                UpdateServer.InService(ExecuteScheduledUpdate);
+                var service = new System.Threading.Thread(() => UpdateServer.InService(StartScheduledUpdate));
+                service.Start();
+                // The stopped service ends at once, and reports no failure of its own.
+                Assert.True(service.Join(30000));
+                Assert.True(UpdateServer.WaitFor(() => File.ReadAllText(UpdateLog).Contains("Auto update completed successfully."), 60));
+                Assert.Equal(logsSent, server.Received("SendAutoUpdateLogs").Length);
 
                 Assert.Equal("version 1.1", File.ReadAllText(Path.Combine(UpdateServer.Folder, "UpdateReadme.txt")));
                 Assert.Equal("notes 1.1", File.ReadAllText(Path.Combine(UpdateServer.Folder, "Docs", "notes.txt")));
@@ -49,14 +65,14 @@ namespace AtlasMaintenanceHost.Tests
                 Assert.False(File.Exists(Path.Combine(backup, "UpdateReadme.txt")));
                 Assert.Equal(ServiceControllerStatus.Running, Utils.WindowsServiceStatus(AtlasConnect));
                 Assert.NotEqual(firstProcess, File.ReadAllText(lockFile).Trim());
-                string log = server.Received("SendAutoUpdateLogs").Last();
+                string log = File.ReadAllText(UpdateLog);
                 Assert.Contains("Hash verification succeeded", log);
                 Assert.Contains("Stopped services: " + AtlasConnect, log);
-                Assert.Contains("Auto update completed successfully.", log);
-                Assert.Contains("\"ClientUpdateStatus\":true", log);
+                Assert.DoesNotContain("Exception", log);
             }
             finally
             {
+                File.Delete(UpdateLog);
                 Utils.ManageWindowsService(AtlasConnect, ServiceControllerStatus.Stopped);
                 Utils.WaitForWindowsService(AtlasConnect, ServiceControllerStatus.Stopped);
                 foreach (string backup in Directory.GetDirectories(UpdateServer.Folder, "ACBackup_*")) Directory.Delete(backup, true);
