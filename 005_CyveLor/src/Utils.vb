@@ -77,8 +77,9 @@ Public Class Utils
     End Enum
     Public Enum Severity_Level As Integer
         ' Info/Information/Informational, Warn/Warning and Error, the names the parts log with, are
-        ' Low, Medium and High. Among equal values Mono's ToString finds the one at this place in
-        ' the declaration order, so each level's own name stands there.
+        ' Low, Medium and High. Mono's ToString of a value with several names gives the one at a
+        ' fixed place among them (here the third 0, the second 20, the first 40), so each level's
+        ' own name stands there.
         Info = 0
         Information = 0
         Low = 0
