@@ -3,7 +3,9 @@
 ' services. The services of this suite run in Debian's mono-service: this class finds a service's
 ' program by its name in this program's folder, starts it with mono-service (its lock file beside
 ' it), stops, pauses and continues it with SIGTERM, SIGUSR1 and SIGUSR2, and reports Stopped,
-' Running or Paused from the lock file and the process.
+' Running or Paused from the lock file and the process. A stopped service reads StopPending until
+' mono-service, its OnStop done, removes the lock file: the point where a Windows service reports
+' Stopped. Its process can end later, or linger while a transfer hangs in Mono's HttpWebRequest.
 Imports System.IO
 Imports System.Xml
 
@@ -66,7 +68,9 @@ Namespace Global.System.ServiceProcess
 
         Public ReadOnly Property Status As ServiceControllerStatus
             Get
-                If ProcessId() = 0 Then Return ServiceControllerStatus.Stopped
+                Dim id As Integer = ProcessId()
+                If id = 0 Then Return ServiceControllerStatus.Stopped
+                If id = Stopping() Then Return ServiceControllerStatus.StopPending
                 Return If(File.Exists(LockFile & ".paused"), ServiceControllerStatus.Paused, ServiceControllerStatus.Running)
             End Get
         End Property
@@ -94,6 +98,13 @@ Namespace Global.System.ServiceProcess
             Return 0
         End Function
 
+        ''' <summary>The process that Stop signalled, from the lock file's ".stopping" beside it, or 0.</summary>
+        Private Function Stopping() As Integer
+            Dim id As Integer
+            If File.Exists(LockFile & ".stopping") Then Integer.TryParse(File.ReadAllText(LockFile & ".stopping"), id)
+            Return id
+        End Function
+
         Public Sub Refresh()
         End Sub
 
@@ -107,6 +118,7 @@ Namespace Global.System.ServiceProcess
         End Sub
 
         Public Sub [Stop]()
+            File.WriteAllText(LockFile & ".stopping", ProcessId().ToString())
             Signal("TERM")
             File.Delete(LockFile & ".paused")
         End Sub

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Threading.Tasks
 Imports System.Xml.Linq
 Imports System.ServiceProcess
 Imports AtlasConnectEncryption
@@ -48,13 +49,13 @@ Public Class ConfigurationFormTests
             "REMOTE_PULL_FOLDER", "\ACUSER\OUTBOX", "REMOTE_PUSH_FOLDER", "\ACUSER\INBOX"}.Concat(more).ToArray())
     End Function
 
-    ''' <summary>Writes the service config: these shuttles (SHUTTLES, configSections), service key "Test", install id ID-1, no proxy, user admin (admin1).</summary>
+    ''' <summary>Writes the service config: these shuttles (SHUTTLES; configSections declares them and Users), service key "Test", install id ID-1, no proxy, user admin (admin1).</summary>
     Private Shared Sub WriteServiceConfig(ParamArray shuttles As XElement())
         Dim settings = {"SHUTTLES", String.Join(",", shuttles.Select(Function(s) s.Name.LocalName)), "AtlasServiceKey", "Test", "SHUTTLE_INSTALL_ID", Encryption.Encrypt("ID-1"),
             "ENCRYPT_CONFIGURATION", "False", "LOOP_WAIT_TIME", "1", "NO_PROXY", "True", "DEFAULT_PROXY", "False", "MANUAL_PROXY", "False",
             "PROXYADDRESS", "", "PROXY_PORT", "", "PROXY_USERNAME", "", "PROXY_PASSWORD", ""}
         Call New XDocument(New XElement("configuration",
-            New XElement("configSections", shuttles.Select(Function(s) New XElement("section", New XAttribute("name", s.Name.LocalName), New XAttribute("type", "System.Configuration.NameValueSectionHandler")))),
+            New XElement("configSections", shuttles.Select(Function(s) s.Name.LocalName).Concat({"Users"}).Select(Function(s) New XElement("section", New XAttribute("name", s), New XAttribute("type", "System.Configuration.NameValueSectionHandler")))),
             New XElement("appSettings", Adds(settings)), shuttles,
             New XElement("Users", New XElement("User", New XElement("UserID", "1"), New XElement("UserName", Encryption.Encrypt("admin")),
                 New XElement("Password", Encryption.ComputeHash("admin1")), New XElement("ISActive", Encryption.Encrypt("adminY")))))).Save(ServiceConfigFile)
@@ -87,7 +88,7 @@ Public Class ConfigurationFormTests
     <Fact>
     Public Sub SavingBacksUpAndWritesEveryTaggedFieldEncrypted()
         WriteServiceConfig(Pushing("Lab1"), Pushing("Lab2"))
-        Array.ForEach(Directory.GetFiles(ZalveTorProgram.Folder, "AtlasConnectService.exe.config.*"), AddressOf File.Delete)
+        Array.ForEach(Directory.GetFiles(ZalveTorProgram.Folder, "AtlasConnectService.exe.config.2*"), AddressOf File.Delete)
         Using zalvetor As New ZalveTorProgram
             Dim form = zalvetor.Driver
             form.Open(Cfg, "ManualTest")
@@ -97,7 +98,7 @@ Public Class ConfigurationFormTests
             form.Click(Cfg, "cmdSave")
             Assert.Equal("Shuttled Saved", form.TakeMessages())
         End Using
-        Assert.Single(Directory.GetFiles(ZalveTorProgram.Folder, "AtlasConnectService.exe.config.*"))
+        Assert.Single(Directory.GetFiles(ZalveTorProgram.Folder, "AtlasConnectService.exe.config.2*"))
         Assert.Equal("True", Stored("appSettings", "ENCRYPT_CONFIGURATION"))
         Dim keys = ShuttleKeys.Where(Function(k) k <> "PATIENTID")
         Dim values = keys.Select(Function(k) Encryption.Decrypt(Stored("Lab1", k))).ToArray()
@@ -169,7 +170,7 @@ Public Class ConfigurationFormTests
         Dim deleted = XDocument.Load(ServiceConfigFile).Root
         Assert.Equal("Lab1", Stored("appSettings", "SHUTTLES"))
         Assert.Null(deleted.Element("Lab2"))
-        Assert.Equal({"Lab1"}, deleted.Element("configSections").Elements("section").Select(Function(e) e.@name))
+        Assert.Equal({"Lab1", "Users"}, deleted.Element("configSections").Elements("section").Select(Function(e) e.@name))
     End Sub
 
     <Fact>
@@ -334,10 +335,49 @@ Public Class ConfigurationFormTests
             End Using
             Assert.True(Server.WaitFor(Function() Utils.WindowsServiceStatus("AtlasConnectTest") = ServiceControllerStatus.Running, 30))
         Finally
-            Dim lockFile = Path.Combine(ZalveTorProgram.Folder, "AtlasConnectService.lock")
-            Dim id = If(File.Exists(lockFile), File.ReadAllText(lockFile).Trim(), "")
-            Utils.ManageWindowsService("AtlasConnectTest", ServiceControllerStatus.Stopped)
-            If id <> "" AndAlso Not Server.WaitFor(Function() Not Directory.Exists("/proc/" & id), 15) Then Process.GetProcessById(CInt(id)).Kill()
+            StopService()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub ASavedChangeRestartsTheRunningService()
+        WriteServiceConfig(Pushing("Lab1", "PULL_FILES", "False", "ENABLE_XDS_PUSH", "False", "DEBUG_MODE", "False", "TRANSLOG_MODE", "True"))
+        Dim log = Path.Combine(ZalveTorProgram.Folder, "Logs", "AtlasConnect.log")
+        Dim started = Function() If(File.Exists(log), File.ReadLines(log).Count(Function(l) l.Contains("Push Shuttle Timer Started : Lab1")), 0)
+        Dim before = started()
+        Utils.ManageWindowsService("AtlasConnectTest", ServiceControllerStatus.Running)
+        Try
+            ' The service has read its config once its shuttle has started.
+            Assert.True(Server.WaitFor(Function() started() > before, 30))
+            Dim first = ServiceId()
+            Using zalvetor As New ZalveTorProgram
+                Dim form = zalvetor.Driver
+                form.Expect("UserLogin", "txtUserName", "admin", "txtPassword", "admin1", "btnLogin")
+                Dim serviceConfig = Task.Run(Sub() form.Click("ManualTest", "btnServiceConfig"))
+                Assert.True(Server.WaitFor(Function() form.IsOpen(Cfg), 30))
+                form.SetValue(Cfg, "txtSiteID", "Site 9")
+                form.Click(Cfg, "cmdSave")
+                form.Close(Cfg)
+                Assert.True(serviceConfig.Wait(60000))
+                Assert.Equal("Shuttled Saved" & vbLf & "Changes have been made to the service configurations. The AtlasConnectTest service will be restarted.", form.TakeMessages())
+            End Using
+            Assert.True(Server.WaitFor(Function() started() > before + 1, 30))
+            Assert.NotEqual(first, ServiceId())
+            Assert.Equal(ServiceControllerStatus.Running, Utils.WindowsServiceStatus("AtlasConnectTest"))
+        Finally
+            StopService()
+        End Try
+    End Sub
+
+    ''' <summary>The running service's process id from its lock file, or "".</summary>
+    Private Shared Function ServiceId() As String
+        Dim lockFile = Path.Combine(ZalveTorProgram.Folder, "AtlasConnectService.lock")
+        Return If(File.Exists(lockFile), File.ReadAllText(lockFile).Trim(), "")
+    End Function
+
+    Private Shared Sub StopService()
+        Dim id = ServiceId()
+        Utils.ManageWindowsService("AtlasConnectTest", ServiceControllerStatus.Stopped)
+        If id <> "" AndAlso Not Server.WaitFor(Function() Not Directory.Exists("/proc/" & id), 15) Then Process.GetProcessById(CInt(id)).Kill()
     End Sub
 End Class
