@@ -37,8 +37,13 @@ Public NotInheritable Class ServiceHost
 
         Directory.CreateDirectory(Path.Combine(Server.DataFolder, "ACUSER"))
         File.WriteAllText(Path.Combine(Server.DataFolder, "ACUSER", "waiting.dat"), "from the server")
+        Dim log = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Logs", "AtlasConnect.log")
+        Dim noFolderStarts = Function() If(File.Exists(log), File.ReadLines(log).Count(Function(l) l.Contains("does not exist for Shuttle: NoFolder")), 0)
+        Dim before = noFolderStarts()
         Utils.ManageWindowsService(ServiceName, ServiceControllerStatus.Running)
         Utils.WaitForWindowsService(ServiceName, ServiceControllerStatus.Running)
+        ' mono-service takes signals once OnStart has started every shuttle; NoFolder, the last, logs its missing folder.
+        If Not Server.WaitFor(Function() noFolderStarts() > before, 60) Then Throw New TimeoutException("The service did not start its shuttles.")
         serviceProcessId = CInt(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AtlasConnectService.lock")).Trim())
     End Sub
 
