@@ -199,10 +199,8 @@ Partial Public Class AtlasAutoUpdate
     Private Shared Function ValidateMonthDate(ByVal currentDate As Date, ByVal dayVal As Integer) As DateTime
         Dim udtvalue As String = currentDate.Month & "/" & dayVal & "/" & currentDate.Year
         Dim retValue As DateTime
-        If Not IsDate(udtvalue) Then
+        If Not Date.TryParseExact(udtvalue, "M/d/yyyy", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, retValue) Then
             retValue = ValidateMonthDate(currentDate.AddMonths(1), dayVal)
-        Else
-            retValue = CDate(udtvalue)
         End If
         Return retValue
     End Function
