@@ -24,7 +24,7 @@ namespace Atlas.Common
             // the caller.
             try
             {
-                EventLog eventLog = new EventLog("");
+                using EventLog eventLog = new EventLog("");
                 // Entries always go under the "ALog" source with the Error type.
                 eventLog.Source = "ALog";
                 eventLog.WriteEntry(message, EventLogEntryType.Error);

@@ -18,6 +18,7 @@ namespace Atlas.LogToEventViewer
         {
             try
             {
+                this.acEntity = null;
                 this.acEntity = (Atlas.Common.ACEntity)entity.Message;
                 // An empty name is rejected because it is used as the source. A source not yet
                 // registered makes WriteEntry try to create it, which needs administrative rights.

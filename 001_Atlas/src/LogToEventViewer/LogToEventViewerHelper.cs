@@ -18,7 +18,7 @@ namespace Atlas.LogToEventViewer
             {
                 EventLogEntryType eventLogEntryType = EventLogEntryType.Error;
 
-                EventLog eventLog = new EventLog("");
+                using EventLog eventLog = new EventLog("");
                 eventLog.Source = this.EventSource;
 
                 // Exception maps to Error and Warning to Warning. Every other code is logged as

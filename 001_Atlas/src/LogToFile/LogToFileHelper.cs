@@ -1,6 +1,7 @@
 using System;
 using System.Linq;
 using System.IO;
+using System.Globalization;
 using Atlas.Common;
 
 namespace Atlas.LogToFile
@@ -54,7 +55,7 @@ namespace Atlas.LogToFile
                     // An empty LogDirectory places the file under the USERPROFILE folder.
                     if (this.LogDirectory == string.Empty)
                     {
-                        if (Path.GetDirectoryName(log_file_name) == "")
+                        if (Path.GetDirectoryName(this.FileName) == "")
                             log_file_name = Path.Combine(Environment.GetEnvironmentVariable("USERPROFILE"), this.FileName);
                     }
                     else
@@ -188,9 +189,9 @@ namespace Atlas.LogToFile
                             if (this.BkUpLogFileCriteria == -1) this.BkUpLogFileCriteria = 12;
                             // All three times are cut to the hour, so whole hour boundaries are
                             // counted. With 12, a file created at 09:59 rotates from 21:00.
-                            DateTime currentTime = DateTime.Parse(string.Format("{0:MM/dd/yyyy HH:00}", DateTime.Now));
-                            DateTime nextDayTime = DateTime.Parse(string.Format("{0:MM/dd/yyyy HH:00}", currentTime.AddHours(this.BkUpLogFileCriteria)));
-                            DateTime logCreationTime = DateTime.Parse(string.Format("{0:MM/dd/yyyy HH:00}", fInfo.CreationTime));
+                            DateTime currentTime = DateTime.Parse(string.Format(CultureInfo.InvariantCulture, "{0:MM/dd/yyyy HH:00}", DateTime.Now), CultureInfo.InvariantCulture);
+                            DateTime nextDayTime = DateTime.Parse(string.Format(CultureInfo.InvariantCulture, "{0:MM/dd/yyyy HH:00}", currentTime.AddHours(this.BkUpLogFileCriteria)), CultureInfo.InvariantCulture);
+                            DateTime logCreationTime = DateTime.Parse(string.Format(CultureInfo.InvariantCulture, "{0:MM/dd/yyyy HH:00}", fInfo.CreationTime), CultureInfo.InvariantCulture);
                             if ((currentTime.Ticks - logCreationTime.Ticks) >= (nextDayTime.Ticks - currentTime.Ticks))
                             {
                                 this.LogFilesMaintenance(logFileName);
@@ -227,6 +228,9 @@ namespace Atlas.LogToFile
                             {
                                 if ((fInfo.Length >= sizeInBytes) && (sizeInBytes != 0))
                                 {
+                                    // LogFilesMaintenance retries its own move, so a failure there
+                                    // is rethrown here at once rather than retried again.
+                                    attempts = 50;
                                     this.LogFilesMaintenance(logFileName);
                                 }
                                 break;
@@ -251,7 +255,8 @@ namespace Atlas.LogToFile
         /// <summary>
         /// Moves the current log to BackupFileName in the same folder. When
         /// AutoDeleteFilesOlderThan is positive, it first deletes backups matching
-        /// BackupGetFileSearchPattern that are past the cutoff.
+        /// BackupGetFileSearchPattern that are past the cutoff; otherwise, when
+        /// MaxBkUpLogFileToKeep is positive, the oldest of them beyond that count.
         /// </summary>
         private void LogFilesMaintenance(string fileName)
         {
@@ -260,7 +265,7 @@ namespace Atlas.LogToFile
                 int attempts = 0;
                 BackUpLog_Mode backupLogMode;
                 string filenameForBackup = Path.Combine(Path.GetDirectoryName(fileName), this.BackupFileName);
-                if (this.AutoDeleteFilesOlderThan > 0)
+                if (this.AutoDeleteFilesOlderThan > 0 || this.MaxBkUpLogFileToKeep > 0)
                 {
                     backupLogMode = BackUpLog_Mode.DeleteOnParam;
                 }

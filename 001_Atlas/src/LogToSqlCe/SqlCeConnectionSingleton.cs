@@ -19,7 +19,7 @@ namespace Atlas.LogToSqlCe
         private SqlCeConnectionSingleton() { }
 
         /// <summary>
-        /// Only the first call creates and opens the connection; later calls ignore
+        /// Calls create and open the connection until one opens it; later calls ignore
         /// connectionString and return the same shared instance and connection.
         /// </summary>
         public static SqlCeConnectionSingleton GetInstance(string connectionString)
@@ -29,7 +29,6 @@ namespace Atlas.LogToSqlCe
             {
                 try
                 {
-                    instance = new SqlCeConnectionSingleton();
                     con = new SqlCeConnection(connectionString);
 
                     // Makes up to six open attempts, two seconds apart (about ten seconds of
@@ -48,6 +47,7 @@ namespace Atlas.LogToSqlCe
                             retry++;
                         }
                     } while (retry <= 5);
+                    instance = new SqlCeConnectionSingleton();
                 }
                 catch
                 {

@@ -80,8 +80,8 @@ namespace ALog.LogToEmail
         private AtlasEmailConfigSingleton() { }
 
         /// <summary>
-        /// Only the first call reads config, so the processName passed then decides which file is
-        /// used. Names passed later are ignored.
+        /// Config is read until a call loads it without an error, so the processName passed then
+        /// decides which file is used. Names passed later are ignored.
         /// </summary>
         public static AtlasEmailConfigSingleton GetInstance(string processName)
         {
@@ -89,8 +89,8 @@ namespace ALog.LogToEmail
             {
                 try
                 {
-                    instance = new AtlasEmailConfigSingleton();
                     GetEmailConfigs(processName);
+                    instance = new AtlasEmailConfigSingleton();
                 }
                 catch
                 {
@@ -107,13 +107,13 @@ namespace ALog.LogToEmail
             string qPath = null;
             try
             {
-                // Server.MapPath(".") resolves against the current request, so this branch works
-                // only while HttpContext.Current is set.
+                // Server.MapPath("~/...") resolves against the application's root folder; this
+                // branch works only while HttpContext.Current is set.
                 if (processName == "AtlasConnectServer")
                 {
                     //Read from web.config
                     doc = new XmlDocument();
-                    doc.Load(System.Web.HttpContext.Current.Server.MapPath(".") + "\\Web.config");
+                    doc.Load(System.Web.HttpContext.Current.Server.MapPath("~/Web.config"));
                 }
                 else if (processName.StartsWith("AtlasConnect") || processName.StartsWith("AtlasCompressService") || processName.StartsWith("ACUpdateService"))
                 {
