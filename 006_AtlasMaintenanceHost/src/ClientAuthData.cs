@@ -49,7 +49,7 @@ namespace AtlasMaintenanceHost
             {
                 if (acClientVersion == null)
                 {
-                    acClientVersion = Assembly.LoadFile(rootDir + "\\AtlasConnectService.exe").GetName().Version.ToString();
+                    acClientVersion = AssemblyName.GetAssemblyName(rootDir + "\\AtlasConnectService.exe").Version.ToString();
                 }
                 return acClientVersion;
             }

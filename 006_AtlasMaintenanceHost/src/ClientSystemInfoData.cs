@@ -100,7 +100,7 @@ namespace AtlasMaintenanceHost
             {
                 if (acClientVersion == null)
                 {
-                    acClientVersion = Assembly.LoadFile(rootDir + "\\AtlasConnectService.exe").GetName().Version.ToString();
+                    acClientVersion = AssemblyName.GetAssemblyName(rootDir + "\\AtlasConnectService.exe").Version.ToString();
                 }
                 return acClientVersion;
             }
@@ -163,7 +163,7 @@ namespace AtlasMaintenanceHost
                 }
                 else
                 {
-                    using (FileStream fileStream = new FileStream(filePath, FileMode.Open))
+                    using (FileStream fileStream = new FileStream(filePath, FileMode.Open, FileAccess.Read))
                     {
                         if (fileStream.Length == 0)
                         {

@@ -20,7 +20,7 @@ namespace AtlasMaintenanceHost.Tests
         public readonly string NewLog = Path.Combine(UpdateServer.UpdateLogs, "AutoUpdateLogs_" + DateTime.Now.AddDays(-1).ToString("yyyyMMdd") + "_0000.log");
         public readonly int SystemInfosBefore = UpdateServer.Current.Received("SendClientSystemInfo").Length;
         public readonly int SchedulesBefore = UpdateServer.Current.Received("CheckUpdateSchedule").Length;
-        private readonly int processId;
+        public readonly int ProcessId;
 
         public ServiceRun()
         {
@@ -37,14 +37,14 @@ namespace AtlasMaintenanceHost.Tests
             UpdateServer.Current.Settings("");
             Utils.ManageWindowsService(ServiceName, ServiceControllerStatus.Running);
             Utils.WaitForWindowsService(ServiceName, ServiceControllerStatus.Running);
-            processId = int.Parse(File.ReadAllText(Path.Combine(UpdateServer.Folder, "ACUpdateService.lock")).Trim());
+            ProcessId = int.Parse(File.ReadAllText(Path.Combine(UpdateServer.Folder, "ACUpdateService.lock")).Trim());
         }
 
         public void Dispose()
         {
             Utils.ManageWindowsService(ServiceName, ServiceControllerStatus.Stopped);
             Utils.WaitForWindowsService(ServiceName, ServiceControllerStatus.Stopped);
-            if (!UpdateServer.WaitFor(() => !Directory.Exists("/proc/" + processId), 15)) System.Diagnostics.Process.GetProcessById(processId).Kill();
+            if (!UpdateServer.WaitFor(() => !Directory.Exists("/proc/" + ProcessId), 15)) System.Diagnostics.Process.GetProcessById(ProcessId).Kill();
             foreach (string backup in Directory.GetDirectories(UpdateServer.Folder, "ACBackup_*")) Directory.Delete(backup, true);
         }
     }
@@ -69,6 +69,8 @@ namespace AtlasMaintenanceHost.Tests
             string systemInfo = server.Received("SendClientSystemInfo").Last();
             Assert.Contains("\"ClientInstallId\":\"INSTALL-7\"", systemInfo);
             Assert.Contains(Convert.ToBase64String(File.ReadAllBytes(Path.Combine(UpdateServer.Folder, "AtlasConnectService.exe.config"))), systemInfo);
+            // The client's version is read without loading its program, which would stay locked against the update.
+            Assert.DoesNotContain("AtlasConnectService.exe", File.ReadAllText("/proc/" + run.ProcessId + "/maps"));
             string updateLog = server.Received("SendAutoUpdateLogs").Last();
             Assert.Contains("\"ClientUpdateStatus\":true", updateLog);
             Assert.Contains("2026-01-01 10:00:00:000 | Auto update completed successfully.", updateLog);
