@@ -534,6 +534,7 @@ namespace ALogViewer
                     FormTextLog.Width = 500;
                     FormTextLog.LogBackColor = Color.White;
                     FormTextLog.ShowDialog();
+                    FormTextLog.Dispose();
                 }
             }
             catch (Exception excep)
@@ -562,6 +563,7 @@ namespace ALogViewer
                 }
                 FormTextLog.LogContent = logText.ToString();
                 FormTextLog.ShowDialog();
+                FormTextLog.Dispose();
             }
         }
     }
