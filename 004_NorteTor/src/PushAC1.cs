@@ -53,7 +53,7 @@ namespace NorteTor
             catch (System.Security.Cryptography.CryptographicException ex)
             {
                 acShuttleConfig.PushTraceSource.TraceData(TraceEventType.Error, 14040202, ex);
-                encryptedFile = filePath;
+                throw;
             }
             acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Start, 14040203, "Exit:EncryptDecryptFile");
             return encryptedFile;

@@ -127,6 +127,16 @@ namespace NorteTor.Tests
         }
 
         [Fact]
+        public void AFileThatFailsDecryptionIsNotPushedToAnOldServer()
+        {
+            var (shuttle, service, push, _) = Connect(servers.Old, v => v["PUSH_DECRYPTFILE"] = "True");
+            string file = Write("plain.txt", "not encrypted");
+            Assert.Throws<System.Security.Cryptography.CryptographicException>(() => new Push(shuttle, service).PushFiles(push));
+            Assert.True(File.Exists(file));
+            Assert.False(File.Exists(servers.Old.StoredFile("ACUSER", "plain.txt")));
+        }
+
+        [Fact]
         public void AWrongPasswordFailsEveryAttemptAndKeepsTheFile()
         {
             var (_, service, push, _) = Connect(servers.Current);
