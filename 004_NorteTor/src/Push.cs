@@ -71,6 +71,8 @@ namespace NorteTor
         {
             pushClient.InitializeParmas(this.acServiceConfig, ref this.acShuttleConfig, this.shuttleParams);
 
+            pushClient.GetRemotePushDirectory();
+
             PushFile(pushClient, filePath);
         }
 

@@ -127,6 +127,15 @@ namespace NorteTor.Tests
         }
 
         [Fact]
+        public void OnlyAPowerUserPushesASingleFileToACustomFolder()
+        {
+            var (shuttle, service, push, pull) = Connect(servers.Current, v => v["REMOTE_PUSH_FOLDER"] = "\\ACOTHER\\INBOX");
+            new Push(shuttle, service).ClientPushFile(push, Write("mine.txt", "x"));
+            Assert.Equal("", shuttle.RemotePushFolder);
+            new Pull(shuttle, service).ClientPullFile(pull, "mine.txt");
+        }
+
+        [Fact]
         public void AFileThatFailsDecryptionIsNotPushedToAnOldServer()
         {
             var (shuttle, service, push, _) = Connect(servers.Old, v => v["PUSH_DECRYPTFILE"] = "True");
