@@ -166,16 +166,21 @@ namespace NorteTor
             {
                 PullFileParams _fileParams = default(PullFileParams);
                 _fileParams.fileName = file;
+                _fileParams.tempFilePath = file;
 
                 if (this.acShuttleConfig.PullRenPattern == "$1$2$3")
                 {
+                    // Before any pull of this object was confirmed, the names are the ones an
+                    // earlier run saved.
+                    if (oKey == null)
+                    {
+                        oKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\\Atlas\\" + this.acServiceConfig.ACClientServiceName);
+                    }
+
                     for (int i = 1; i <= 2; i++)
                     {
                         // The registry key holds the last two pulled file names under the install
-                        // id plus "1" (newest) and "2" (older). oKey is only set by
-                        // SaveFileNameToRegistry, so CleanUp depends on ConfirmPull having run
-                        // earlier in this object's life; otherwise oKey is null here and the call
-                        // throws.
+                        // id plus "1" (newest) and "2" (older).
                         string _flname = Convert.ToString(oKey.GetValue(this.acShuttleConfig.ClientShuttleInstallId + i.ToString()));
 
                         // A name without a dot, or whose only dot is its first character, is

@@ -146,6 +146,23 @@ namespace NorteTor.Tests
         }
 
         [Fact]
+        public void ATempFileLeftByAnInterruptedPullIsRestoredByTheNextRun()
+        {
+            var (shuttle, service, push, pull) = Connect(servers.Old, v => { v["PULL_FILE_EXPR"] = "$1$2$3"; v["TEMP_EXTENSION_APPEND"] = "False"; });
+            Write("kept.csv", "first");
+            new Push(shuttle, service).PushFiles(push);
+            new Pull(shuttle, service).PullFiles(pull);
+            File.WriteAllText(Path.Combine(pullFolder, "kept.creating"), "second");
+
+            var restarted = new PullAC1();
+            IShuttleConfig config = shuttle;
+            restarted.InitializeParmas(service, ref config, new LogShuttleParams("acuser", "Main"));
+            restarted.CleanUp();
+            Assert.Equal(new[] { "kept.csv" }, Pulled());
+            Assert.Equal("second", File.ReadAllText(Path.Combine(pullFolder, "kept.csv")));
+        }
+
+        [Fact]
         public void AWrongPasswordFailsEveryAttemptAndKeepsTheFile()
         {
             var (_, service, push, _) = Connect(servers.Current);
