@@ -14,7 +14,7 @@ namespace NorteTor
         {
             // The task gets the token, so if the token is already cancelled before Start, Start
             // throws on a cancelled task and the delegate never runs.
-            var newTask = new Task(() => PeriodicTaskAction(action, intervalInMilliseconds, cancellationToken), cancellationToken, TaskCreationOptions.LongRunning);
+            var newTask = new Task(() => PeriodicTaskAction(action, intervalInMilliseconds, cancellationToken).Wait(), cancellationToken, TaskCreationOptions.LongRunning);
             ListOfTask.Add(newTask);
             return newTask;
         }
@@ -26,8 +26,7 @@ namespace NorteTor
                 foreach (var task in ListOfTask)
                     task.Start();
             
-                // Blocks the caller until every enlisted task ends. The tasks wrap an async void
-                // loop, so each one finishes at its first await, not when its loop stops.
+                // Blocks the caller until every enlisted task's loop stops.
                 Task.WaitAll(ListOfTask.ToArray()); //Commenting this statement will cause to exit the Shuttle processes
             }
         }
@@ -36,7 +35,7 @@ namespace NorteTor
         /// Exceptions from the action are swallowed so the loop keeps running. The only exit is
         /// cancellation, or an interval of -1 after one run.
         /// </summary>
-        private async void PeriodicTaskAction(Action wrapperAction, Int32 intervalInMilliseconds, CancellationToken cancelToken = default(CancellationToken)) 
+        private async Task PeriodicTaskAction(Action wrapperAction, Int32 intervalInMilliseconds, CancellationToken cancelToken = default(CancellationToken)) 
         { 
             CheckIfCancelled(cancelToken); 
             while (!cancelToken.IsCancellationRequested) 
@@ -44,11 +43,10 @@ namespace NorteTor
                 try 
                 { 
                     wrapperAction.Invoke(); 
-                    // An interval of -1 makes Task.Delay wait forever, so the break after it is
-                    // not reached by that path.
-                    await Task.Delay(intervalInMilliseconds); 
                     if (intervalInMilliseconds == -1) 
                         break; 
+                    // Cancellation ends the wait at once; the exception it throws is caught below.
+                    await Task.Delay(intervalInMilliseconds, cancelToken); 
                 } 
                 catch (Exception) 
                 { 
