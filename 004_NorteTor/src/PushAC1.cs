@@ -165,7 +165,7 @@ namespace NorteTor
         public bool CleanUp(PushFileParams fileParams)
         {
             acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Start, 14040801, "Enter:CleanUp");
-            if (File.Exists(fileParams.tempFilePathForEncDec))
+            if (File.Exists(fileParams.tempFilePathForEncDec) && acShuttleConfig.ArchiveMode != 6)
             {
                 File.Delete(fileParams.tempFilePathForEncDec);
                 acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Information, 14080102, "Deleted temporary file :" + fileParams.tempFilePathForEncDec);

@@ -146,6 +146,16 @@ namespace NorteTor.Tests
         }
 
         [Fact]
+        public void AFileKeptAfterPushStaysInThePushFolderOfAnOldServersShuttle()
+        {
+            var (shuttle, service, push, pull) = Connect(servers.Old, v => v["ARCHIVE_MODE"] = "6");
+            string file = Write("keep.txt", "kept");
+            new Push(shuttle, service).PushFiles(push);
+            Assert.True(File.Exists(file));
+            new Pull(shuttle, service).ClientPullFile(pull, "keep.txt");
+        }
+
+        [Fact]
         public void ATempFileLeftByAnInterruptedPullIsRestoredByTheNextRun()
         {
             var (shuttle, service, push, pull) = Connect(servers.Old, v => { v["PULL_FILE_EXPR"] = "$1$2$3"; v["TEMP_EXTENSION_APPEND"] = "False"; });
