@@ -267,7 +267,7 @@ namespace NorteTor
         /// <param name="status">Type of the Status,Whether its failure or success.</param>
         public static void PullLogFileTransferStatus(IShuttleConfig acShuttleConfig, LogShuttleParams acShuttleParams,PullFileParams fileParams, bool status)
         {          
-            acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Stop, 14080501, "Enter : PullLogFileTransferStatus");
+            acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Start, 14080501, "Enter : PullLogFileTransferStatus");
             // Local logging happens only when server logging is off. Otherwise nothing is written
             // here.
             if (!acShuttleConfig.ServerLoggingOfFileTransfer)
@@ -291,7 +291,7 @@ namespace NorteTor
         {           
             // Push status is traced through PullTraceSource, so both directions appear in the pull
             // trace.
-            acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Stop, 14080601, "Enter : PushLogFileTransferStatus");
+            acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Start, 14080601, "Enter : PushLogFileTransferStatus");
             if (!acShuttleConfig.ServerLoggingOfFileTransfer)
             {
                 if (status)

@@ -150,9 +150,7 @@ namespace NorteTor
                     System.Threading.Thread.Sleep(acServiceConfig.LoopWaitTime);
                 }
             }
-            // Traces TraceEventType.Start on exit, so trace filters by event type will see the
-            // exit as a start event.
-            acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Start, 14060405, "Exit : ConfirmPull ");
+            acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Stop, 14060405, "Exit : ConfirmPull ");
             return o_fileArchived;
         }
         public string EncryptDecryptFile(PullFileParams fileParams)
