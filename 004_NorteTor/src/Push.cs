@@ -405,8 +405,7 @@ namespace NorteTor
             this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Start, 14030901, "Enter:ArchiveZeroKbFile");
 
             var archiveFile = this.acShuttleConfig.PushArchiveDirectory + "\\" + Path.GetFileName(filePath);
-            // The retry count used here is PullHoldDownLoop, not PushHoldDownLoop.
-            Utils.ArchiveFile(this.acShuttleConfig.SectionName, this.acServiceConfig.ACClientServiceName, archiveFile, filePath, Convert.ToString(this.acShuttleConfig.TempArchiveMode), this.acShuttleConfig.ThresholdLimitToArchive, this.acShuttleConfig.PullHoldDownLoop, this.acServiceConfig.LoopWaitTime);
+            Utils.ArchiveFile(this.acShuttleConfig.SectionName, this.acServiceConfig.ACClientServiceName, archiveFile, filePath, Convert.ToString(this.acShuttleConfig.TempArchiveMode), this.acShuttleConfig.ThresholdLimitToArchive, this.acShuttleConfig.PushHoldDownLoop, this.acServiceConfig.LoopWaitTime);
             this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Warning, 14030902, filePath + " is a 0 kb file and moved to local archive without pushing.");
 
             acLocalParams = new LogLocalParams(this.acShuttleConfig.SectionName + ": \"" + filePath + "\" is a 0 kb file and moved to local archive without pushing.", null, Utils.LogTypes.Error, Utils.FileTransferMode.NA, string.Empty, string.Empty, string.Empty, 0, Utils.Event_Code.PUSH_EMPTY_FILE_SKIPPING, Utils.Severity_Level.Error);
