@@ -153,10 +153,9 @@ namespace NorteTor.Config
             {
                 if (!this.proxyPort.HasValue)
                 {
-                    // Unlike the constructor path, a missing PROXY_PORT key leaves pp null and
-                    // Trim throws. A blank value becomes 0, as in the constructor.
+                    // A missing or blank value becomes 0, as in the constructor.
                     var pp= ConfigurationManager.AppSettings["PROXY_PORT"];
-                    this.proxyPort=Convert.ToInt32(pp.Trim()==string.Empty?"0":pp);
+                    this.proxyPort=Convert.ToInt32(pp?.Trim()==string.Empty?"0":pp);
                 }
 
                 return this.proxyPort.Value;
