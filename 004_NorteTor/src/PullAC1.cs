@@ -195,9 +195,8 @@ namespace NorteTor
                             // PullTempExt.
                             if (Path.GetFileName(file) == (_f_name + this.acShuttleConfig.PullTempExt))
                             {
-                                // Replace acts on every occurrence of PullTempExt in the full
-                                // path, not only the one at the end.
-                                _fileParams.origFilepath = file.Replace(this.acShuttleConfig.PullTempExt, _f_ext);
+                                // Only the PullTempExt at the end of the path is swapped back.
+                                _fileParams.origFilepath = file.Substring(0, file.Length - this.acShuttleConfig.PullTempExt.Length) + _f_ext;
                                 string _encDecTempFile = EncryptDecryptFile(_fileParams);
                                 RenameFile(_fileParams, _encDecTempFile);
                                 // Once a temp file has been restored from one remembered name, the
@@ -255,6 +254,11 @@ namespace NorteTor
             this.acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Stop, 14070601, "Enter : SaveFileNameToRegistry ");
 
             oReg = Registry.LocalMachine;
+
+            if (oKey != null)
+            {
+                oKey.Close();
+            }
 
             oKey = oReg.OpenSubKey("SOFTWARE\\Atlas\\" + this.acServiceConfig.ACClientServiceName, true);
 
