@@ -1228,9 +1228,9 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                         For Each attachmentFilePath As String In attachmentFilePaths
                             ZipFileExtensions.CreateEntryFromFile(openZipFile, attachmentFilePath, Path.GetFileName(attachmentFilePath), Compression.CompressionLevel.Optimal)
                         Next
-                        'Zipping the main file
-                        ZipFileExtensions.CreateEntryFromFile(openZipFile, filePath, Path.GetFileName(filePath), Compression.CompressionLevel.Optimal)
                     End If
+                    'Zipping the main file
+                    ZipFileExtensions.CreateEntryFromFile(openZipFile, filePath, Path.GetFileName(filePath), Compression.CompressionLevel.Optimal)
                 End Using
                 Exit Do
             Else
@@ -1388,8 +1388,9 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                         If Not attachmentFileListInPrimaryFile Is Nothing Then
                             For Each attachmentFile As String In attachmentFileListInPrimaryFile
                                 Dim attachmentFilePath = attachementDirectory & "\" & attachmentFile
-                                ' Attachments that are absent are skipped without error.
-                                If File.Exists(attachmentFilePath) Then
+                                ' Attachments that are absent, or whose names lead out of the
+                                ' attachment folder, are skipped without error.
+                                If File.Exists(attachmentFilePath) AndAlso Path.GetFullPath(attachmentFilePath).StartsWith(Path.GetFullPath(attachementDirectory & "\")) Then
                                     ZipFileExtensions.CreateEntryFromFile(openZipFile, attachmentFilePath, Path.GetFileName(attachmentFilePath), Compression.CompressionLevel.Optimal)
                                 End If
                             Next
@@ -1403,10 +1404,11 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                     End Try
 
                     ' The client service is checked after every message. When it is stopping or
-                    ' pausing, the archive is closed with the files added so far;
-                    ' CompressBeforePush checks Stopped and Paused instead.
+                    ' pausing, the archive is closed with the files added so far, and only those
+                    ' are deleted below; CompressBeforePush checks Stopped and Paused instead.
                     If (WindowsServiceStatus(acClientServiceName) = ServiceControllerStatus.StopPending) Or (WindowsServiceStatus(acClientServiceName) = ServiceControllerStatus.PausePending) Then
                         'AtlasConnect is trying to update. Quit zipping...
+                        filesToZip = filesToZip.Take(Array.IndexOf(filesToZip, filePath) + 1).ToArray()
                         Exit For
                     End If
                 Next
@@ -1425,7 +1427,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                 If Not attachmentFileListInPrimaryFile Is Nothing Then
                     For Each attachmentFile As String In attachmentFileListInPrimaryFile
                         Dim attachmentFilePath = attachementDirectory & "\" & attachmentFile
-                        If File.Exists(attachmentFilePath) Then
+                        If File.Exists(attachmentFilePath) AndAlso Path.GetFullPath(attachmentFilePath).StartsWith(Path.GetFullPath(attachementDirectory & "\")) Then
                             IO.File.Delete(attachmentFilePath)
                         End If
                     Next

@@ -30,6 +30,50 @@ Public Class FileTests
         Assert.Equal({"a.dat", "b.dat"}, Directory.GetFileSystemEntries(folder).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n).ToArray())
     End Sub
 
+    ''' <summary>
+    ''' The ServiceController stand-in finds the client service "AtlasConnect" by its program in
+    ''' this folder: with no lock file it reads Stopped, with a lock file and its ".stopping" naming
+    ''' a live process (this one) StopPending. With no names, all three are removed.
+    ''' </summary>
+    Private Shared Sub SetClientService(ParamArray files As String())
+        For Each name In {"AtlasConnectService.exe", "AtlasConnectService.lock", "AtlasConnectService.lock.stopping"}
+            If files.Contains(name) Then File.WriteAllText(Path.Combine(BaseDirectory, name), Process.GetCurrentProcess().Id.ToString()) Else File.Delete(Path.Combine(BaseDirectory, name))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub MessagesAreZippedWithTheirAttachmentsFromTheAttachmentFolderOnly()
+        Dim folder = NewFolder(), attachments = Path.Combine(NewFolder(), "att")
+        Directory.CreateDirectory(attachments)
+        Touch(attachments, "a.pdf")
+        Touch(attachments, "b.pdf")
+        Dim outside = Touch(Path.GetDirectoryName(attachments), "outside.pdf")
+        Touch(folder, "m1.hl7", "MSH|^~\&|a|b|c|d|e|f|g|h|i|j|k|a.pdf^..\outside.pdf")
+        Touch(folder, "m2.hl7", "MSH|^~\&|a|b|c|d|e|f|g|h|i|j|k|b.pdf")
+        WriteServiceConfig(Encrypted("ID-1"))
+        ' The client service is stopping, so the batch ends after the first message.
+        SetClientService("AtlasConnectService.exe", "AtlasConnectService.lock", "AtlasConnectService.lock.stopping")
+        Try
+            Utils.CompressArchiveWithAttachment(folder, attachments, "*.hl7", 2, ".creating")
+        Finally
+            SetClientService()
+        End Try
+        Dim zip = Directory.GetFiles(folder, "Archive_*.zip").Single()
+        Using archiveFile = ZipFile.OpenRead(zip)
+            Assert.Equal({"a.pdf", "m1.hl7"}, archiveFile.Entries.Select(Function(e) e.FullName).OrderBy(Function(n) n).ToArray())
+        End Using
+        Assert.Equal({zip, Path.Combine(folder, "m2.hl7")}, Directory.GetFiles(folder).OrderBy(Function(f) f.EndsWith(".hl7")))
+        Assert.Equal({Path.Combine(attachments, "b.pdf")}, Directory.GetFiles(attachments))
+        Assert.True(File.Exists(outside))
+
+        ' A new archive gets the file also when no attachments are given.
+        Dim zipFolder = NewFolder()
+        Utils.SendWithAttachmentToZip(Touch(folder, "m3.hl7"), Nothing, Path.Combine(zipFolder, "20240101.zip"), 10)
+        Using archiveFile = ZipFile.OpenRead(Path.Combine(zipFolder, "20240101_1.zip"))
+            Assert.Equal({"m3.hl7"}, archiveFile.Entries.Select(Function(e) e.FullName).ToArray())
+        End Using
+    End Sub
+
     <Fact>
     Public Sub AnEmptyPulledArchiveGoesToTheErrorFolder()
         Dim folder = NewFolder()
