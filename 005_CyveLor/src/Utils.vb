@@ -956,9 +956,11 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                         fileInfo = Nothing
 
                         ' Checked after each file so that a stopped or paused client ends the
-                        ' batch early; the archive is still closed and renamed.
+                        ' batch early; the archive is still closed and renamed, and only the files
+                        ' handled so far are deleted below.
                         If (IsServiceMode = True) AndAlso (Utils.WindowsServiceStatus(ACClientServiceName) = ServiceControllerStatus.Stopped Or Utils.WindowsServiceStatus(ACClientServiceName) = ServiceControllerStatus.Paused) Then
                             atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceCompressClientStop, "AtlasConnectService is in Stopped/Paused state. Exiting method.")
+                            filesToCompress = filesToCompress.Take(Array.IndexOf(filesToCompress, filePath) + 1).ToArray()
                             Exit For
                         End If
 

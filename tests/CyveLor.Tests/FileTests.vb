@@ -42,6 +42,25 @@ Public Class FileTests
     End Sub
 
     <Fact>
+    Public Sub AStoppedClientServiceEndsTheBatchAndTheFilesNotZippedStay()
+        Dim folder = NewFolder()
+        For Each name In {"a.txt", "b.txt", "c.txt"}
+            Touch(folder, name)
+        Next
+        WriteServiceConfig(Encrypted("ID-1"))
+        SetClientService("AtlasConnectService.exe")
+        Try
+            Utils.CompressBeforePush(folder, NewFolder(), "*.*", "", "", 10, ".creating", "1", 1000, "S1", 0, loopWaitTime:=0)
+        Finally
+            SetClientService()
+        End Try
+        Using archiveFile = ZipFile.OpenRead(Directory.GetFiles(folder, "Queued_*.zip").Single())
+            Assert.Equal({"a.txt"}, archiveFile.Entries.Select(Function(e) e.FullName).ToArray())
+        End Using
+        Assert.True(File.Exists(Path.Combine(folder, "b.txt")) And File.Exists(Path.Combine(folder, "c.txt")))
+    End Sub
+
+    <Fact>
     Public Sub MessagesAreZippedWithTheirAttachmentsFromTheAttachmentFolderOnly()
         Dim folder = NewFolder(), attachments = Path.Combine(NewFolder(), "att")
         Directory.CreateDirectory(attachments)
