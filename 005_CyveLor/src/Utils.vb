@@ -822,51 +822,52 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
         End If
 
 
-        If MatchExpression <> "" And FileExpression <> "" Then
+        Dim TempDirFiles() As String
+        TempDirFiles = Directory.GetFiles(tempDirectory)
+        Dim filePath As String
 
-            Dim TempDirFiles() As String
-            TempDirFiles = Directory.GetFiles(tempDirectory)
-            Dim filePath As String
-
-            For Each filePath In TempDirFiles
-                ' Extension tests here are case-sensitive, so "a.ZIP" or "a.TMP" falls into this
-                ' branch and is renamed and moved like a data file.
-                If (System.IO.Path.GetExtension(filePath)) <> ".zip" And (System.IO.Path.GetExtension(filePath)) <> ".tmp" And (System.IO.Path.GetExtension(filePath)) <> ".PendingOverwrite" Then
-                    Dim renamedFilePath As String = RenameFileEx(System.IO.Path.GetFileName(filePath), MatchExpression, FileExpression)
-                    ' RenameFileEx works on the name only and returns it unchanged when the
-                    ' pattern does not match.
-                    renamedFilePath = DirectoryPath & "\" & renamedFilePath
-                    ' FileInfo.MoveTo cannot overwrite, so an existing file with the target name
-                    ' is deleted first.
-                    If (System.IO.File.Exists(renamedFilePath)) Then
-                        System.IO.File.Delete(renamedFilePath)
-                    End If
-                    If (System.IO.File.Exists(filePath)) Then
-                        Dim fileInfo As New System.IO.FileInfo(filePath)
-                        fileInfo.MoveTo(renamedFilePath)
-                        atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFromTempToMainDirectory, "Moved file from temp directory to main directory:" & renamedFilePath)
-                    End If
-                    renamedFilePath = Nothing
-                ElseIf (System.IO.Path.GetExtension(filePath)) = ".zip" Then
-                    Dim renamedZipFilePath As String = DirectoryPath & "\" & System.IO.Path.GetFileName(filePath)
-                    If (System.IO.File.Exists(renamedZipFilePath)) Then
-                        System.IO.File.Delete(renamedZipFilePath)
-                        atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFromTempDeleteExistingZip, "Deleted existing zip file from main directory before moving the file:" & renamedZipFilePath)
-                    End If
-                    If (System.IO.File.Exists(filePath)) Then
-                        Dim fileInfo As New System.IO.FileInfo(filePath)
-                        fileInfo.MoveTo(renamedZipFilePath)
-                        atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFromTempZipToMainDirectory, "Moved zip file from temp directory to main directory:" & renamedZipFilePath)
-                    End If
-                    renamedZipFilePath = Nothing
-                Else
-                    If (System.IO.File.Exists(filePath)) Then
-                        System.IO.File.Delete(filePath)
-                        atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFromTempDeleteTemp, "Deleted temporary file from temp directory:" & filePath)
-                    End If
+        For Each filePath In TempDirFiles
+            ' Extension tests here are case-sensitive, so "a.ZIP" or "a.TMP" falls into this
+            ' branch and is renamed and moved like a data file.
+            If (System.IO.Path.GetExtension(filePath)) <> ".zip" And (System.IO.Path.GetExtension(filePath)) <> ".tmp" And (System.IO.Path.GetExtension(filePath)) <> ".PendingOverwrite" Then
+                Dim renamedFilePath As String = System.IO.Path.GetFileName(filePath)
+                ' Without both expressions the files keep their names.
+                If MatchExpression <> "" And FileExpression <> "" Then
+                    renamedFilePath = RenameFileEx(renamedFilePath, MatchExpression, FileExpression)
                 End If
-            Next
-        End If
+                ' RenameFileEx works on the name only and returns it unchanged when the
+                ' pattern does not match.
+                renamedFilePath = DirectoryPath & "\" & renamedFilePath
+                ' FileInfo.MoveTo cannot overwrite, so an existing file with the target name
+                ' is deleted first.
+                If (System.IO.File.Exists(renamedFilePath)) Then
+                    System.IO.File.Delete(renamedFilePath)
+                End If
+                If (System.IO.File.Exists(filePath)) Then
+                    Dim fileInfo As New System.IO.FileInfo(filePath)
+                    fileInfo.MoveTo(renamedFilePath)
+                    atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFromTempToMainDirectory, "Moved file from temp directory to main directory:" & renamedFilePath)
+                End If
+                renamedFilePath = Nothing
+            ElseIf (System.IO.Path.GetExtension(filePath)) = ".zip" Then
+                Dim renamedZipFilePath As String = DirectoryPath & "\" & System.IO.Path.GetFileName(filePath)
+                If (System.IO.File.Exists(renamedZipFilePath)) Then
+                    System.IO.File.Delete(renamedZipFilePath)
+                    atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFromTempDeleteExistingZip, "Deleted existing zip file from main directory before moving the file:" & renamedZipFilePath)
+                End If
+                If (System.IO.File.Exists(filePath)) Then
+                    Dim fileInfo As New System.IO.FileInfo(filePath)
+                    fileInfo.MoveTo(renamedZipFilePath)
+                    atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFromTempZipToMainDirectory, "Moved zip file from temp directory to main directory:" & renamedZipFilePath)
+                End If
+                renamedZipFilePath = Nothing
+            Else
+                If (System.IO.File.Exists(filePath)) Then
+                    System.IO.File.Delete(filePath)
+                    atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFromTempDeleteTemp, "Deleted temporary file from temp directory:" & filePath)
+                End If
+            End If
+        Next
         atlasTraceSource.TraceEvent(TraceEventType.Stop, ApplicationEventId.ServiceDecompressFromTempEnd, "Exit: DecompressAfterPull_FromTemp")
     End Sub
 

@@ -94,12 +94,16 @@ Public Class FileTests
     End Sub
 
     <Fact>
-    Public Sub AnEmptyPulledArchiveGoesToTheErrorFolder()
+    Public Sub APulledArchiveIsExtractedWithoutRenameAndAnEmptyOneGoesToTheErrorFolder()
         Dim folder = NewFolder()
         Using ZipFile.Open(Path.Combine(folder, "empty.zip"), ZipArchiveMode.Create)
         End Using
+        Using archiveFile = ZipFile.Open(Path.Combine(folder, "data.zip"), ZipArchiveMode.Create)
+            ZipFileExtensions.CreateEntryFromFile(archiveFile, Touch(NewFolder(), "x.txt"), "x.txt")
+        End Using
         Utils.DecompressAfterPull(folder, "", "", "S1", "proc")
         Assert.True(File.Exists(Path.Combine(folder, "ACError", "empty.zip")))
+        Assert.Equal("data", File.ReadAllText(Path.Combine(folder, "x.txt")))
         Assert.False(Directory.Exists(Path.Combine(folder, "temp")))
     End Sub
 
