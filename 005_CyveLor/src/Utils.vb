@@ -1517,84 +1517,85 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
         ' Waits up to 300000 ms (5 minutes). If the lock is not granted in time, AcquireReaderLock
         ' throws ApplicationException and nothing is archived.
         SystemWideLock.AcquireReaderLock(300000)
-
-        Select Case ArchiveMode
-            Case "1"
-                Dim folderNameDirectory As String
-                folderNameDirectory = Path.GetDirectoryName(FolderName)
-                nLoop = 0
-                ' Up to HoldDownLoop + 1 attempts. Only IOException retries sleep; a missing
-                ' folder is created and retried at once.
-                Do While nLoop <= HoldDownLoop
-                    Try
-                        If File.Exists(FolderName) Then
-                            File.Delete(FolderName)
-                        End If
-                        File.Move(FilePath, FolderName)
-                        Exit Do
-                    Catch ex As IO.DirectoryNotFoundException            'When archive directory or process directory doesnt exist
-                        If Not Directory.Exists(folderNameDirectory) Then
-                            Directory.CreateDirectory(folderNameDirectory)
-                        End If
-                        If nLoop = HoldDownLoop Then Throw
-                        nLoop = nLoop + 1
-                    Catch ex As IO.IOException        'When file is open at the destination folder in a remote server or a local machine
-                        If nLoop = HoldDownLoop Then Throw
-                        Thread.Sleep(loopWaitTime)
-                        nLoop = nLoop + 1
-                    End Try
-                Loop
-            Case "2"
-                nLoop = 0
-                Do While nLoop <= HoldDownLoop
-                    Try
-                        If File.Exists(FilePath) Then
-                            File.Delete(FilePath)
-                        End If
-                        Exit Do
-                    Catch ex As IO.IOException        'When file is open at a remote server or a local machine
-                        If nLoop = HoldDownLoop Then Throw
-                        Thread.Sleep(loopWaitTime)
-                        nLoop = nLoop + 1
-                    End Try
-                Loop
-            Case "3"
-                ' Batches the archive folder's dated subfolders into zips of
-                ' ThresholdLimitToArchive files, excluding names that end in ".creating".
-                SendToZip(SectionName, ACRunningServiceName, FolderName, "*.*", ThresholdLimitToArchive, ".creating")
-            Case "6"
-            Case Else
-                'Archive mode = "1" is more appropraite if archive date folder need not be created.
-                Dim folderNameDirectory As String
-                ' Example: FolderName "D:\arch\a.txt" gives "D:\arch\" plus today's yyyyMMdd
-                ' folder.
-                folderNameDirectory = Path.GetDirectoryName(FolderName) & "\" & Format(Today(), "yyyyMMdd")
-                nLoop = 0
-                Do While nLoop <= HoldDownLoop
-                    Try
-                        'Delete the target file if exists
-                        Dim archiveFileName As String = folderNameDirectory & "\" & GetDelimitedPiece(FilePath, "\", CountDelimitedPieces(FilePath, "\"), 0)
-                        If File.Exists(archiveFileName) Then
-                            File.Delete(archiveFileName)
-                        End If
-                        'Move the new file
-                        File.Move(FilePath, archiveFileName)
-                        Exit Do
-                    Catch ex As IO.DirectoryNotFoundException            'When archive directory or process directory doesnt exist
-                        If Not Directory.Exists(folderNameDirectory) Then
-                            Directory.CreateDirectory(folderNameDirectory)
-                        End If
-                        If nLoop = HoldDownLoop Then Throw
-                        nLoop = nLoop + 1
-                    Catch ex As IO.IOException        'When file is open at the destination folder in a remote server or a local machine
-                        If nLoop = HoldDownLoop Then Throw
-                        Thread.Sleep(loopWaitTime)
-                        nLoop = nLoop + 1
-                    End Try
-                Loop
-        End Select
-
-        SystemWideLock.ReleaseLock()
+        Try
+            Select Case ArchiveMode
+                Case "1"
+                    Dim folderNameDirectory As String
+                    folderNameDirectory = Path.GetDirectoryName(FolderName)
+                    nLoop = 0
+                    ' Up to HoldDownLoop + 1 attempts. Only IOException retries sleep; a missing
+                    ' folder is created and retried at once.
+                    Do While nLoop <= HoldDownLoop
+                        Try
+                            If File.Exists(FolderName) Then
+                                File.Delete(FolderName)
+                            End If
+                            File.Move(FilePath, FolderName)
+                            Exit Do
+                        Catch ex As IO.DirectoryNotFoundException            'When archive directory or process directory doesnt exist
+                            If Not Directory.Exists(folderNameDirectory) Then
+                                Directory.CreateDirectory(folderNameDirectory)
+                            End If
+                            If nLoop = HoldDownLoop Then Throw
+                            nLoop = nLoop + 1
+                        Catch ex As IO.IOException        'When file is open at the destination folder in a remote server or a local machine
+                            If nLoop = HoldDownLoop Then Throw
+                            Thread.Sleep(loopWaitTime)
+                            nLoop = nLoop + 1
+                        End Try
+                    Loop
+                Case "2"
+                    nLoop = 0
+                    Do While nLoop <= HoldDownLoop
+                        Try
+                            If File.Exists(FilePath) Then
+                                File.Delete(FilePath)
+                            End If
+                            Exit Do
+                        Catch ex As IO.IOException        'When file is open at a remote server or a local machine
+                            If nLoop = HoldDownLoop Then Throw
+                            Thread.Sleep(loopWaitTime)
+                            nLoop = nLoop + 1
+                        End Try
+                    Loop
+                Case "3"
+                    ' Batches the archive folder's dated subfolders into zips of
+                    ' ThresholdLimitToArchive files, excluding names that end in ".creating".
+                    SendToZip(SectionName, ACRunningServiceName, FolderName, "*.*", ThresholdLimitToArchive, ".creating")
+                Case "6"
+                Case Else
+                    'Archive mode = "1" is more appropraite if archive date folder need not be created.
+                    Dim folderNameDirectory As String
+                    ' Example: FolderName "D:\arch\a.txt" gives "D:\arch\" plus today's yyyyMMdd
+                    ' folder.
+                    folderNameDirectory = Path.GetDirectoryName(FolderName) & "\" & Format(Today(), "yyyyMMdd")
+                    nLoop = 0
+                    Do While nLoop <= HoldDownLoop
+                        Try
+                            'Delete the target file if exists
+                            Dim archiveFileName As String = folderNameDirectory & "\" & GetDelimitedPiece(FilePath, "\", CountDelimitedPieces(FilePath, "\"), 0)
+                            If File.Exists(archiveFileName) Then
+                                File.Delete(archiveFileName)
+                            End If
+                            'Move the new file
+                            File.Move(FilePath, archiveFileName)
+                            Exit Do
+                        Catch ex As IO.DirectoryNotFoundException            'When archive directory or process directory doesnt exist
+                            If Not Directory.Exists(folderNameDirectory) Then
+                                Directory.CreateDirectory(folderNameDirectory)
+                            End If
+                            If nLoop = HoldDownLoop Then Throw
+                            nLoop = nLoop + 1
+                        Catch ex As IO.IOException        'When file is open at the destination folder in a remote server or a local machine
+                            If nLoop = HoldDownLoop Then Throw
+                            Thread.Sleep(loopWaitTime)
+                            nLoop = nLoop + 1
+                        End Try
+                    Loop
+            End Select
+        Finally
+            SystemWideLock.ReleaseLock()
+        End Try
     End Sub
 
     Public Shared Sub AtlasTraceDebug(ByVal strMessage As String)

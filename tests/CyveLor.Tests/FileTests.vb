@@ -123,6 +123,13 @@ Public Class FileTests
 
         Utils.ArchiveFile("S1", "AtlasConnect", archive & "\three.txt", Touch(folder, "three.txt"), "0")
         Assert.True(File.Exists(Path.Combine(archive, Date.Today.ToString("yyyyMMdd"), "three.txt")))
+
+        ' A move that fails to the last try throws, and leaves the archive lock free for a writer.
+        Assert.ThrowsAny(Of IOException)(Sub() Utils.ArchiveFile("S1", "AtlasConnect", Path.Combine(archive, "gone.txt"), Path.Combine(folder, "gone.txt"), "1", 1000, 0, 0))
+        Task.Run(Sub()
+                     Utils.SystemWideLock.AcquireWriterLock(1000)
+                     Utils.SystemWideLock.ReleaseWriterLock()
+                 End Sub).Wait()
     End Sub
 
     <Fact>
