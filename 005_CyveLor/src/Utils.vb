@@ -686,8 +686,10 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                     Return True
                 Else
                     ' acErrorFolder must end with a backslash because the file name is appended
-                    ' directly. MoveFileToDirectory creates the folder when it is missing.
+                    ' directly. MoveFileToDirectory creates the folder when it is missing. The
+                    ' archive is closed first, since Windows moves no file that is open.
                     Dim moveToErrorFile As String = acErrorFolder & System.IO.Path.GetFileName(tempZipFile)
+                    openZipFile.Dispose()
                     MoveFileToDirectory(tempZipFile, moveToErrorFile, atlasTraceSource)
                     atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFileValidationFailed, "CheckZip failed for temp zip file. Moved temp zip file: " & tempZipFile & " to " & moveToErrorFile)
                     Return False
