@@ -69,13 +69,12 @@ Public Class UpdateConfiguration
         'For an Upgrade, update the SHUTTLE_INSTALL_ID value if it's blank
         Dim serviceConfigFilePath As String = baseDirectory & "\atlasconnectservice.exe.config"
         ' Reloads the service file as saved above, so the check sees the upgraded appSettings.
-        ' Every child of appSettings must have key and value attributes here, since no node-type
-        ' test is done.
+        ' Comments there, such as those copied from the mapping's order, are passed over.
         Dim serviceConfig As XmlDocument = New XmlDocument()
         serviceConfig.Load(serviceConfigFilePath)
         Dim serviceConfigRootNode As XmlNode = serviceConfig.SelectSingleNode("configuration/appSettings")
         For Each subConfig As XmlNode In serviceConfigRootNode.ChildNodes
-            If subConfig.Attributes("key").Value = "SHUTTLE_INSTALL_ID" Then
+            If subConfig.NodeType = XmlNodeType.Element AndAlso subConfig.Attributes("key").Value = "SHUTTLE_INSTALL_ID" Then
                 If String.IsNullOrWhiteSpace(subConfig.Attributes("value").Value) Then
                     ' Called once for each SHUTTLE_INSTALL_ID entry that is blank or whitespace.
                     Utils.updateOldClientInstallID()
@@ -128,14 +127,13 @@ Public Class UpdateConfiguration
                             End If
                         End If
                     Next
-                    ' Entries are trimmed only for the blank test, while the tag lookup uses the
-                    ' raw entry. So "A,B" updates sections A and B, but "A, B" looks for an
-                    ' element named " B". With no SHUTTLES key the split yields one empty entry
-                    ' and no section is touched.
+                    ' Entries are trimmed, as the service trims them, so "A, B" updates sections A
+                    ' and B. A name with no section, and the one empty entry that the split
+                    ' yields with no SHUTTLES key, touch no section.
                     shuttles = shuttleMap.Split(","c)
                     For Each shuttle As String In shuttles
-                        If shuttle.Trim <> String.Empty Then
-                            UpdateConfigByNode(mapping, configDoc.GetElementsByTagName(shuttle)(0), True, encryptConfig)
+                        If shuttle.Trim <> String.Empty AndAlso configDoc.GetElementsByTagName(shuttle.Trim).Count > 0 Then
+                            UpdateConfigByNode(mapping, configDoc.GetElementsByTagName(shuttle.Trim)(0), True, encryptConfig)
                         End If
                     Next
                 End If

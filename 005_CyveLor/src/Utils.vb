@@ -506,8 +506,8 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
     ''' <summary>
     ''' IDs are looked up in order: the registry ClientInstallID, then the first non-empty physical
     ''' media serial from WMI, then the C: volume serial. The config is saved only when an ID was
-    ''' found. Every child of appSettings must be an element with a "key" attribute; a comment there
-    ''' makes the lookup throw.
+    ''' found. Comments among the appSettings are passed over, here and in the other install-id
+    ''' lookups.
     ''' </summary>
     Public Shared Function updateOldClientInstallID() As String
         Dim newInstallID As String = ""
@@ -548,7 +548,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
         If newInstallID <> "" Then
             For Each xmlNode As XmlNode In appSettingNode.ChildNodes
 
-                If xmlNode.Attributes("key").Value = "SHUTTLE_INSTALL_ID" Then
+                If xmlNode.NodeType = XmlNodeType.Element AndAlso xmlNode.Attributes("key").Value = "SHUTTLE_INSTALL_ID" Then
                     ' Stored IDs are at most 45 characters. The returned value is cut only when
                     ' the SHUTTLE_INSTALL_ID entry exists.
                     If newInstallID.Length > 45 Then
@@ -579,7 +579,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
 
         For Each xmlNode As XmlNode In appSettingNode.ChildNodes
 
-            If xmlNode.Attributes("key").Value = "SHUTTLE_INSTALL_ID" Then
+            If xmlNode.NodeType = XmlNodeType.Element AndAlso xmlNode.Attributes("key").Value = "SHUTTLE_INSTALL_ID" Then
                 If Not String.IsNullOrWhiteSpace(strInstallID) Then
                     If strInstallID.Length > 45 Then
                         strInstallID = strInstallID.Substring(0, 45)
@@ -620,7 +620,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
 
         For Each xmlNode As XmlNode In appSettingNode.ChildNodes
 
-            If xmlNode.Attributes("key").Value = "SHUTTLE_INSTALL_ID" Then
+            If xmlNode.NodeType = XmlNodeType.Element AndAlso xmlNode.Attributes("key").Value = "SHUTTLE_INSTALL_ID" Then
                 xmlNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(newInstallID)
             End If
 
@@ -655,7 +655,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
 
         For Each xmlNode As XmlNode In appSettingNode.ChildNodes
 
-            If xmlNode.Attributes("key").Value = "SHUTTLE_INSTALL_ID" Then
+            If xmlNode.NodeType = XmlNodeType.Element AndAlso xmlNode.Attributes("key").Value = "SHUTTLE_INSTALL_ID" Then
                 installID = xmlNode.Attributes("value").Value
             End If
 
@@ -1902,14 +1902,13 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
             needsRestart = True
         End If
 
-        ' The first appSettings "add" holds a comma-separated list of section names. Each
-        ' non-empty name must exist under configuration; otherwise n is Nothing and the loop
-        ' throws.
+        ' The first appSettings "add" holds a comma-separated list of section names. A name with
+        ' no section under configuration is passed over.
         Dim newSections() As String = configDocument.SelectNodes("configuration/appSettings/add").Item(0).Attributes("value").Value.Split(",")
 
         For Each s As String In newSections
 
-            If s <> "" Then
+            If s <> "" AndAlso configDocument.SelectSingleNode("configuration/" & s) IsNot Nothing Then
                 Dim n As System.Xml.XmlNode = configDocument.SelectSingleNode("configuration/" & s)
                 Dim shuttleDirectory As String = String.Empty
 

@@ -52,4 +52,24 @@ Public Class ConfigTests
         Assert.Equal(60, shuttle.IntervalPull)
         Assert.Equal(".creating", shuttle.PullTempExt)
     End Sub
+
+    <Fact>
+    Public Sub TheUpgradeTakesSpacedAndMissingShuttlesAndACommentInTheMapping()
+        Dim folder = NewFolder()
+        File.WriteAllText(Path.Combine(folder, "ConfigUpgradeMapping.xml"),
+            "<ConfigMapping><AtlasConnectService><GeneralConfigs><OrderOfConfigs><add key=""SHUTTLES"" value="""" /><!-- the install --><add key=""SHUTTLE_INSTALL_ID"" value="""" /></OrderOfConfigs></GeneralConfigs>" &
+            "<ShuttleConfigs><OrderOfConfigs><add key=""ARCHIVE_MODE"" value=""2"" /></OrderOfConfigs></ShuttleConfigs></AtlasConnectService></ConfigMapping>")
+        Dim configFile = Path.Combine(folder, "atlasconnectservice.exe.config")
+        File.WriteAllText(configFile, "<configuration><appSettings><add key=""SHUTTLES"" value=""S1, S2,Gone"" /><add key=""SHUTTLE_INSTALL_ID"" value=""" & Encrypted("ID-1") & """ /></appSettings>" &
+            "<S1><add key=""ARCHIVE_MODE"" value=""4"" /></S1><S2><add key=""ARCHIVE_MODE"" value=""4"" /></S2></configuration>")
+
+        Dim updater As New UpdateConfiguration("test")
+        updater.UpdateConfigWithCurrentVersion(folder, False)
+        Assert.True(Utils.UpgradeConfig(configFile, False, "test"))
+
+        Dim doc As New XmlDocument
+        doc.Load(configFile)
+        Assert.Equal({"3", "3"}, doc.SelectNodes("configuration/*/add[@key='ARCHIVE_MODE']/@value").Cast(Of XmlNode).Select(Function(n) n.Value))
+        Assert.NotNull(doc.SelectSingleNode("configuration/Users/User"))
+    End Sub
 End Class

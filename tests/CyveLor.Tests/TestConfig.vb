@@ -2,7 +2,8 @@ Imports System.IO
 Imports AtlasConnectEncryption
 
 ''' <summary>
-''' Writes the service config that Utils reads beside the running program (the test folder).
+''' Writes the service config that Utils reads beside the running program (the test folder), with
+''' a comment among its appSettings.
 ''' </summary>
 Public Module TestConfig
     Public ReadOnly Property BaseDirectory As String = AppDomain.CurrentDomain.BaseDirectory
@@ -12,7 +13,7 @@ Public Module TestConfig
     Public Sub WriteServiceConfig(installId As String, Optional shuttleSection As String = "")
         File.WriteAllText(ServiceConfigPath,
             "<?xml version=""1.0"" encoding=""utf-8""?><configuration><configSections><section name=""S1"" type=""System.Configuration.NameValueSectionHandler"" /></configSections>" &
-            "<appSettings><add key=""SHUTTLES"" value=""S1"" /><add key=""SHUTTLE_INSTALL_ID"" value=""" & installId & """ /><add key=""OLD_KEY"" value=""gone"" /></appSettings>" &
+            "<appSettings><!-- shuttles --><add key=""SHUTTLES"" value=""S1"" /><add key=""SHUTTLE_INSTALL_ID"" value=""" & installId & """ /><add key=""OLD_KEY"" value=""gone"" /></appSettings>" &
             "<S1>" & shuttleSection & "</S1></configuration>")
     End Sub
 
