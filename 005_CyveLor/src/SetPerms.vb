@@ -1,14 +1,14 @@
 Imports System.Runtime.InteropServices
 Public Module SetPerms
-    <StructLayout(LayoutKind.Sequential, Pack:=4, CharSet:=CharSet.Auto)> _
+    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Auto)> _
     Public Structure TRUSTEE
-        Dim pMultipleTrustee As Integer ' As Trustee
+        Dim pMultipleTrustee As IntPtr ' As Trustee
         Dim MultipleTrusteeOperation As Integer ' As MULTIPLE_TRUSTEE_OPERATION
         Dim TrusteeForm As Integer ' As TRUSTEE_FORM
         Dim TrusteeType As Integer ' As TRUSTEE_TYPE
         Dim ptstrName As String
     End Structure
-    <StructLayout(LayoutKind.Sequential, Pack:=4, CharSet:=CharSet.Auto)> Public Structure EXPLICIT_ACCESS
+    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Auto)> Public Structure EXPLICIT_ACCESS
         Dim grfAccessPermissions As Integer
         Dim grfAccessMode As Integer
         Dim grfInheritance As Integer
