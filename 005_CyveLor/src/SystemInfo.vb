@@ -90,12 +90,12 @@ Public Class SystemInfo
                 Next
             End Using
 
-            ' Each pass overwrites the field, so the last entry of the adapter's IPAddress array
-            ' is kept. If the array holds an IPv4 entry followed by an IPv6 entry, the IPv6 one is
-            ' reported. If no adapter is IP-enabled, getIPAddress stays Nothing and the Length
-            ' call raises, which lands in the Catch below.
+            ' The first entry of the adapter's IPAddress array is kept, the IPv4 address where it
+            ' lists one ahead of its IPv6 ones. If no adapter is IP-enabled, getIPAddress stays
+            ' Nothing and the Length call raises, which lands in the Catch below.
             For i As Short = 0 To getIPAddress.Length - 1
                 m_strIPAddress = getIPAddress(i).ToString
+                Exit For
             Next
         Catch ex As Exception
             ' Failures are only traced, so the constructor never throws. Callers get whatever

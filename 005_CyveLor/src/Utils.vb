@@ -219,13 +219,14 @@ Public Class Utils
     ''' </summary>
     Public Shared Function WindowsServiceStatus(ServiceName As String, Optional MachineName As String = ".") As ServiceProcess.ServiceControllerStatus
 
-        Dim mcService = New ServiceController()
-        Dim readerLock As New System.Threading.ReaderWriterLock()
-        readerLock.AcquireReaderLock(-1)
-        mcService.MachineName = MachineName
-        mcService.ServiceName = ServiceName
-        readerLock.ReleaseReaderLock()
-        Return mcService.Status
+        Using mcService = New ServiceController()
+            Dim readerLock As New System.Threading.ReaderWriterLock()
+            readerLock.AcquireReaderLock(-1)
+            mcService.MachineName = MachineName
+            mcService.ServiceName = ServiceName
+            readerLock.ReleaseReaderLock()
+            Return mcService.Status
+        End Using
     End Function
     ''' <summary>
     ''' Only Running to Stopped and Stopped to Running are acted on; pending or paused services are
@@ -1177,7 +1178,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
 
                         End If
 
-                        Dim tempFiles() As String = GetFile(archiveFolderInfo.FullName, ".tmp", False, 5000)
+                        Dim tempFiles() As String = GetFile(archiveFolderInfo.FullName, "*.tmp", False, 5000)
                         For Each tempFile As String In tempFiles
                             IO.File.Delete(tempFile)
                         Next
@@ -1614,6 +1615,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
             myKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Atlas\AtlasCompressService")
         End If
         myKey.SetValue(Shuttle, ServiceState)
+        myKey.Close()
     End Sub
     ''' <summary>
     ''' A missing key and a missing value for Shuttle both read as 0, since CInt(Nothing) is 0.
