@@ -346,7 +346,8 @@ Public Class ManageUsers
             End If
 
             If isActive = False Then
-                If CheckForActiveUser(userName) = True Then
+                ' The user's own row goes by its stored name, so a rename is checked as well.
+                If CheckForActiveUser(_User) = True Then
                     MsgBox("This is the only Active User, so this should not be inactive.")
                     Exit Sub
                 End If

@@ -273,6 +273,13 @@ Public Class ConfigurationFormTests
 
             form.Click("ManageUsers", "btnDeleteUser")
             Assert.Equal("Do you want to delete this user" & vbLf & "Successfully deleted the User.", form.TakeMessages())
+
+            ' The one active user left, renamed and made inactive in one save, stays as it was.
+            form.SetValue("ManageUsers", "txtUserName", "boss")
+            form.SetValue("ManageUsers", "chkIsActive", False, "Checked")
+            form.SetValue("ManageUsers", "txtPassword", "admin1")
+            form.Click("ManageUsers", "btnSaveUser")
+            Assert.Equal("This is the only Active User, so this should not be inactive.", form.TakeMessages())
         End Using
         Assert.Equal({Encryption.Encrypt("admin")}, users().Select(Function(u) u.<UserName>.Value))
     End Sub
