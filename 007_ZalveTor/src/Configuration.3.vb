@@ -120,7 +120,7 @@ Partial Public Class Configuration
                 End If
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
         CyveLor.Utils.AtlasTraceDebug("End btnNew_Click: Configuration")
     End Sub

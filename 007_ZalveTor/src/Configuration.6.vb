@@ -451,9 +451,11 @@ GOTOMCHILD:
 
         Catch cause As InvalidCastException
             MsgBox("Shuttle Saving Failed: " & cause.Message)
+            Return False
 
         Catch ex As Exception
             MsgBox("Error saving Shuttle")
+            Return False
         End Try
 
         DataChanged = False

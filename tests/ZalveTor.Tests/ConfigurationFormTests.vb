@@ -149,6 +149,29 @@ Public Class ConfigurationFormTests
     End Sub
 
     <Fact>
+    Public Sub AShuttleThatFailsToBeSavedOrCopiedSaysSoAndKeepsItsChanges()
+        Dim folder = Server.NewFolder()
+        WriteServiceConfig(Pushing("Lab1", "PUSH_DIRECTORY", folder), Pushing("Lab2", "PUSH_DIRECTORY", folder, "USER_PASSWORD", "acpass"))
+        Using zalvetor As New ZalveTorProgram
+            Dim form = zalvetor.Driver
+            form.Answer = "No"
+            form.Open(Cfg, "ManualTest")
+            form.SetValue(Cfg, "txtSiteID", "Unsaved")
+            form.Click(Cfg, "cmdSave")
+            form.Close(Cfg)
+            Assert.Equal("Shuttle Saving Failed: The push setting of AtlasConnect client does not allow 2 shuttles to have duplicate configuration of directory and search pattern." & vbLf &
+                         "Do you want to save the changes made to this Shuttle?", form.TakeMessages())
+
+            ' Lab2's password is stored plain, which the form does not read.
+            form.Open(Cfg, "ManualTest")
+            form.Expect("NewShuttle", "txtNewShuttle", "Lab3", "cboCopyFromShuttle", "Lab2", "btnOk")
+            form.Click(Cfg, "btnNew")
+            Assert.Equal("The value is not encrypted.", form.TakeMessages())
+        End Using
+        Assert.Equal("", Stored("Lab1", "SITE_ID"))
+    End Sub
+
+    <Fact>
     Public Sub ANewShuttleCopiedFromAnotherIsAddedAndDeleted()
         WriteServiceConfig(Pushing("Lab1", "SITE_ID", "Site 1"))
         Using zalvetor As New ZalveTorProgram
