@@ -91,6 +91,11 @@ Public Class CommandHelper
             ' example, {"/mode","PUSH","/url","x"} gives the keys "/MODE" and "/URL". Keys are
             ' upper-cased and values keep their case.
             If CommandArguments.Length > 0 Then
+                ' The /MODE pair is read first, so the parameters given before it are routed
+                ' under its mode too.
+                For cmdCount As Integer = 0 To CommandArguments.Length - 2 Step 2
+                    If CommandArguments(cmdCount).ToUpper() = Param_Mode Then _mode = GetModeFromString(CommandArguments(cmdCount + 1))
+                Next
                 For cmdCount As Integer = 0 To CommandArguments.Length - 1 Step 2
                     ' With an odd count the last key has no value and an exception is thrown.
                     ' Pairs before it have already been added to the table and the
@@ -141,8 +146,8 @@ Public Class CommandHelper
         End Select
 
         ' The mode is checked again after the switch above, so the /MODE pair itself already
-        ' routes under the new mode. Mode-specific parameters that come before /MODE were
-        ' routed under the mode current at that time.
+        ' routes under the new mode. Mode-specific parameters added before /MODE are routed
+        ' under the mode current at that time; ParseCommandArguments sets it from /MODE first.
         Select Case _mode
             Case TransferModes.List
                 AddToListConfig(key, value)

@@ -46,7 +46,8 @@ Public Class CommandLineTests
 
         Assert.Contains("one.txt", Transfer("LIST", "/FILEEXT", "*.txt"))
 
-        Assert.Contains("Total Files Pulled: 1", Transfer("PULL", "/LOCALDIR", pulled, "/REMOTEFOLDER", "\ACUSER\OUTBOX", "/REMOTEFILENAME", "one.txt"))
+        ' The pull's own parameters come before /MODE, which the usage text allows.
+        Assert.Contains("Total Files Pulled: 1", Run("/LOCALDIR", pulled, "/REMOTEFOLDER", "\ACUSER\OUTBOX", "/REMOTEFILENAME", "one.txt", "/MODE", "PULL", "/URL", server.Url, "/USERID", "acuser", "/USERPWD", "acpass"))
         Assert.Equal("one", File.ReadAllText(Path.Combine(pulled, "one.txt")))
         Assert.False(File.Exists(Stored("one.txt")))
     End Sub
