@@ -145,9 +145,10 @@ Public Class UserLogin
             ' Trimming runs before the append, so the new entry is never removed.
             DeleteOldLogs()
 
-            ' The field order UserID^UserName^date^time^message is what DeleteOldLogs parses.
+            ' The field order UserID^UserName^date^time^message is what DeleteOldLogs parses, so a
+            ' "^" typed in the name is left out.
             Using sw As StreamWriter = New StreamWriter(Application.StartupPath & "\Logs\UserLogs.Log", True)
-                sw.WriteLine(_loggedUserId & "^" & strUserName & "^" & DateTime.Now.ToString("MM/dd/yyyy") & "^" & DateTime.Now.ToString("HH:mm:ss") & "^" & _
+                sw.WriteLine(_loggedUserId & "^" & strUserName.Replace("^", "") & "^" & DateTime.Now.ToString("MM/dd/yyyy") & "^" & DateTime.Now.ToString("HH:mm:ss") & "^" & _
                              strMessage.Trim)
             End Using
         Catch
@@ -192,8 +193,9 @@ Public Class UserLogin
                     ' days old or newer, which assumes the file is in time order.
                     For count As Integer = 0 To dtCount
                         If dt.Rows.Count = 0 Then Exit For
-                        ' Parses the MM/dd/yyyy date that WriteLog writes in the third field.
-                        Dim d As Date = Date.Parse(CStr(dt.Rows(count)("Date")))
+                        ' Parses the MM/dd/yyyy date that WriteLog writes in the third field, in
+                        ' the same culture.
+                        Dim d As Date = Date.ParseExact(CStr(dt.Rows(count)("Date")), "MM/dd/yyyy", Globalization.CultureInfo.CurrentCulture)
                         If (DateTime.Now - d).TotalDays > 7 Then
                             dt.Rows.RemoveAt(0)
                             count = count - 1

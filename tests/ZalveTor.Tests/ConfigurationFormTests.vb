@@ -308,6 +308,39 @@ Public Class ConfigurationFormTests
     End Sub
 
     <Fact>
+    Public Sub TheUserLogOverItsSizeIsTrimmedOfEntriesAWeekOldOnADayFirstMachine()
+        WriteServiceConfig(Pushing("Lab1"))
+        Dim log = Path.Combine(ZalveTorProgram.Folder, "Logs", "UserLogs.Log")
+        Dim entries = Function([date] As String) Enumerable.Repeat("1^admin^" & [date] & "^10:00:00^" & New String("-"c, 2000), 600)
+        Directory.CreateDirectory(Path.GetDirectoryName(log))
+        File.WriteAllLines(log, entries("12/25/2020"))
+        Environment.SetEnvironmentVariable("LC_ALL", "en_GB.UTF-8")
+        Try
+            Using zalvetor As New ZalveTorProgram
+                Dim form = zalvetor.Driver
+                Dim logIn = Sub(name As String, password As String)
+                                form.Open("UserLogin", "ManualTest")
+                                form.SetValue("UserLogin", "txtUserName", name)
+                                form.SetValue("UserLogin", "txtPassword", password)
+                                form.Click("UserLogin", "btnLogin")
+                            End Sub
+                logIn("ad^min", "admin1")
+                Assert.Equal("Login unsuccessful. Please enter valid User Name and Password.", form.TakeMessages())
+                form.Close("UserLogin")
+                Assert.Single(File.ReadAllLines(log))
+                File.AppendAllLines(log, entries(Date.Today.ToString("MM\/dd\/yyyy")))
+                logIn("admin", "admin1")
+                Assert.True(Server.WaitFor(Function() Not form.IsOpen("UserLogin"), 10))
+                Assert.Equal("", form.TakeMessages())
+            End Using
+            Assert.All(File.ReadAllLines(log), Sub(l) Assert.Equal(5, l.Split("^"c).Length))
+        Finally
+            Environment.SetEnvironmentVariable("LC_ALL", Nothing)
+            File.Delete(log)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheInstallIdIsShownGeneratedAndSaved()
         WriteServiceConfig(Pushing("Lab1"))
         Using zalvetor As New ZalveTorProgram
