@@ -511,7 +511,7 @@ Public Class ManualTest
         Me.lblTransferStatusBytes.Refresh()
         ' This runs outside the Try below, so a failure here reaches the caller instead of being
         ' logged to txtResults.
-        Me.pgBar.Value = (CInt(Utils.P(FileLength.ToString("N"), ".", 1, 0)) / CInt(Utils.P(RemoteFileSize.ToString("N"), ".", 1, 0))) * 100
+        Me.pgBar.Value = (FileLength / RemoteFileSize) * 100
 
         Me.pgBar.Refresh()
 
@@ -554,7 +554,7 @@ Public Class ManualTest
         Me.ToString()
         Me.lblTransferStatusBytes.Text = Utils.P(CurrentSize.ToString("N"), ".", 1, 0) & " of " & Utils.P(LocalFileSize.ToString("N"), ".", 1, 0)
         Me.lblTransferStatusBytes.Refresh()
-        Me.pgBar.Value = (CInt(Utils.P(CurrentSize.ToString("N"), ".", 1, 0)) / CInt(Utils.P(LocalFileSize.ToString("N"), ".", 1, 0))) * 100
+        Me.pgBar.Value = (CurrentSize / LocalFileSize) * 100
         Me.pgBar.Refresh()
 
         'update file transfer speed
@@ -983,7 +983,8 @@ Public Class ManualTest
         Me.ToString()
         Me.lblTransferStatusBytes.Text = Utils.P(currentSize.ToString("N"), ".", 1, 0) + " of " + Utils.P(fileSize.ToString("N"), ".", 1, 0)
         Me.lblTransferStatusBytes.Refresh()
-        Me.pgBar.Value = (CInt(Utils.P(currentSize.ToString("N"), ".", 1, 0)) / CInt(Utils.P(fileSize.ToString("N"), ".", 1, 0))) * 100
+        ' An empty document is shown as complete.
+        Me.pgBar.Value = If(fileSize = 0, 100, (currentSize / fileSize) * 100)
         Me.pgBar.Refresh()
 
         'update file transfer speed

@@ -49,7 +49,10 @@ namespace AtlasConnectServer
                                     context.Response.Write(found + "\n");
                                 break;
                             case "retrieve":
-                                context.Response.BinaryWrite(File.ReadAllBytes(FindFile(folder, id) ?? throw new FileNotFoundException("Document " + id + " not found.")));
+                                byte[] document = File.ReadAllBytes(FindFile(folder, id) ?? throw new FileNotFoundException("Document " + id + " not found."));
+                                // Mono's BinaryWrite refuses an empty array: an empty document is sent as no body.
+                                if (document.Length > 0)
+                                    context.Response.BinaryWrite(document);
                                 break;
                             case "confirm":
                                 Archive(FindFile(folder, id) ?? throw new FileNotFoundException("Document " + id + " not found."), folder);

@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Windows.Forms
+Imports System.Xml.Linq
 Imports Xunit
 
 ''' <summary>
@@ -49,6 +50,49 @@ Public Class ManualTestWindowTests
             Find(Of Button)(form, "btnTest").PerformClick()
             Assert.EndsWith("Invalid Credentials.", results.Text)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub TransfersOfManyChunksAndAnEmptyIheDocumentRunToTheirEndOnAMachineGroupingDigitsWithDots()
+        Dim folder = Server.NewFolder(), pulled = Server.NewFolder(), outbox = Path.Combine(server.DataFolder, "ACUSER")
+        File.WriteAllBytes(Path.Combine(folder, "chunks.dat"), New Byte(1499999) {})
+        Directory.CreateDirectory(outbox)
+        File.WriteAllText(Path.Combine(outbox, "empty.xds"), "")
+        File.WriteAllText(Path.Combine(outbox, "full.xds"), "<document />")
+        Dim clientConfig = Path.Combine(ZalveTorProgram.Folder, "ZalveTor.exe.config"), original = File.ReadAllText(clientConfig)
+        Try
+            Dim settings = XDocument.Parse(original)
+            For Each add In settings.Root.Element("appSettings").Elements("add")
+                If add.@key = "Activate_IHE_ITI" Then add.@value = "True"
+                If add.@key = "REGISTRY_STORED_QUERY" OrElse add.@key = "RETRIEVE_DOCUMENTSET" Then add.@value = server.Url.Replace("FileTransfer.asmx", "Xds.ashx")
+            Next
+            settings.Save(clientConfig)
+            Environment.SetEnvironmentVariable("LC_ALL", "de_DE.UTF-8")
+            Using zalvetor As New ZalveTorProgram
+                Dim form = zalvetor.Driver
+                form.SetValue("ManualTest", "txtURL", server.Url)
+                form.SetValue("ManualTest", "txtUserID", "acuser")
+                form.SetValue("ManualTest", "txtUserPWD", "acpass")
+                form.SetValue("ManualTest", "optPush", True, "Checked")
+                form.SetValue("ManualTest", "txtSendFilePath", Path.Combine(folder, "chunks.dat"))
+                form.Click("ManualTest", "btnTest")
+                form.SetValue("ManualTest", "optPull", True, "Checked")
+                form.SetValue("ManualTest", "txtRemoteFileName", "chunks.dat")
+                form.SetValue("ManualTest", "txtLocalReceiveDir", pulled)
+                form.Click("ManualTest", "btnTest")
+                Assert.Equal(1500000, New FileInfo(Path.Combine(pulled, "chunks.dat")).Length)
+
+                form.SetValue("ManualTest", "chkEnableIhe", True, "Checked")
+                form.SetValue("ManualTest", "optPullMask", True, "Checked")
+                form.SetValue("ManualTest", "txtFileExt", "*.xds")
+                form.Click("ManualTest", "btnTest")
+                Assert.Contains("Total files Transfered: 2", form.Value("ManualTest", "txtResults"))
+            End Using
+            Assert.Equal("<document />", File.ReadAllText(Path.Combine(pulled, "full.xds")))
+        Finally
+            Environment.SetEnvironmentVariable("LC_ALL", Nothing)
+            File.WriteAllText(clientConfig, original)
+        End Try
     End Sub
 
     <Fact>
