@@ -13,7 +13,7 @@ Partial Public Class Configuration
                 For Each mchild As XmlNode In mNode.ChildNodes
                     ' Every add element under the first listeners element must carry a name
                     ' attribute. One without it ends the call through the outer handler.
-                    If mchild.LocalName.ToLower = "add" And (mchild.Attributes("name").Value.ToLower = "email trace listener") Then
+                    If mchild.LocalName.ToLower = "add" AndAlso (mchild.Attributes("name").Value.ToLower = "email trace listener") Then
 
                         Select Case key
                             Case "EXCEPTION_EMAIL_FROM"
@@ -134,7 +134,7 @@ Partial Public Class Configuration
     Private Sub AddNodeInELConfig(ByRef mDoc As XmlDocument, ByVal addNode As Boolean)
         For Each mNode As XmlNode In mDoc.GetElementsByTagName("categorySources")
             For Each mchild As XmlNode In mNode.ChildNodes
-                If mchild.LocalName.ToLower = "add" And (mchild.Attributes("name").Value.ToLower = "importantemail") Then
+                If mchild.LocalName.ToLower = "add" AndAlso (mchild.Attributes("name").Value.ToLower = "importantemail") Then
                     ' An empty category gets a new listeners element naming the same listener that
                     ' is matched by name above. Adding when children already exist does nothing,
                     ' so repeated calls add only one.

@@ -362,6 +362,11 @@ Public Class ConfigurationFormTests
         WriteServiceConfig(Pushing("Lab1"))
         Dim loggingConfig = Path.Combine(ZalveTorProgram.Folder, "Atlas.Connectivity.Library.Logging.dll.config"), original = File.ReadAllText(loggingConfig)
         Try
+            ' Comments among the listeners and the categories are passed over.
+            Dim commented = XDocument.Parse(original)
+            commented.Root.Element("loggingConfiguration").Element("listeners").AddFirst(New XComment(" trace listeners "))
+            commented.Root.Element("loggingConfiguration").Element("categorySources").AddFirst(New XComment(" categories "))
+            commented.Save(loggingConfig)
             Using zalvetor As New ZalveTorProgram
                 Dim form = zalvetor.Driver
                 form.Open(Cfg, "ManualTest")
