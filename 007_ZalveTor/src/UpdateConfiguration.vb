@@ -94,7 +94,7 @@ Public Class UpdateConfiguration
                             If shuttle.Trim <> String.Empty Then
                                 ' Each channel name from the list is the tag name of its own
                                 ' section, and only the first matching element is rebuilt.
-                                UpdateConfigByNode(node, xmlConfigDocument.GetElementsByTagName(shuttle)(0), True, encryptConfig)
+                                UpdateConfigByNode(node, xmlConfigDocument.GetElementsByTagName(shuttle.Trim)(0), True, encryptConfig)
                             End If
 
                         Next
