@@ -289,7 +289,7 @@ Partial Public Class Configuration
         Try
             dlgProxy = New ProxySettings()
             dlgProxy.ShowDialog(Me)
-            dlgProxy = Nothing
+            dlgProxy.Dispose()
         Finally
             If dlgProxy IsNot Nothing Then
                 dlgProxy = Nothing

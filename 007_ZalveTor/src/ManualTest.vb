@@ -218,10 +218,10 @@ Public Class ManualTest
             End If
 
         Else
-            ' This only prompts and does not throw, so btnTest_Click still goes on to execute the
-            ' transfer.
+            ' The prompt is followed by a handled exception, so btnTest_Click runs no transfer.
             MsgBox("Please complete the Common Parameters")
             txtUserID.Focus()
+            Throw New ACHandledException("Please complete the Common Parameters")
         End If
 
     End Sub
@@ -401,8 +401,8 @@ Public Class ManualTest
         ' Average speed in KB/s from bytes summed by QueryRetrieve_RetrieveDocEvent, for example
         ' 2,048,000 bytes over 10 s gives 200 KB/s. totFilesSize grows only in that handler, so a
         ' push reports from 0 bytes. If the run ends within the same second, TotTime is 0 and the
-        ' Double division gives Infinity or NaN instead of throwing.
-        totSpeed = Math.Round(totFilesSize / (TotTime * 1024), 2)
+        ' speed stays 0.
+        If TotTime > 0 Then totSpeed = Math.Round(totFilesSize / (TotTime * 1024), 2)
         ' Only the mask pull prints a file count and average speed.
         If optPullMask.Checked Then
             txtResults.AppendText(vbCrLf & vbCrLf & "Total files Transfered: " & nofFiles.ToString)

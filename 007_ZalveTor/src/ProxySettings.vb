@@ -88,7 +88,7 @@ Public Class ProxySettings
       End Sub
 
       Private Sub txtPort_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles txtPort.Validating
-            If IsNumeric(txtPort.Text) = False Then
+            If IsNumeric(txtPort.Text) = False OrElse Math.Abs(CDbl(txtPort.Text)) >= Long.MaxValue Then
                   MsgBox("Port number must be a numeric integer.", MsgBoxStyle.Exclamation, "Validation Error")
                   ' Cancelling keeps focus in the port box until it holds a number. An empty box
                   ' also fails.
