@@ -4,13 +4,15 @@ Imports Atlas.IHE.XDSTransfer
 
 ''' <summary>
 ''' One shuttle per config section. Each timer's Elapsed handler stops its own timer while working
-''' and restarts it in a Finally, so every job runs one at a time per timer.
+''' and restarts it in a Finally unless the service has stopped or paused meanwhile, so every job
+''' runs one at a time per timer.
 ''' </summary>
 Public Class Shuttle
 
     ''' <summary>
-    ''' Public flag read by Xds_PushFiles between files. Setting it ends the current XDS push batch
-    ''' after the file being sent.
+    ''' Public flag read by Xds_PushFiles between files and by the timers' handlers as they end.
+    ''' Setting it ends the current XDS push batch after the file being sent, and keeps a handler
+    ''' still running from restarting its timer after StopShuttle.
     ''' </summary>
     Public mServiceStopped As Boolean
     Public m_ShuttleConfig As NorteTor.Config.ShuttleConfig
@@ -30,7 +32,9 @@ Public Class Shuttle
     ''' </summary>
     Dim isInstallIdRestricted As Boolean = False
 
-    Private localParams As CyveLor.LogLocalParams
+    ' One per thread: the timers' handlers run at once on pool threads, each building its entry here
+    ' before writing it.
+    <ThreadStatic> Private Shared localParams As CyveLor.LogLocalParams
     Private shuttleParams As CyveLor.LogShuttleParams
     ''' <summary>
     ''' Milliseconds. 2000 is kept when LOOP_WAIT_TIME is absent. Used as the decompress retry wait
@@ -67,11 +71,12 @@ Public Class Shuttle
 #Region "Additional Code for this class"
 
         ' Compress-before-push and decompress-after-pull reuse the push and pull intervals, given
-        ' in seconds. IntervalPush 60 becomes 60000 ms.
-        mTimerCompressBeforePush.Interval = CInt(m_ShuttleConfig.IntervalPush) * 1000
+        ' in seconds. IntervalPush 60 becomes 60000 ms. A direction that is off may have none (0),
+        ' and its timers never start.
+        If m_ShuttleConfig.PushFiles Then mTimerCompressBeforePush.Interval = CInt(m_ShuttleConfig.IntervalPush) * 1000
         atlasTraceSource.TraceEvent(TraceEventType.Information, 11020102, "CompressBeforePush Interval time set: " & mTimerCompressBeforePush.Interval)
 
-        mTimerDecompressAfterPull.Interval = CInt(m_ShuttleConfig.IntervalPull) * 1000
+        If m_ShuttleConfig.PullFiles Then mTimerDecompressAfterPull.Interval = CInt(m_ShuttleConfig.IntervalPull) * 1000
         atlasTraceSource.TraceEvent(TraceEventType.Information, 11020103, "DecompressAfterPull Interval time set: " & mTimerDecompressAfterPull.Interval)
 
 #End Region
@@ -79,23 +84,23 @@ Public Class Shuttle
     End Sub
 
     ''' <summary>
-    ''' Push and pull intervals are assigned only when validation passes. Validation failures are
-    ''' written to the log.
+    ''' Push and pull intervals are assigned only when the direction is on and its validation passes.
+    ''' Validation failures are written to the log.
     ''' </summary>
     Private Sub SetACClientTimer()
-        If ValidatePush() Then
+        If ValidatePush() AndAlso m_ShuttleConfig.PushFiles Then
             ' The configured interval is in seconds, so 30 becomes 30000 ms. The validated maximum
             ' of 99999 seconds gives 99,999,000 ms, about 27.8 hours.
             mTimerPush.Interval = CInt(m_ShuttleConfig.IntervalPush) * 1000
             atlasTraceSource.TraceEvent(TraceEventType.Information, 10020102, "Push Interval time set: " & mTimerPush.Interval)
         End If
-        If ValidatePull() Then
+        If ValidatePull() AndAlso m_ShuttleConfig.PullFiles Then
             mTimerPull.Interval = CInt(m_ShuttleConfig.IntervalPull) * 1000
             atlasTraceSource.TraceEvent(TraceEventType.Information, 10020103, "Pull Interval time set: " & mTimerPull.Interval)
         End If
 
         ' Archive compression runs on the push interval as well.
-        mCompressArchive.Interval = m_ShuttleConfig.IntervalPush * 1000
+        If m_ShuttleConfig.PushFiles Then mCompressArchive.Interval = m_ShuttleConfig.IntervalPush * 1000
         mTimerLog.Interval = 300000               '5 minutes
 
         atlasTraceSource.TraceEvent(TraceEventType.Information, 10020104, "Compress Archive Interval time set: " & mCompressArchive.Interval)
@@ -268,8 +273,9 @@ Public Class Shuttle
     End Sub
 
     Public Sub StopShuttle()
-        ' Stopping a timer does not interrupt an Elapsed handler that is already running. An XDS
-        ' push batch in progress also watches mServiceStopped between files.
+        ' Stopping a timer does not interrupt an Elapsed handler that is already running; with
+        ' mServiceStopped set, it does not restart its timer as it ends. An XDS push batch in
+        ' progress also watches mServiceStopped between files.
         atlasTraceSource.TraceEvent(TraceEventType.Start, 10020401, $"Enter: Shuttle.StopShuttle")
 
         'Stop timers
@@ -325,12 +331,19 @@ Public Class Shuttle
     Private Sub WriteClientSystemInfo()
 
         ' The server version is fetched first because ServerLoggingOfFileTransfer and
-        ' isInstallIdRestricted are set from it. That call sits outside the Try below, so failing
-        ' to reach the server propagates out of StartShuttle.
+        ' isInstallIdRestricted are set from it. A server out of reach is logged and nothing is
+        ' sent; StartShuttle goes on, and the push and pull ticks fetch the version again.
         atlasTraceSource.TraceEvent(TraceEventType.Start, 10020501, $"Enter: Shuttle.WriteClientSystemInfo")
 
         'Decided to get the AC Server version here because if for install ID and user as the server version is nothing
-        Call GetACServerVersion()
+        Try
+            Call GetACServerVersion()
+        Catch ex As Exception
+            atlasTraceSource.TraceData(TraceEventType.Error, 10020503, ex)
+            localParams = New CyveLor.LogLocalParams("", ex, CyveLor.Utils.LogTypes.ShuttleLog, CyveLor.Utils.FileTransferMode.Pull, "", "", "", 0, CyveLor.Utils.Event_Code.AtlasConnect_Exceptions, CyveLor.Utils.Severity_Level.Error)
+            CyveLor.Utils.WriteToALog(localParams, shuttleParams, 2000)
+            Exit Sub
+        End Try
 
         If m_ShuttleConfig.ServerLoggingOfFileTransfer = True And m_ServiceConfig.DisableWriteClientSystemInfo = False Then
 
@@ -390,7 +403,7 @@ Public Class Shuttle
                 localParams = New CyveLor.LogLocalParams("", ex, CyveLor.Utils.LogTypes.ShuttleLog, CyveLor.Utils.FileTransferMode.Push, "", "", "", 0, CyveLor.Utils.Event_Code.AtlasConnect_Exceptions, CyveLor.Utils.Severity_Level.Error)
                 CyveLor.Utils.WriteToALog(localParams, shuttleParams, 2000)
             Finally
-                mTimerPush.Start()
+                If Not mServiceStopped Then mTimerPush.Start()
 
                 m_ShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Stop, 10020605, $"Exit: mTimerPush_Elapsed")
 
@@ -455,7 +468,7 @@ Public Class Shuttle
             localParams = New CyveLor.LogLocalParams("", ex, CyveLor.Utils.LogTypes.ShuttleLog, CyveLor.Utils.FileTransferMode.Pull, "", "", "", 0, CyveLor.Utils.Event_Code.AtlasConnect_Exceptions, CyveLor.Utils.Severity_Level.Error)
             CyveLor.Utils.WriteToALog(localParams, shuttleParams, 2000)
         Finally
-            mTimerPull.Start()
+            If Not mServiceStopped Then mTimerPull.Start()
 
             m_ShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Stop, 10020706, $"Exit: mTimerPull_Elapsed")
 
@@ -626,7 +639,7 @@ Public Class Shuttle
                 CyveLor.Utils.WriteToALog(localParams, shuttleParams, 2000)
             End If
 
-            mCompressArchive.Start()
+            If Not mServiceStopped Then mCompressArchive.Start()
             m_ShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Stop, 10021203, $"Exit: mCompressArchive_Elapsed")
         End Try
     End Sub
@@ -883,7 +896,7 @@ Public Class Shuttle
                 CyveLor.Utils.WriteToALog(localParams, shuttleParams, 2000)
             End If
             m_ShuttleConfig.DeCompressTraceSource.TraceEvent(TraceEventType.Information, 10021608, "Started decompress after pull timers")
-            mTimerDecompressAfterPull.Start()
+            If Not mServiceStopped Then mTimerDecompressAfterPull.Start()
         End Try
 
         m_ShuttleConfig.DeCompressTraceSource.TraceEvent(TraceEventType.Stop, 10021609, $"Exit: mTimerDecompressAfterPull_Elapsed")
@@ -900,6 +913,7 @@ Public Class Shuttle
             Exit Sub
         End If
 
+        Dim flagSet As Boolean = False
         Try
             mTimerCompressBeforePush.Stop()
 
@@ -921,6 +935,7 @@ Public Class Shuttle
             ' compression and waits for the next interval.
             If CyveLor.Utils.GetCompressServiceState(m_ShuttleConfig.SectionName) = 0 Then
                 CyveLor.Utils.SetCompressServiceState(m_ShuttleConfig.SectionName, 1)
+                flagSet = True
 
                 m_ShuttleConfig.CompressTraceSource.TraceEvent(TraceEventType.Information, 10021703, "Start calling method CompressBeforePush;Push Directory:" & m_ShuttleConfig.PushDirectory)
 
@@ -940,14 +955,15 @@ Public Class Shuttle
 
         Finally
             ' Resetting to 0 here means an exception inside CompressBeforePush cannot leave the
-            ' section marked busy and block every later tick.
-            CyveLor.Utils.SetCompressServiceState(m_ShuttleConfig.SectionName, 0)
+            ' section marked busy and block every later tick. Only the tick that set the flag
+            ' clears it, so another's compression is not cut short.
+            If flagSet Then CyveLor.Utils.SetCompressServiceState(m_ShuttleConfig.SectionName, 0)
             If m_ShuttleConfig.TransExcepMode Or m_ShuttleConfig.DebugMode Then
                 localParams = New CyveLor.LogLocalParams("End mTimerCompressBeforePush_Elapsed: " & ACCompressServiceName, Nothing, CyveLor.Utils.LogTypes.ShuttleLog, CyveLor.Utils.FileTransferMode.Push, "", "", "", 0, CyveLor.Utils.Event_Code.AtlasConnect_Activities, CyveLor.Utils.Severity_Level.Warn)
                 CyveLor.Utils.WriteToALog(localParams, shuttleParams, 2000)
             End If
             m_ShuttleConfig.CompressTraceSource.TraceEvent(TraceEventType.Information, 10021608, "Started compress before push timers")
-            mTimerCompressBeforePush.Start()
+            If Not mServiceStopped Then mTimerCompressBeforePush.Start()
         End Try
 
         m_ShuttleConfig.CompressTraceSource.TraceEvent(TraceEventType.Stop, 10021705, $"Exit: mTimerCompressBeforePush_Elapsed")

@@ -18,18 +18,22 @@ Public Class ServiceControlTests
         Assert.Equal(ServiceControllerStatus.Running, controller.Status)
         Assert.True(controller.CanPauseAndContinue)
 
-        ' A pushed file shows that the service has started its shuttles and can take signals.
-        Dim file = host.Drop("Plain", "early.txt", "early")
-        Assert.True(Server.WaitFor(Function() Not IO.File.Exists(file), 30))
+        ' The pause comes while a push, eight bytes a call, is under way; it ends, and no other starts.
+        Dim early = host.Drop("Plain", "early.txt", New String("e"c, 800))
+        Dim incoming = Path.Combine(host.Server.DataFolder, ".server", "incoming")
+        Assert.True(Server.WaitFor(Function() Directory.Exists(incoming) AndAlso Directory.GetFiles(incoming, "*", SearchOption.AllDirectories).Length > 0, 30))
 
         controller.Pause()
         Assert.Equal(ServiceControllerStatus.Paused, Utils.WindowsServiceStatus(ServiceHost.ServiceName))
-        Threading.Thread.Sleep(1500)
-        file = host.Drop("Plain", "late.txt", "late")
+        Dim file = host.Drop("Plain", "late.txt", "late")
+        Dim pushEnded = Server.WaitFor(Function() Not IO.File.Exists(early), 60)
         Threading.Thread.Sleep(3000)
-        Assert.True(IO.File.Exists(file))
+        Dim stayed = IO.File.Exists(file)
 
+        ' Continued first: the host stops only a running service.
         controller.Continue()
+        Assert.True(pushEnded)
+        Assert.True(stayed)
         Assert.True(Server.WaitFor(Function() Not IO.File.Exists(file), 30))
 
         Utils.ManageWindowsService(ServiceHost.ServiceName, ServiceControllerStatus.Stopped)

@@ -7,7 +7,8 @@ Imports CyveLor
 ''' The AtlasConnect service as a client machine runs it: its program and config in this test's
 ''' folder, started through the Service Control Manager stand-in (mono-service) against a server
 ''' stand-in. Shuttles: Plain (push and pull), Zipped (compress before push, decompress after
-''' pull), Xds (IHE push and pull), BadPassword and NoFolder (both fail to run).
+''' pull), Xds (IHE push and pull), PullOnly (no push interval), Offline (compress before push, no
+''' server at its URL), BadPassword and NoFolder (both fail to run).
 ''' </summary>
 Public NotInheritable Class ServiceHost
     Implements IDisposable
@@ -24,6 +25,8 @@ Public NotInheritable Class ServiceHost
             {"Xds", Shuttle("acpower", "acpower1", "Xds", {"REMOTE_PUSH_FOLDER", "XDS", "REMOTE_PULL_FOLDER", "XDS", "ENABLE_XDS_PUSH", "True", "ENABLE_XDS_PULL", "True",
                 "PROVIDE_AND_REGISTER_DOCUMENTSET", XdsUrl, "REGISTRY_STORED_QUERY", XdsUrl, "RETRIEVE_DOCUMENTSET", XdsUrl})},
             {"BadPassword", Shuttle("acuser", "wrong", "BadPassword", {})},
+            {"PullOnly", Shuttle("acpower", "acpower1", "PullOnly", {"PUSH_FILES", "False", "PUSH_PROCESS_INTERVAL", "0", "REMOTE_PULL_FOLDER", "PULLONLY"})},
+            {"Offline", Shuttle("acother", "acother1", "Offline", {"URL", "http://127.0.0.1:1/FileTransfer.asmx", "COMPRESS_BEFORE_PUSH", "True", "MAX_FILES_TO_COMPRESS", "10", "PULL_FILES", "False"})},
             {"NoFolder", Shuttle("acother", "acother1", "NoFolder", {"PUSH_DIRECTORY", Path.Combine(Root, "missing")})}}
         Dim adds = Function(values As IEnumerable(Of KeyValuePair(Of String, String))) String.Concat(values.Select(Function(v) "<add key=""" & v.Key & """ value=""" & Security.SecurityElement.Escape(v.Value) & """ />"))
         Dim appSettings As New Dictionary(Of String, String) From {

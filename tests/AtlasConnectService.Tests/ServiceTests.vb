@@ -33,6 +33,16 @@ Public Class ServiceTests
         host.Drop("Zipped", "batch.txt", "zipped")
         Assert.True(Arrives(Path.Combine(host.Folder("Zipped", "Pull"), "batch.txt")))
         Assert.Empty(Directory.GetFiles(host.Folder("Zipped", "Pull"), "*.zip"))
+        ' Offline's server was out of reach when the service started its shuttles.
+        host.Drop("Offline", "queued.txt", "queued")
+        Assert.True(Server.WaitFor(Function() Directory.GetFiles(host.Folder("Offline", "Push"), "*.zip").Length > 0, 60))
+    End Sub
+
+    <Fact>
+    Public Sub AShuttleWithoutPushPulls()
+        Directory.CreateDirectory(Path.Combine(host.Server.DataFolder, "PULLONLY"))
+        File.WriteAllText(Path.Combine(host.Server.DataFolder, "PULLONLY", "only.txt"), "pulled")
+        Assert.True(Arrives(Path.Combine(host.Folder("PullOnly", "Pull"), "only.txt")))
     End Sub
 
     <Fact>
