@@ -75,8 +75,9 @@
 
         ' - Add new source for AC auto update
         svcSource = New Diagnostics.EventLogInstaller
-        ' This source carries no key, so all instances share it.
+        ' This source carries no key, so all instances share it, and uninstalling one leaves it.
         svcSource.Source = "ACAutoUpdate"
+        svcSource.UninstallAction = System.Configuration.Install.UninstallAction.NoAction
 
         Me.Installers.Add(svcSource)
 
@@ -119,13 +120,21 @@
 
     Private Sub ProjectInstaller_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
 
-        ' This runs on every disposal, after install or uninstall. Status throws when no service
-        ' by this name exists.
+        ' This runs on every disposal, after install or uninstall.
         Dim acSvcCtrl As New System.ServiceProcess.ServiceController("AtlasConnect" & acServiceKey)
 
-        If acSvcCtrl.Status = ServiceProcess.ServiceControllerStatus.Running Then acSvcCtrl.Stop()
-        ' Stop only requests the stop; the pause gives the service time to halt.
-        System.Threading.Thread.Sleep(2000)
+        Try
+            If acSvcCtrl.Status = ServiceProcess.ServiceControllerStatus.Running Then
+                acSvcCtrl.Stop()
+                ' Stop only requests the stop.
+                acSvcCtrl.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped)
+            End If
+        Catch ex As InvalidOperationException
+            ' Status throws when no service by this name exists, as after an uninstall or a failed
+            ' install: there is nothing to stop.
+        Finally
+            acSvcCtrl.Dispose()
+        End Try
 
     End Sub
 End Class
