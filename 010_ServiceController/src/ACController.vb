@@ -206,7 +206,7 @@ Public Class ACController
         Try
             GetServiceStatus()
         Catch ex As Exception
-            elog.WriteEntry(ex.Message & vbCrLf & ex.StackTrace, EventLogEntryType.Information, eventId)
+            elog.WriteEntry(ex.Message & vbCrLf & ex.StackTrace, EventLogEntryType.Error, eventId)
             Process.GetCurrentProcess.Kill()
         End Try
 
@@ -216,9 +216,10 @@ Public Class ACController
     Private Sub GetServiceStatus()
         ' Status is cached by ServiceController, so without Refresh the icon would never change.
         ACServiceController.Refresh()
+        Dim oldIcon As Icon = SCNotifyIcon.Icon
         Select Case ACServiceController.Status
             Case ServiceProcess.ServiceControllerStatus.Paused
-                SCNotifyIcon.Icon = New System.Drawing.Icon("Paused_server.ico")
+                SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Paused_server.ico")
                 SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Paused"
                 ' Indexes 0 to 3 are Stop, Pause, Continue and Start in the order CreateMenu adds
                 ' them. Reordering the menu breaks every state block here.
@@ -227,48 +228,50 @@ Public Class ACController
                 SCContextMenu.MenuItems(2).Enabled = True
                 SCContextMenu.MenuItems(3).Enabled = False
             Case ServiceProcess.ServiceControllerStatus.Running
-                SCNotifyIcon.Icon = New System.Drawing.Icon("Running_server.ico")
+                SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Running_server.ico")
                 SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Running"
                 SCContextMenu.MenuItems(0).Enabled = True
                 SCContextMenu.MenuItems(1).Enabled = True
                 SCContextMenu.MenuItems(2).Enabled = False
                 SCContextMenu.MenuItems(3).Enabled = False
             Case ServiceProcess.ServiceControllerStatus.Stopped
-                SCNotifyIcon.Icon = New System.Drawing.Icon("Stopped_server.ico")
+                SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Stopped_server.ico")
                 SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Stopped"
                 SCContextMenu.MenuItems(0).Enabled = False
                 SCContextMenu.MenuItems(1).Enabled = False
                 SCContextMenu.MenuItems(2).Enabled = False
                 SCContextMenu.MenuItems(3).Enabled = True
             Case ServiceProcess.ServiceControllerStatus.StartPending
-                SCNotifyIcon.Icon = New System.Drawing.Icon("Paused_server.ico")
-                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Paused"
+                SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Paused_server.ico")
+                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Start Pending"
                 SCContextMenu.MenuItems(0).Enabled = False
                 SCContextMenu.MenuItems(1).Enabled = False
                 SCContextMenu.MenuItems(2).Enabled = False
                 SCContextMenu.MenuItems(3).Enabled = False
             Case ServiceProcess.ServiceControllerStatus.StopPending
-                SCNotifyIcon.Icon = New System.Drawing.Icon("Paused_server.ico")
-                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Paused"
+                SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Paused_server.ico")
+                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Stop Pending"
                 SCContextMenu.MenuItems(0).Enabled = False
                 SCContextMenu.MenuItems(1).Enabled = False
                 SCContextMenu.MenuItems(2).Enabled = False
                 SCContextMenu.MenuItems(3).Enabled = False
             Case ServiceProcess.ServiceControllerStatus.ContinuePending
-                SCNotifyIcon.Icon = New System.Drawing.Icon("Paused_server.ico")
-                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Paused"
+                SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Paused_server.ico")
+                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Continue Pending"
                 SCContextMenu.MenuItems(0).Enabled = False
                 SCContextMenu.MenuItems(1).Enabled = False
                 SCContextMenu.MenuItems(2).Enabled = False
                 SCContextMenu.MenuItems(3).Enabled = False
             Case ServiceProcess.ServiceControllerStatus.PausePending
-                SCNotifyIcon.Icon = New System.Drawing.Icon("Paused_server.ico")
-                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Paused"
+                SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Paused_server.ico")
+                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Pause Pending"
                 SCContextMenu.MenuItems(0).Enabled = False
                 SCContextMenu.MenuItems(1).Enabled = False
                 SCContextMenu.MenuItems(2).Enabled = False
                 SCContextMenu.MenuItems(3).Enabled = False
         End Select
+        ' Each tick loads the state's icon anew; the one it replaces is no longer shown.
+        If oldIcon IsNot Nothing Then oldIcon.Dispose()
 
         ' This runs after the Select so it overrides Pause and Continue for services that cannot
         ' pause, whatever their state.

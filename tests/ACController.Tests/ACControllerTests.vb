@@ -87,6 +87,19 @@ Public Class ACControllerTests
     End Sub
 
     <Fact>
+    Public Sub StartedFromAnotherFolderItShowsTheService()
+        Ensure(ServiceControllerStatus.Running)
+        Using program = Process.Start(New ProcessStartInfo("mono", Path.Combine(ServiceHost.Folder, "ACController.exe")) With {.UseShellExecute = False, .WorkingDirectory = Path.GetTempPath()})
+            Try
+                ' Its first tick, 5 seconds in, loads the icon.
+                Assert.False(program.WaitForExit(10000))
+            Finally
+                program.Kill()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ASecondCopyEndsItself()
         Dim start = Function() Process.Start(New ProcessStartInfo("mono", "ACController.exe") With {.UseShellExecute = False, .WorkingDirectory = ServiceHost.Folder})
         Using first = start()
