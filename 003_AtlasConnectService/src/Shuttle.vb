@@ -913,7 +913,6 @@ Public Class Shuttle
             Exit Sub
         End If
 
-        Dim flagSet As Boolean = False
         Try
             mTimerCompressBeforePush.Stop()
 
@@ -935,7 +934,6 @@ Public Class Shuttle
             ' compression and waits for the next interval.
             If CyveLor.Utils.GetCompressServiceState(m_ShuttleConfig.SectionName) = 0 Then
                 CyveLor.Utils.SetCompressServiceState(m_ShuttleConfig.SectionName, 1)
-                flagSet = True
 
                 m_ShuttleConfig.CompressTraceSource.TraceEvent(TraceEventType.Information, 10021703, "Start calling method CompressBeforePush;Push Directory:" & m_ShuttleConfig.PushDirectory)
 
@@ -955,9 +953,8 @@ Public Class Shuttle
 
         Finally
             ' Resetting to 0 here means an exception inside CompressBeforePush cannot leave the
-            ' section marked busy and block every later tick. Only the tick that set the flag
-            ' clears it, so another's compression is not cut short.
-            If flagSet Then CyveLor.Utils.SetCompressServiceState(m_ShuttleConfig.SectionName, 0)
+            ' section marked busy and block every later tick.
+            CyveLor.Utils.SetCompressServiceState(m_ShuttleConfig.SectionName, 0)
             If m_ShuttleConfig.TransExcepMode Or m_ShuttleConfig.DebugMode Then
                 localParams = New CyveLor.LogLocalParams("End mTimerCompressBeforePush_Elapsed: " & ACCompressServiceName, Nothing, CyveLor.Utils.LogTypes.ShuttleLog, CyveLor.Utils.FileTransferMode.Push, "", "", "", 0, CyveLor.Utils.Event_Code.AtlasConnect_Activities, CyveLor.Utils.Severity_Level.Warn)
                 CyveLor.Utils.WriteToALog(localParams, shuttleParams, 2000)
