@@ -266,13 +266,7 @@ Public Class ConfigurationFormTests
         Dim users = Function() XDocument.Load(ServiceConfigFile).Root.Element("Users").Elements("User")
         Using zalvetor As New ZalveTorProgram
             Dim form = zalvetor.Driver
-            Dim logIn = Sub(name As String, password As String)
-                            form.Open("UserLogin", "ManualTest")
-                            form.SetValue("UserLogin", "txtUserName", name)
-                            form.SetValue("UserLogin", "txtPassword", password)
-                            form.Click("UserLogin", "btnLogin")
-                        End Sub
-            logIn("admin", "admin1")
+            LogIn(form, "admin", "admin1")
             form.Open("ManageUsers", "ManualTest", "admin")
             form.Click("ManageUsers", "btnNewUser")
             form.SetValue("ManageUsers", "txtUserName", "clerk")
@@ -282,7 +276,7 @@ Public Class ConfigurationFormTests
             form.SetValue("ManageUsers", "txtPassword", "clerk2")
             form.Click("ManageUsers", "btnSaveUser")
             Assert.Equal(Encryption.ComputeHash("clerk2"), users().Single(Function(u) u.<UserName>.Value = Encryption.Encrypt("clerk")).<Password>.Value)
-            logIn("clerk", "clerk2")
+            LogIn(form, "clerk", "clerk2")
             Assert.True(Server.WaitFor(Function() Not form.IsOpen("UserLogin"), 10))
             Assert.Equal("Successfully created the User." & vbLf & "Successfully edited the User.", form.TakeMessages())
 
@@ -290,7 +284,7 @@ Public Class ConfigurationFormTests
             form.SetValue("ManageUsers", "txtPassword", "clerk2")
             form.Click("ManageUsers", "btnSaveUser")
             Assert.Equal(Encryption.Encrypt("clerkN"), users().Single(Function(u) u.<UserName>.Value = Encryption.Encrypt("clerk")).<ISActive>.Value)
-            logIn("clerk", "clerk2")
+            LogIn(form, "clerk", "clerk2")
             Assert.Equal("Successfully edited the User." & vbLf & "Login unsuccessful. Please enter valid User Name and Password.", form.TakeMessages())
             form.Close("UserLogin")
 
@@ -318,18 +312,12 @@ Public Class ConfigurationFormTests
         Try
             Using zalvetor As New ZalveTorProgram
                 Dim form = zalvetor.Driver
-                Dim logIn = Sub(name As String, password As String)
-                                form.Open("UserLogin", "ManualTest")
-                                form.SetValue("UserLogin", "txtUserName", name)
-                                form.SetValue("UserLogin", "txtPassword", password)
-                                form.Click("UserLogin", "btnLogin")
-                            End Sub
-                logIn("ad^min", "admin1")
+                LogIn(form, "ad^min", "admin1")
                 Assert.Equal("Login unsuccessful. Please enter valid User Name and Password.", form.TakeMessages())
                 form.Close("UserLogin")
                 Assert.Single(File.ReadAllLines(log))
                 File.AppendAllLines(log, entries(Date.Today.ToString("MM\/dd\/yyyy")))
-                logIn("admin", "admin1")
+                LogIn(form, "admin", "admin1")
                 Assert.True(Server.WaitFor(Function() Not form.IsOpen("UserLogin"), 10))
                 Assert.Equal("", form.TakeMessages())
             End Using
@@ -438,6 +426,13 @@ Public Class ConfigurationFormTests
     End Sub
 
     ''' <summary>The running service's process id from its lock file, or "".</summary>
+    Private Shared Sub LogIn(form As FormDriver, name As String, password As String)
+        form.Open("UserLogin", "ManualTest")
+        form.SetValue("UserLogin", "txtUserName", name)
+        form.SetValue("UserLogin", "txtPassword", password)
+        form.Click("UserLogin", "btnLogin")
+    End Sub
+
     Private Shared Function ServiceId() As String
         Dim lockFile = Path.Combine(ZalveTorProgram.Folder, "AtlasConnectService.lock")
         Return If(File.Exists(lockFile), File.ReadAllText(lockFile).Trim(), "")
