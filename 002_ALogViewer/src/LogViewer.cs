@@ -182,7 +182,7 @@ namespace ALogViewer
             return EventCodeString;
         }
 
-        public string BuildStuttleString()
+        public string BuildShuttleString()
         {
             string ShuttleString = string.Empty;
             if (txtShuttleNames.Text.ToString().Trim().Length > 0)
@@ -224,7 +224,7 @@ namespace ALogViewer
                 {
                     transfermode = this.comTransferMode.SelectedItem.ToString();
                 }
-                string shuttle = BuildStuttleString();
+                string shuttle = BuildShuttleString();
                 string eventcode = BuildEventCodeString();
 
                 DataView tempView = dtlgtemp.DefaultView;
