@@ -42,8 +42,7 @@ namespace ALogViewer
                 // and any other code paints the row white.
                 if (this.DataGridViewFileLog.Columns[e.ColumnIndex].Name.ToUpper() == "EVENTCODE")
                 {
-                    string columnvalue = e.Value.ToString().ToUpper();
-                    switch (columnvalue)
+                    switch (e.Value.ToString().ToUpper())
                     {
                         case "INFORMATION":
                             // Colours are read from the swatch boxes' BackColor, so a colour
@@ -116,11 +115,10 @@ namespace ALogViewer
             }
             // Reads LogColumnTypes from logArguments, so ShowLogs must have filled it before this
             // runs.
-            string logColumnTypes = logArguments.LogColumnTypes;
             // LOGCOLUMNTYPES has one comma-separated entry per grid column, in column order, each
             // written as type{format}; for example, "datetime{MM/dd/yyyy HH:mm:ss}" gives type
             // "datetime" and format "MM/dd/yyyy HH:mm:ss".
-            string[] logCols=  logColumnTypes.Split(Convert.ToChar(","));
+            string[] logCols=  logArguments.LogColumnTypes.Split(Convert.ToChar(","));
             for (int ij = 0; ij < this.DataGridViewFileLog.ColumnCount; ij++)
             {
                 string col = logCols[ij].Trim();                
@@ -210,8 +208,7 @@ namespace ALogViewer
 
         public DataTable FilterData()
         {
-            FileLogData fData = new FileLogData();
-            DataTable dtlgtemp = fData.FileLogDataTable(logArguments);//Gets logs based on date range
+            DataTable dtlgtemp = new FileLogData().FileLogDataTable(logArguments);//Gets logs based on date range
             if (dtlgtemp.Rows.Count > 0)
             {
                 string severity = string.Empty;
