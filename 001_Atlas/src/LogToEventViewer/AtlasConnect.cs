@@ -13,7 +13,7 @@ namespace Atlas.LogToEventViewer
     internal sealed class AtlasConnect : LogToEventViewerHelper, ILogToEventViewerBehavior
     {
         private ACEntity acEntity = null;
-        private string Delimitter = "\r\n";
+        private string Delimiter = "\r\n";
         public bool Log(LogEntity entity)
         {
             try
@@ -28,22 +28,22 @@ namespace Atlas.LogToEventViewer
                 // is printed as MM/dd/yyyy HH:mm:ss:fff, with a colon before the milliseconds.
                 string message = Convert.ToString(this.acEntity.Message)
                                  + "\r\n\r\nLogTime: " + string.Format("{0:MM/dd/yyyy HH:mm:ss:fff}", this.acEntity.LogTime)
-                                 + this.Delimitter + "TimeZone: " + this.acEntity.TimeZone
-                                 + this.Delimitter + "EventCode: " + this.acEntity.EventCode
-                                 + this.Delimitter + "Severity: " + this.acEntity.Severity
-                                 + this.Delimitter + "Shuttle: " + this.acEntity.Shuttle
-                                 + this.Delimitter + "TransferMode: " + this.acEntity.TransferMode
-                                 + this.Delimitter + "ProcessName: " + this.acEntity.ProcessName
-                                 + this.Delimitter + "\r\nSystem Info:-"
-                                 + this.Delimitter + "Computer Name: " + this.acEntity.ComputerName
-                                 + this.Delimitter + "IP Address: " + this.acEntity.IPAddress
-                                 + this.Delimitter + "Manufacturer: " + this.acEntity.Manufacturer
-                                 + this.Delimitter + "Model: " + this.acEntity.Model
-                                 + this.Delimitter + "OS Name: " + this.acEntity.OSName
-                                 + this.Delimitter + "OS Version: " + this.acEntity.OSVersion
-                                 + this.Delimitter + "System Type: " + this.acEntity.SystemType
-                                 + this.Delimitter + "Total Physical Memory: " + this.acEntity.TotalPhysicalMemory
-                                 + this.Delimitter + "Windows Directory: " + this.acEntity.WindowsDirectory;
+                                 + this.Delimiter + "TimeZone: " + this.acEntity.TimeZone
+                                 + this.Delimiter + "EventCode: " + this.acEntity.EventCode
+                                 + this.Delimiter + "Severity: " + this.acEntity.Severity
+                                 + this.Delimiter + "Shuttle: " + this.acEntity.Shuttle
+                                 + this.Delimiter + "TransferMode: " + this.acEntity.TransferMode
+                                 + this.Delimiter + "ProcessName: " + this.acEntity.ProcessName
+                                 + this.Delimiter + "\r\nSystem Info:-"
+                                 + this.Delimiter + "Computer Name: " + this.acEntity.ComputerName
+                                 + this.Delimiter + "IP Address: " + this.acEntity.IPAddress
+                                 + this.Delimiter + "Manufacturer: " + this.acEntity.Manufacturer
+                                 + this.Delimiter + "Model: " + this.acEntity.Model
+                                 + this.Delimiter + "OS Name: " + this.acEntity.OSName
+                                 + this.Delimiter + "OS Version: " + this.acEntity.OSVersion
+                                 + this.Delimiter + "System Type: " + this.acEntity.SystemType
+                                 + this.Delimiter + "Total Physical Memory: " + this.acEntity.TotalPhysicalMemory
+                                 + this.Delimiter + "Windows Directory: " + this.acEntity.WindowsDirectory;
 
                 // Event type and ID come from the outer entity's code, not from
                 // acEntity.EventCode.

@@ -18,7 +18,7 @@ namespace Atlas.LogToFile
         protected string BackupFileName { get; set; }
         protected string LogHeaderLine { get; set; }
         protected string LogMessageLine { get; set; }
-        protected string Delimitter = "\t";
+        protected string Delimiter = "\t";
 
         private string LogDirectory { get; set; }
         private string BkUpLogFileWhen { get; set; }
