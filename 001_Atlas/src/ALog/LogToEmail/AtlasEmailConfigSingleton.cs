@@ -118,11 +118,11 @@ namespace ALog.LogToEmail
                 else if (processName.StartsWith("AtlasConnect") || processName.StartsWith("AtlasCompressService") || processName.StartsWith("ACUpdateService"))
                 {
                     //Read from AtlasConnectService.exe.config
-                    System.Reflection.Assembly a = System.Reflection.Assembly.GetExecutingAssembly();
+                    System.Reflection.Assembly assembly = System.Reflection.Assembly.GetExecutingAssembly();
                     // The path is taken from the folder of the assembly holding this code, so the
                     // config file must sit beside that assembly.
-                    qPath = a.Location.Substring(0, a.Location.LastIndexOf("\\"));
-                    a = null;
+                    qPath = assembly.Location.Substring(0, assembly.Location.LastIndexOf("\\"));
+                    assembly = null;
                     doc = new XmlDocument();
                     doc.Load(qPath + "\\AtlasConnectService.exe.config");
                 }
