@@ -25,8 +25,7 @@ namespace Atlas.Common
                 // The file is read again from disk on every property access, so edits to
                 // ALog.config apply on the next read without a restart. A missing or malformed
                 // file throws out of every property.
-                string a = AppDomain.CurrentDomain.BaseDirectory + "ALog.config";
-                System.Xml.Linq.XDocument XmlFile = XDocument.Load(a);
+                System.Xml.Linq.XDocument XmlFile = XDocument.Load(AppDomain.CurrentDomain.BaseDirectory + "ALog.config");
 
                 // Only the first "add" element whose key matches exactly (case-sensitive) counts;
                 // later duplicates are ignored. An "add" element with no key attribute, or a

@@ -47,8 +47,7 @@ namespace Atlas.LogToEventViewer
 
                 // Event type and ID come from the outer entity's code, not from
                 // acEntity.EventCode.
-                bool ret = this.LogToEventViewer(entity.EventCode, entity.Severity, entity.Component, message);
-                return ret;
+                return this.LogToEventViewer(entity.EventCode, entity.Severity, entity.Component, message);
             }
             catch (Exception ex)
             {

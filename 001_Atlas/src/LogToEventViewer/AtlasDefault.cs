@@ -14,8 +14,7 @@ namespace Atlas.LogToEventViewer
             try
             {
                 this.EventSource = "ALog"; 
-                bool ret = this.LogToEventViewer(entity.EventCode, entity.Severity, entity.Component, Convert.ToString(entity.Message));
-                return ret;
+                return this.LogToEventViewer(entity.EventCode, entity.Severity, entity.Component, Convert.ToString(entity.Message));
             }
             catch(Exception ex)
             {

@@ -23,12 +23,9 @@ namespace Atlas.LogToSqlCe
 
                 string dataSourceString = dbDirectory + "\\" + this.SqlCeDbName;
 
-                string connectionString =
-                    "Data Source=" + dataSourceString +
+                return "Data Source=" + dataSourceString +
                     "; Password=" + this.SqlCeDbPassword +
                     "; Max Database Size = 4000; Temp File Max Size=512; Max Buffer Size = 4096; Default Lock Timeout = 10000";
-
-                return connectionString;
             }
             catch
             {
