@@ -58,11 +58,11 @@ namespace Atlas.Common
         {
             // Missing keys come back as string.Empty, never null, so callers must test for empty
             // rather than null.
-            get { return Convert.ToString(GetValueForKey("ServerURL")); }
+            get { return GetValueForKey("ServerURL"); }
         }
         public static string ServerNameSpace
         {
-            get { return Convert.ToString(GetValueForKey("ServerNameSpace")); }
+            get { return GetValueForKey("ServerNameSpace"); }
         }
 
         public static int LogLevel
@@ -75,18 +75,18 @@ namespace Atlas.Common
         }
         public static string LogFileName
         {
-            get { return Convert.ToString(GetValueForKey("LogFile")); }
+            get { return GetValueForKey("LogFile"); }
         }
         public static string LogDirectory
         {
-            get { return Convert.ToString(GetValueForKey("LogDirectory")); }
+            get { return GetValueForKey("LogDirectory"); }
         }
         public static string BkUpLogFileWhen
         {
             get
             {
                 string s = GetValueForKey("BkUpLogFileWhen");
-                return Convert.ToString(s != string.Empty ? s : "hour");
+                return s != string.Empty ? s : "hour";
             }
         }
         public static int BkUpLogFileCriteria
@@ -136,17 +136,17 @@ namespace Atlas.Common
         }
         public static string SMTPServer
         {
-            get { return Convert.ToString(GetValueForKey("SMTPServer")); }
+            get { return GetValueForKey("SMTPServer"); }
         }
         public static string[] EMail
         {
             // Splits on ';' without trimming or dropping blanks: "a@x;b@y;" gives three entries,
             // the last empty, and a missing key gives one empty entry.
-            get { return Convert.ToString(GetValueForKey("EMail")).Split(Convert.ToChar(";")); }
+            get { return GetValueForKey("EMail").Split(Convert.ToChar(";")); }
         }
         public static string FromEmail
         {
-            get { return Convert.ToString(GetValueForKey("SenderEMail")); }
+            get { return GetValueForKey("SenderEMail"); }
         }
         public static int EventViewerLogLevel
         {
@@ -168,7 +168,7 @@ namespace Atlas.Common
         }
         public static string LogToPortServerIP
         {
-            get { return Convert.ToString(GetValueForKey("LogToPortServerIP")); }
+            get { return GetValueForKey("LogToPortServerIP"); }
         }
         public static int LogToPortServerPort
         {
@@ -192,11 +192,11 @@ namespace Atlas.Common
         }
         public static string SqlCeDbName
         {
-            get { return Convert.ToString(GetValueForKey("SqlCeDbName")); }
+            get { return GetValueForKey("SqlCeDbName"); }
         }
         public static string SqlCeDbPwd
         {
-            get { return Convert.ToString(GetValueForKey("SqlCeDbPwd")); }
+            get { return GetValueForKey("SqlCeDbPwd"); }
         }
 
         public static int AutoDeleteSqlRecordsOlderThan

@@ -26,7 +26,7 @@ namespace Atlas.LogToEventViewer
                 this.EventSource = this.acEntity.ProcessName;
                 // The client's text comes first, followed by CRLF-separated context lines. LogTime
                 // is printed as MM/dd/yyyy HH:mm:ss:fff, with a colon before the milliseconds.
-                string message = Convert.ToString(this.acEntity.Message)
+                string message = this.acEntity.Message
                                  + "\r\n\r\nLogTime: " + string.Format("{0:MM/dd/yyyy HH:mm:ss:fff}", this.acEntity.LogTime)
                                  + this.Delimiter + "TimeZone: " + this.acEntity.TimeZone
                                  + this.Delimiter + "EventCode: " + this.acEntity.EventCode
@@ -53,7 +53,7 @@ namespace Atlas.LogToEventViewer
             {
                 // Failures, including a Message that is not an ACEntity, go to the event log under
                 // the "ALog" source and are returned as false.
-                Helper.EventLogging("Atlas.LogToEventViewer notification exception:\r\n" + ex.Message + "\r\n" + ex.StackTrace + "\r\n\r\nLog Message: " + Convert.ToString(this.acEntity == null ? null : this.acEntity.Message));
+                Helper.EventLogging("Atlas.LogToEventViewer notification exception:\r\n" + ex.Message + "\r\n" + ex.StackTrace + "\r\n\r\nLog Message: " + (this.acEntity == null ? null : this.acEntity.Message));
                 return false;
             }
         }
