@@ -277,14 +277,14 @@ namespace Atlas.LogToFile
                 switch (backupLogMode)
                 {
                     case BackUpLog_Mode.DeleteOnParam:
-                        string[] GetFileList = null;
-                        GetFileList = Directory.GetFiles(Path.GetFullPath(Path.GetDirectoryName(fileName)), BackupGetFileSearchPattern);
+                        string[] backupFilePaths = null;
+                        backupFilePaths = Directory.GetFiles(Path.GetFullPath(Path.GetDirectoryName(fileName)), BackupGetFileSearchPattern);
 
-                        int totalFiles = GetFileList.Length;
-                        FileInfo[] info = new FileInfo[GetFileList.Length];
-                        for (int i = 0; i < GetFileList.Length; i++)
+                        int totalFiles = backupFilePaths.Length;
+                        FileInfo[] info = new FileInfo[backupFilePaths.Length];
+                        for (int i = 0; i < backupFilePaths.Length; i++)
                         {
-                            info[i] = new System.IO.FileInfo(GetFileList[i]);
+                            info[i] = new System.IO.FileInfo(backupFilePaths[i]);
                         }
                         if (this.AutoDeleteFilesOlderThan > 0)
                         {
