@@ -179,8 +179,7 @@ Partial Public Class AtlasAutoUpdate
                         Throw New Exception("Day value (" & weekMonthDay & ") saved in configuration is wrong.")
                     End If
 
-                    Dim dtTemp As DateTime = ValidateMonthDate(Date.Now.Date, weekMonthDay)
-                    dtCheck = dtTemp.Date + " " + updateTime
+                    dtCheck = ValidateMonthDate(Date.Now.Date, weekMonthDay).Date + " " + updateTime
                     If (dtCheck < Date.Now()) Then
                         dtCheck = dtCheck.AddMonths(1)
                     End If
@@ -209,12 +208,9 @@ Partial Public Class AtlasAutoUpdate
     End Function
 
     Private Shared Sub AddProxySettings(ByRef webService As AtlasConnect.FileTransfer)
-        Dim webProxy As System.Net.IWebProxy
-
         Try
             If (defaultProxy = "True") Then
-                webProxy = System.Net.WebRequest.DefaultWebProxy
-                webService.Proxy = webProxy
+                webService.Proxy = System.Net.WebRequest.DefaultWebProxy
             ElseIf (manualProxy = "True") Then
                 If proxyAddress.ToLower.StartsWith("http") Then
 
@@ -286,8 +282,7 @@ Partial Public Class AtlasAutoUpdate
                 ElseIf udtKey = "PROXY_PASSWORD" Then
                     proxyPassword = udtNode.Attributes("value").Value.ToString()
                 ElseIf udtKey = "EXCEPTION_EMAIL_TO_LIST" Then
-                    Dim strEmailToList As String = udtNode.Attributes("value").Value
-                    emailToList = strEmailToList.Split(CType(",", Char))
+                    emailToList = udtNode.Attributes("value").Value.Split(CType(",", Char))
                 ElseIf udtKey = "EXCEPTION_EMAIL_FROM" Then
                     emailFrom = udtNode.Attributes("value").Value
                 ElseIf udtKey = "EXCEPTION_EMAIL_SERVER" Then
