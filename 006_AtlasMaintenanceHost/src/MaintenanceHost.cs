@@ -41,7 +41,7 @@ namespace AtlasMaintenanceHost
             {
                 try
                 {
-                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(ex.Message + Utils.GetExceptionString(ex), "19010101", applicationPath);
+                    MaintenanceHelper.WriteMaintenanceTraceLogsToFile(ex.Message + Utils.GetExceptionString(ex), "19010101", applicationPath);
                 }
                 catch (Exception exep)
                 {
@@ -65,12 +65,12 @@ namespace AtlasMaintenanceHost
             TaskClientUpdate updateTask = new TaskClientUpdate(serviceConfiguration);
             Action doUpdateTask = () => { updateTask.MaintenanceCheck(); };
             taskFactory.EnlistTask(doUpdateTask, updateScheduleCheckInterval, cancellationTokenSource.Token);
-            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Started task MaintenanceCheck; Scheduled interval is :" + updateScheduleCheckInterval, "19010302", applicationPath);
+            MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Started task MaintenanceCheck; Scheduled interval is :" + updateScheduleCheckInterval, "19010302", applicationPath);
 
             TaskHouseKeeping houseKeeping = new TaskHouseKeeping();
             Action doClenaUpTask = () => { houseKeeping.CleanUp(); };
             taskFactory.EnlistTask(doClenaUpTask, cleanUpCheckInterval, cancellationTokenSource.Token);
-            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Started task CleanUp; Scheduled interval is :" + cleanUpCheckInterval, "19010303", applicationPath);
+            MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Started task CleanUp; Scheduled interval is :" + cleanUpCheckInterval, "19010303", applicationPath);
         }
     }
 }

@@ -33,7 +33,7 @@ namespace AtlasMaintenanceHost
             serviceConfig = serviceConfiguration;
             apiProxy = new UpdateApi(serviceConfiguration);
             clienAuthData = new ClientAuthData();
-            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Client service name : " + serviceConfig.ACClientServiceName + ";" +
+            MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Client service name : " + serviceConfig.ACClientServiceName + ";" +
                 "Client version : "+ serviceConfig.ACClientVersion + ";" +
                 "AutoUpdate url : " + serviceConfig.AutoUpdateURL, "19020101", applicationPath);
         }
@@ -50,7 +50,7 @@ namespace AtlasMaintenanceHost
             {
                 try
                 {
-                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(Utils.GetExceptionString(ex), "19010101", applicationPath);
+                    MaintenanceHelper.WriteMaintenanceTraceLogsToFile(Utils.GetExceptionString(ex), "19010101", applicationPath);
                 }
                 catch (Exception exep)
                 {
@@ -68,11 +68,11 @@ namespace AtlasMaintenanceHost
             if (!isClientInfoUpdated)
             {
                 ClientSystemInfoData clientInfo = new ClientSystemInfoData();
-                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("isClientInfoUpdated is : " + isClientInfoUpdated.ToString(), "19020302", applicationPath);
+                MaintenanceHelper.WriteMaintenanceTraceLogsToFile("isClientInfoUpdated is : " + isClientInfoUpdated.ToString(), "19020302", applicationPath);
                 if (apiProxy.SendClientSystemInfoToServer(clientInfo))
                 {
                     isClientInfoUpdated = true;
-                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("isClientInfoUpdated : " + isClientInfoUpdated.ToString(), "19020303", applicationPath);
+                    MaintenanceHelper.WriteMaintenanceTraceLogsToFile("isClientInfoUpdated : " + isClientInfoUpdated.ToString(), "19020303", applicationPath);
                 }
                 clientInfo = null;
             }
@@ -85,7 +85,7 @@ namespace AtlasMaintenanceHost
                 AutoUpdateStatusData autoUpdateStatus = new AutoUpdateStatusData();
                 if (File.Exists(applicationPath + @"\Logs\Update\AutoUpdateLogs.log"))
                 {
-                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Sending log file: " + applicationPath + @"\Logs\Update\AutoUpdateLogs.log" + " to server", "19020402", applicationPath);
+                    MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Sending log file: " + applicationPath + @"\Logs\Update\AutoUpdateLogs.log" + " to server", "19020402", applicationPath);
                     autoUpdateStatus.CancelledBy = string.Empty;
                     string updateLog = File.ReadAllText(applicationPath + @"\Logs\Update\AutoUpdateLogs.log");
                     autoUpdateStatus.UpdateLog = updateLog;
@@ -107,7 +107,7 @@ namespace AtlasMaintenanceHost
                     }
 
                     File.Move(applicationPath + @"\Logs\Update\AutoUpdateLogs.log", applicationPath + @"\Logs\Update\AutoUpdateLogs_" + System.DateTime.Now.ToString("yyyyMMdd_HHmm") + ".log");
-                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("AutoUpdateLogs.log has been renamed from " + applicationPath + @"\Logs\Update\AutoUpdateLogs.log to " + applicationPath + @"\Logs\Update\AutoUpdateLogs_" + System.DateTime.Now.ToString("yyyyMMdd_HHmm") + ".log", "19020403", applicationPath);
+                    MaintenanceHelper.WriteMaintenanceTraceLogsToFile("AutoUpdateLogs.log has been renamed from " + applicationPath + @"\Logs\Update\AutoUpdateLogs.log to " + applicationPath + @"\Logs\Update\AutoUpdateLogs_" + System.DateTime.Now.ToString("yyyyMMdd_HHmm") + ".log", "19020403", applicationPath);
                 }
                 autoUpdateStatus = null;
                 isAutoUpdateStatusSendToServer = false;
@@ -154,8 +154,8 @@ namespace AtlasMaintenanceHost
 
                 if (isPreRequisiteMet)
                 {
-                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("ScheduledUpdateTime : " + updateSchedule.ScheduledUpdateTime + " Framework prerequisite: " + updateSchedule.FrameworkPrerequisite, "19020602", applicationPath);
-                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Framework prerequisite check success.", "19020603", applicationPath);
+                    MaintenanceHelper.WriteMaintenanceTraceLogsToFile("ScheduledUpdateTime : " + updateSchedule.ScheduledUpdateTime + " Framework prerequisite: " + updateSchedule.FrameworkPrerequisite, "19020602", applicationPath);
+                    MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Framework prerequisite check success.", "19020603", applicationPath);
                     prerequisiteLog.AppendLine("Framework prerequisite check successful.");
                     isPreRequisiteMet = CheckFreeDiskSpace(ref prerequisiteLog);
                 }
@@ -164,17 +164,17 @@ namespace AtlasMaintenanceHost
                 {
                     if (isPreUpdateCheck)
                     {
-                        MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(prerequisiteLog.ToString() ,applicationPath);
+                        MaintenanceHelper.WriteMaintenanceUpdateLogsToFile(prerequisiteLog.ToString() ,applicationPath);
                     }
                     else
                     {
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Prerequisite check failed. Cancelling the autoupdate schedule in server.", "19020604", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Prerequisite check failed. Cancelling the autoupdate schedule in server.", "19020604", applicationPath);
                         AutoUpdateStatusData autoUpdateStatus = new AutoUpdateStatusData();
                         autoUpdateStatus.CancelledBy = "System";
                         autoUpdateStatus.ClientUpdateStatus = false;
                         autoUpdateStatus.UpdateLog = prerequisiteLog.ToString();
                         apiProxy.SendAutoUpdateStatusToServer(autoUpdateStatus);
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Cancelled the autoupdate schedule in server.", "19020605", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Cancelled the autoupdate schedule in server.", "19020605", applicationPath);
                     }
                     updateSchedule = null;
                 }
@@ -182,7 +182,7 @@ namespace AtlasMaintenanceHost
             else
             {
                 scheduleCancellationToken.Cancel();
-                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Cancelled internal update schedule.", "19020606", applicationPath);
+                MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Cancelled internal update schedule.", "19020606", applicationPath);
                 updateSchedule = null;
             }
             return updateSchedule;
@@ -195,13 +195,13 @@ namespace AtlasMaintenanceHost
 
             if (freeDiskSpaceInMB > 100)
             {
-                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Disk free space check successful; Free space: " + freeDiskSpaceInMB + " MB", "19020605", applicationPath);
+                MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Disk free space check successful; Free space: " + freeDiskSpaceInMB + " MB", "19020605", applicationPath);
                 prerequisiteLog.AppendLine("Disk free space check successful; Free space: " + freeDiskSpaceInMB + " MB");
                 return true;
             }
             else
             {
-                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Disk free space check Failed.Minimum free space required is 100 MB; Free space: " + freeDiskSpaceInMB + " MB", "19020605", applicationPath);
+                MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Disk free space check Failed.Minimum free space required is 100 MB; Free space: " + freeDiskSpaceInMB + " MB", "19020605", applicationPath);
                 prerequisiteLog.AppendLine("Disk free space check Failed. Minimum free space required is 100 MB; Free space: " + freeDiskSpaceInMB + " MB");
                 return false;
             }
@@ -217,19 +217,19 @@ namespace AtlasMaintenanceHost
 
             if (timeToGo < TimeSpan.Zero)
             {
-                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Time already passed.", "19020702", applicationPath);
+                MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Time already passed.", "19020702", applicationPath);
                 AutoUpdateStatusData autoUpdateStatus = new AutoUpdateStatusData();
                 autoUpdateStatus.CancelledBy = "System";
                 autoUpdateStatus.ClientUpdateStatus = false;
                 autoUpdateStatus.UpdateLog = "Time already passed;Scheduled time : " + updateScheduleToDisplay + ";Current time :" + current;
                 apiProxy.SendAutoUpdateStatusToServer(autoUpdateStatus);
-                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Cancelled the autoupdate schedule in server.", "19020703", applicationPath);
+                MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Cancelled the autoupdate schedule in server.", "19020703", applicationPath);
                 return;
             }
             scheduleCancellationToken.Cancel();
             scheduleCancellationToken = new CancellationTokenSource();
             Task.Delay(timeToGo).ContinueWith(x => { action(); }, scheduleCancellationToken.Token);
-            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Update will trigger in " + timeToGo.ToString(), "19020704", applicationPath);
+            MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Update will trigger in " + timeToGo.ToString(), "19020704", applicationPath);
         }
 
         public void ExecuteUpdate()
@@ -262,7 +262,7 @@ namespace AtlasMaintenanceHost
                             }
                             else
                             {
-                                MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(Utils.GetExceptionString(ex), applicationPath);
+                                MaintenanceHelper.WriteMaintenanceUpdateLogsToFile(Utils.GetExceptionString(ex), applicationPath);
                                 retryCount++;
                                 Thread.Sleep(serviceConfig.LoopWaitTime);
                             }
@@ -274,7 +274,7 @@ namespace AtlasMaintenanceHost
             catch (Exception ex) when (!(ex is ThreadAbortException))
             {
                 isAutoUpdateStatusSendToServer = true;
-                MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(Utils.GetExceptionString(ex), applicationPath);
+                MaintenanceHelper.WriteMaintenanceUpdateLogsToFile(Utils.GetExceptionString(ex), applicationPath);
                 SendAutoUpdateLog();
                 throw;
             }
@@ -305,18 +305,18 @@ namespace AtlasMaintenanceHost
             {
                 File.Delete(filePath);
 
-                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(@"File exists. Deleted file : " + applicationPath + @"\" + fileName, "19020902", applicationPath);
-                MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(@"File exists. Deleted file : " + applicationPath + @"\" + fileName, applicationPath);
+                MaintenanceHelper.WriteMaintenanceTraceLogsToFile(@"File exists. Deleted file : " + applicationPath + @"\" + fileName, "19020902", applicationPath);
+                MaintenanceHelper.WriteMaintenanceUpdateLogsToFile(@"File exists. Deleted file : " + applicationPath + @"\" + fileName, applicationPath);
             }
 
             using (FileStream fileStream = new FileStream(filePath, FileMode.Create))
             {
-                MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(@"Started writing to zip file: " + applicationPath + @"\" + fileName, applicationPath);
-                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(@"Started writing to zip file: " + applicationPath + @"\" + fileName, "19020903", applicationPath);
+                MaintenanceHelper.WriteMaintenanceUpdateLogsToFile(@"Started writing to zip file: " + applicationPath + @"\" + fileName, applicationPath);
+                MaintenanceHelper.WriteMaintenanceTraceLogsToFile(@"Started writing to zip file: " + applicationPath + @"\" + fileName, "19020903", applicationPath);
                 fileStream.Write(fileAsBytes, 0, fileAsBytes.Length);
                 fileStream.Close();
-                MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile(@"Completed writing to zip file: " + applicationPath + @"\" + fileName, applicationPath);
-                MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(@"Completed writing to zip file: " + applicationPath + @"\" + fileName, "19020904", applicationPath);
+                MaintenanceHelper.WriteMaintenanceUpdateLogsToFile(@"Completed writing to zip file: " + applicationPath + @"\" + fileName, applicationPath);
+                MaintenanceHelper.WriteMaintenanceTraceLogsToFile(@"Completed writing to zip file: " + applicationPath + @"\" + fileName, "19020904", applicationPath);
             }
         }
 
@@ -354,8 +354,8 @@ namespace AtlasMaintenanceHost
                 "Expected Hash:" + updateFileData.FileHash + "; " +
                 "Original Hash:" + sha512Hash);
             }
-            MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile("Hash verification succeeded", applicationPath);
-            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Hash verification succeeded", "19021001", applicationPath);
+            MaintenanceHelper.WriteMaintenanceUpdateLogsToFile("Hash verification succeeded", applicationPath);
+            MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Hash verification succeeded", "19021001", applicationPath);
         }
 
         private void StartSelfUpdate(string updateFileName, string updateType)
@@ -367,11 +367,11 @@ namespace AtlasMaintenanceHost
             startInfo.RedirectStandardError = true;
             startInfo.WindowStyle = ProcessWindowStyle.Normal;
             startInfo.UseShellExecute = false;
-            MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile("Starting SelfUpdate. FileName: " + updateFileName + ";Update Type: " + updateType, applicationPath);
-            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Starting SelfUpdate. FileName: " + updateFileName + ";Update Type: " + updateType, "19021002", applicationPath);
+            MaintenanceHelper.WriteMaintenanceUpdateLogsToFile("Starting SelfUpdate. FileName: " + updateFileName + ";Update Type: " + updateType, applicationPath);
+            MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Starting SelfUpdate. FileName: " + updateFileName + ";Update Type: " + updateType, "19021002", applicationPath);
             Process.Start(startInfo).WaitForExit();
-            MaintenanaceHelper.WriteMaintenanceUpdateLogsToFile("AutoUpdate failed.", applicationPath);
-            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("AutoUpdate failed.", "19021003", applicationPath);
+            MaintenanceHelper.WriteMaintenanceUpdateLogsToFile("AutoUpdate failed.", applicationPath);
+            MaintenanceHelper.WriteMaintenanceTraceLogsToFile("AutoUpdate failed.", "19021003", applicationPath);
             isAutoUpdateStatusSendToServer = true;
             SendAutoUpdateLog();
         }

@@ -25,7 +25,7 @@ namespace AtlasMaintenanceHost
             }
             catch (Exception ex)
             {
-                MaintenanaceHelper.WriteHouseKeepingTraceLogsToFile(ex.Message + Utils.GetExceptionString(ex), "19010201", applicationPath);
+                MaintenanceHelper.WriteHouseKeepingTraceLogsToFile(ex.Message + Utils.GetExceptionString(ex), "19010201", applicationPath);
             }
         }
 
@@ -43,7 +43,7 @@ namespace AtlasMaintenanceHost
                     if (directory.CreationTime < DateTime.Now.AddDays(-30))
                     {
                         directory.Delete(true);
-                        MaintenanaceHelper.WriteHouseKeepingTraceLogsToFile(@"Deleted directory: " + directory.FullName, "19010201", applicationPath);
+                        MaintenanceHelper.WriteHouseKeepingTraceLogsToFile(@"Deleted directory: " + directory.FullName, "19010201", applicationPath);
                     }
                 }
             }
@@ -60,7 +60,7 @@ namespace AtlasMaintenanceHost
                 if (fileName.CreationTime < DateTime.Now.AddDays(-30))
                 {
                     fileName.Delete();
-                    MaintenanaceHelper.WriteHouseKeepingTraceLogsToFile(@"Deleted log file: " + fileName.FullName, "19010201", applicationPath);
+                    MaintenanceHelper.WriteHouseKeepingTraceLogsToFile(@"Deleted log file: " + fileName.FullName, "19010201", applicationPath);
                 }
             }
         }

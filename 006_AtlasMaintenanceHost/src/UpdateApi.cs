@@ -95,17 +95,17 @@ namespace AtlasMaintenanceHost
                         client.DefaultRequestHeaders.Accept.Clear();
                         client.DefaultRequestHeaders.Accept.Add(new MediaTypeWithQualityHeaderValue("application/json"));
 
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("<<Begin calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/SendClientSystemInfo" + ">>", "19030202", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("<<Begin calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/SendClientSystemInfo" + ">>", "19030202", applicationPath);
                         // .Result blocks the calling thread until the response arrives. A failure
                         // surfaces as an AggregateException, whose Message is what the credentials
                         // check inspects.
                         HttpResponseMessage response = client.PostAsJsonAsync("api/AutoUpdate/SendClientSystemInfo", clientData).Result;
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("<<End calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/SendClientSystemInfo" + ">>", "19030203", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("<<End calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/SendClientSystemInfo" + ">>", "19030203", applicationPath);
 
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Response SuccessStatusCode : " + response.IsSuccessStatusCode, "19030204", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Response SuccessStatusCode : " + response.IsSuccessStatusCode, "19030204", applicationPath);
                         if (response.IsSuccessStatusCode)
                         {
-                            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Exit SendClientSystemInfoToServer", "19030205", applicationPath);
+                            MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Exit SendClientSystemInfoToServer", "19030205", applicationPath);
                             success = true;
                         }
                         else
@@ -136,7 +136,7 @@ namespace AtlasMaintenanceHost
                         throw;
                     }
 
-                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(ex.Message + Utils.GetExceptionString(ex), "19020705", applicationPath);
+                    MaintenanceHelper.WriteMaintenanceTraceLogsToFile(ex.Message + Utils.GetExceptionString(ex), "19020705", applicationPath);
                     retryCount++;
                     // LoopWaitTime is in milliseconds and sets a fixed pause between attempts.
                     // With 6 attempts and 5000 ms, a caller can block for about 25 s of sleep,
@@ -171,17 +171,17 @@ namespace AtlasMaintenanceHost
                         client.DefaultRequestHeaders.Accept.Clear();
                         client.DefaultRequestHeaders.Accept.Add(new MediaTypeWithQualityHeaderValue("application/json"));
 
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("<<Begin calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/CheckUpdateSchedule" + ">>", "19030302", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("<<Begin calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/CheckUpdateSchedule" + ">>", "19030302", applicationPath);
                         HttpResponseMessage response = client.PostAsJsonAsync("api/AutoUpdate/CheckUpdateSchedule", clientAuthData).Result;
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("<<End calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/CheckUpdateSchedule" + ">>", "19030303", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("<<End calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/CheckUpdateSchedule" + ">>", "19030303", applicationPath);
 
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Response SuccessStatusCode : " + response.IsSuccessStatusCode, "19030304", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Response SuccessStatusCode : " + response.IsSuccessStatusCode, "19030304", applicationPath);
                         if (response.IsSuccessStatusCode)
                         {
                             // A body of the literal "null" deserializes to null, so the log line
                             // below then throws. That failure is retried like any other.
                             autoUpdateScheduleData = JsonConvert.DeserializeObject<AutoUpdateScheduleData>(response.Content.ReadAsStringAsync().Result);
-                            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Scheduled update time: " + autoUpdateScheduleData.ScheduledUpdateTime + "; Microsoft .NET Framework: " + autoUpdateScheduleData.FrameworkPrerequisite, "19030305", applicationPath);
+                            MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Scheduled update time: " + autoUpdateScheduleData.ScheduledUpdateTime + "; Microsoft .NET Framework: " + autoUpdateScheduleData.FrameworkPrerequisite, "19030305", applicationPath);
                         }
                         else
                         {
@@ -205,7 +205,7 @@ namespace AtlasMaintenanceHost
                         throw;
                     }
 
-                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(ex.Message + Utils.GetExceptionString(ex), "19030306", applicationPath);
+                    MaintenanceHelper.WriteMaintenanceTraceLogsToFile(ex.Message + Utils.GetExceptionString(ex), "19030306", applicationPath);
                     retryCount++;
                     System.Threading.Thread.Sleep(serviceConfig.LoopWaitTime);
                 }
@@ -238,14 +238,14 @@ namespace AtlasMaintenanceHost
                         client.DefaultRequestHeaders.Accept.Clear();
                         client.DefaultRequestHeaders.Accept.Add(new MediaTypeWithQualityHeaderValue("application/json"));
 
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("<<Begin calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/SendAutoUpdateLogs" + ">>", "19030402", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("<<Begin calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/SendAutoUpdateLogs" + ">>", "19030402", applicationPath);
                         HttpResponseMessage response = client.PostAsJsonAsync("api/AutoUpdate/SendAutoUpdateLogs", updateData).Result;
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("<<End calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/SendAutoUpdateLogs" + ">>", "19030403", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("<<End calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/SendAutoUpdateLogs" + ">>", "19030403", applicationPath);
 
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Response SuccessStatusCode : " + response.IsSuccessStatusCode, "19030404", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Response SuccessStatusCode : " + response.IsSuccessStatusCode, "19030404", applicationPath);
                         if (response.IsSuccessStatusCode)
                         {
-                            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Exit SendAutoUpdateStatusToServer", "19030405", applicationPath);
+                            MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Exit SendAutoUpdateStatusToServer", "19030405", applicationPath);
                             success = true;
                         }
                         else
@@ -270,7 +270,7 @@ namespace AtlasMaintenanceHost
                         throw;
                     }
 
-                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(ex.Message + Utils.GetExceptionString(ex), "19030406", applicationPath);
+                    MaintenanceHelper.WriteMaintenanceTraceLogsToFile(ex.Message + Utils.GetExceptionString(ex), "19030406", applicationPath);
                     retryCount++;
                     System.Threading.Thread.Sleep(serviceConfig.LoopWaitTime);
                 }
@@ -302,15 +302,15 @@ namespace AtlasMaintenanceHost
                         client.DefaultRequestHeaders.Accept.Clear();
                         client.DefaultRequestHeaders.Accept.Add(new MediaTypeWithQualityHeaderValue("application/json"));
 
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("<<Begin calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/GetUpdateFile" + ">>", "19030502", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("<<Begin calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/GetUpdateFile" + ">>", "19030502", applicationPath);
                         HttpResponseMessage response = client.PostAsJsonAsync("api/AutoUpdate/GetUpdateFile", clientAuthData).Result;
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("<<End calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/GetUpdateFile" + ">>", "19030503", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("<<End calling API: " + serviceConfig.AutoUpdateURL + "api/AutoUpdate/GetUpdateFile" + ">>", "19030503", applicationPath);
 
-                        MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Response SuccessStatusCode : " + response.IsSuccessStatusCode, "19030504", applicationPath);
+                        MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Response SuccessStatusCode : " + response.IsSuccessStatusCode, "19030504", applicationPath);
                         if (response.IsSuccessStatusCode)
                         {
                             updatedFileData = JsonConvert.DeserializeObject<UpdatedFileData>(response.Content.ReadAsStringAsync().Result);
-                            MaintenanaceHelper.WriteMaintenanceTraceLogsToFile("Update file name : " + updatedFileData.updateFileName + ";" + "Update type : " + updatedFileData.updateType, "19030505", applicationPath);
+                            MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Update file name : " + updatedFileData.updateFileName + ";" + "Update type : " + updatedFileData.updateType, "19030505", applicationPath);
                         }
                         else
                         {
@@ -334,7 +334,7 @@ namespace AtlasMaintenanceHost
                         throw;
                     }
 
-                    MaintenanaceHelper.WriteMaintenanceTraceLogsToFile(ex.Message + Utils.GetExceptionString(ex), "19030506", applicationPath);
+                    MaintenanceHelper.WriteMaintenanceTraceLogsToFile(ex.Message + Utils.GetExceptionString(ex), "19030506", applicationPath);
                     retryCount++;
                     System.Threading.Thread.Sleep(serviceConfig.LoopWaitTime);
                 }

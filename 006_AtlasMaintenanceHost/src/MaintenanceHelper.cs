@@ -2,7 +2,7 @@ using System;
 using System.IO;
 namespace AtlasMaintenanceHost
 {
-    class MaintenanaceHelper
+    class MaintenanceHelper
     {
         public static void WriteMaintenanceTraceLogsToFile(string message, string traceNumber, string applicationPath)
         {
