@@ -19,7 +19,7 @@ namespace AtlasMaintenanceHost
         private CancellationTokenSource scheduleCancellationToken;
         private IServiceConfig serviceConfig;
         private UpdateApi apiProxy;
-        private ClientAuthData clienAuthData;
+        private ClientAuthData clientAuthData;
         private DateTime scheduledUpdateTime;
         private bool isClientInfoUpdated;
         private bool isAutoUpdateExecutionInProgress;
@@ -32,7 +32,7 @@ namespace AtlasMaintenanceHost
             applicationPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
             serviceConfig = serviceConfiguration;
             apiProxy = new UpdateApi(serviceConfiguration);
-            clienAuthData = new ClientAuthData();
+            clientAuthData = new ClientAuthData();
             MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Client service name : " + serviceConfig.ACClientServiceName + ";" +
                 "Client version : "+ serviceConfig.ACClientVersion + ";" +
                 "AutoUpdate url : " + serviceConfig.AutoUpdateURL, "19020101", applicationPath);
@@ -138,7 +138,7 @@ namespace AtlasMaintenanceHost
             StringBuilder prerequisiteLog = new StringBuilder();
             Version currentFrameWorkVersion;
 
-            updateSchedule = apiProxy.GetUpdateScheduleAndPrerequisite(clienAuthData);
+            updateSchedule = apiProxy.GetUpdateScheduleAndPrerequisite(clientAuthData);
 
             if (updateSchedule.ScheduledUpdateTime != string.Empty)
             {
@@ -248,7 +248,7 @@ namespace AtlasMaintenanceHost
                     {
                         try
                         {
-                            UpdatedFileData updateFileData = apiProxy.GetUpdateFileFromServer(clienAuthData);
+                            UpdatedFileData updateFileData = apiProxy.GetUpdateFileFromServer(clientAuthData);
                             CreateZipFromByteArray(updateFileData.UpdateContentAsBase64, updateFileData.updateFileName);
                             HashVerifyZipFile(updateFileData);
                             StartSelfUpdate(updateFileData.updateFileName, updateFileData.updateType);
