@@ -68,8 +68,8 @@ namespace AtlasMaintenanceHost
             MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Started task MaintenanceCheck; Scheduled interval is :" + updateScheduleCheckInterval, "19010302", applicationPath);
 
             TaskHouseKeeping houseKeeping = new TaskHouseKeeping();
-            Action doClenaUpTask = () => { houseKeeping.CleanUp(); };
-            taskFactory.EnlistTask(doClenaUpTask, cleanUpCheckInterval, cancellationTokenSource.Token);
+            Action doCleanUpTask = () => { houseKeeping.CleanUp(); };
+            taskFactory.EnlistTask(doCleanUpTask, cleanUpCheckInterval, cancellationTokenSource.Token);
             MaintenanceHelper.WriteMaintenanceTraceLogsToFile("Started task CleanUp; Scheduled interval is :" + cleanUpCheckInterval, "19010303", applicationPath);
         }
     }
