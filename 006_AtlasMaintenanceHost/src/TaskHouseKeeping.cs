@@ -55,12 +55,12 @@ namespace AtlasMaintenanceHost
             var di = new DirectoryInfo(applicationPath + @"\" + @"Logs\Update");
 
 
-            foreach (var fileName in di.GetFiles())
+            foreach (var logFile in di.GetFiles())
             {
-                if (fileName.CreationTime < DateTime.Now.AddDays(-30))
+                if (logFile.CreationTime < DateTime.Now.AddDays(-30))
                 {
-                    fileName.Delete();
-                    MaintenanceHelper.WriteHouseKeepingTraceLogsToFile(@"Deleted log file: " + fileName.FullName, "19010201", applicationPath);
+                    logFile.Delete();
+                    MaintenanceHelper.WriteHouseKeepingTraceLogsToFile(@"Deleted log file: " + logFile.FullName, "19010201", applicationPath);
                 }
             }
         }
