@@ -136,10 +136,9 @@ namespace AtlasMaintenanceHost
                         {
                             if (!string.IsNullOrWhiteSpace(shuttle))
                             {
-                                var singleData = (from c in xDoc.Elements("configuration").Elements(shuttle.Trim()).Elements("add")
-                                                  where c.Attribute("key").Value == "URL"
-                                                  select c.Attribute("value").Value.Replace("/filetransfer.asmx", "").Trim()).First();
-                                shuttleURLList.Add(singleData);
+                                shuttleURLList.Add((from c in xDoc.Elements("configuration").Elements(shuttle.Trim()).Elements("add")
+                                                    where c.Attribute("key").Value == "URL"
+                                                    select c.Attribute("value").Value.Replace("/filetransfer.asmx", "").Trim()).First());
                             }
                         }
                         xDoc = null;
