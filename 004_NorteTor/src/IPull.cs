@@ -10,7 +10,7 @@ namespace NorteTor
     {
         event FileTransferEventHandler FilePulled;
 
-        void InitializeParmas(IServiceConfig serviceConf, ref IShuttleConfig shuttleConf, LogShuttleParams shuttleParams);
+        void InitializeParams(IServiceConfig serviceConf, ref IShuttleConfig shuttleConf, LogShuttleParams shuttleParams);
         bool GetChunk(string fileName, int chunkLoopCount, ref byte[] chunkArray, ref long remoteFileSize);
         bool VerifyHash(PullFileParams fileParams, int chunkLoopCount, byte[] chunkArray);
         bool PostPull(PullFileParams fileParams);

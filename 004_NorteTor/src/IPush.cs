@@ -11,7 +11,7 @@ namespace NorteTor
         event FileTransferEventHandler FilePushed;
         event FileChunkTransferEventHandler FileChunkPushed;
 
-        void InitializeParmas(IServiceConfig serviceConf, ref IShuttleConfig shuttleConf, LogShuttleParams shuttleParams);
+        void InitializeParams(IServiceConfig serviceConf, ref IShuttleConfig shuttleConf, LogShuttleParams shuttleParams);
         bool GetRemotePushDirectory();
         bool PushHeartBeat();
         string EncryptDecryptFile(string filePath);

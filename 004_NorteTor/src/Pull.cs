@@ -63,7 +63,7 @@ namespace NorteTor
 
             // The pull client must be initialised before any file is pulled, because the client
             // methods read the configs stored here.
-            pullClient.InitializeParmas(acServiceConfig,ref acShuttleConfig, shuttleParams);
+            pullClient.InitializeParams(acServiceConfig,ref acShuttleConfig, shuttleParams);
 
             // The result is ignored: low disk space is only logged and the pull still goes ahead.
             this.CheckFreeSpace();
@@ -203,7 +203,7 @@ namespace NorteTor
         /// </summary>
         public void ClientPullFile(IPull pullClient, string fileName)
         {
-            pullClient.InitializeParmas(acServiceConfig, ref acShuttleConfig, shuttleParams);
+            pullClient.InitializeParams(acServiceConfig, ref acShuttleConfig, shuttleParams);
             this.PullFile(pullClient,fileName);
         }
         /// <summary>

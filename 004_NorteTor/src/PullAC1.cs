@@ -29,7 +29,7 @@ namespace NorteTor
 
         public event FileTransferEventHandler FilePulled;
 
-        public void InitializeParmas(IServiceConfig serviceConf, ref IShuttleConfig shuttleConf, LogShuttleParams shuttleParams)
+        public void InitializeParams(IServiceConfig serviceConf, ref IShuttleConfig shuttleConf, LogShuttleParams shuttleParams)
         {
             this.acServiceConfig = serviceConf;
             this.acShuttleConfig = shuttleConf;

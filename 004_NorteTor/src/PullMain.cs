@@ -8,7 +8,7 @@ using NorteTor.Config;
 namespace NorteTor
 {
     /// <summary>
-    /// Default pull client. Configuration comes only from InitializeParmas, so every other member
+    /// Default pull client. Configuration comes only from InitializeParams, so every other member
     /// needs that call first.
     /// </summary>
     public class PullMain : IPull
@@ -34,7 +34,7 @@ namespace NorteTor
         public event FileTransferEventHandler FilePulled;
         #endregion Event Declaration
 
-        public void InitializeParmas(IServiceConfig serviceConf, ref IShuttleConfig shuttleConf, LogShuttleParams shuttleParams)
+        public void InitializeParams(IServiceConfig serviceConf, ref IShuttleConfig shuttleConf, LogShuttleParams shuttleParams)
         {
             acServiceConfig = serviceConf;
             acShuttleConfig = shuttleConf;

@@ -31,7 +31,7 @@ namespace NorteTor
         {
             this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Start, 14020201, "Enter:PushFiles");
 
-            pushClient.InitializeParmas(this.acServiceConfig, ref this.acShuttleConfig, this.shuttleParams);
+            pushClient.InitializeParams(this.acServiceConfig, ref this.acShuttleConfig, this.shuttleParams);
 
             string searchPttern = GetFileSearchPatttern();
 
@@ -69,7 +69,7 @@ namespace NorteTor
 
         public void ClientPushFile(IPush pushClient, string filePath)
         {
-            pushClient.InitializeParmas(this.acServiceConfig, ref this.acShuttleConfig, this.shuttleParams);
+            pushClient.InitializeParams(this.acServiceConfig, ref this.acShuttleConfig, this.shuttleParams);
 
             pushClient.GetRemotePushDirectory();
 
@@ -218,7 +218,7 @@ namespace NorteTor
         public event FileTransferEventHandler FilePushed;
         public event FileChunkTransferEventHandler FileChunkPushed;
 
-        public void InitializeParmas(IServiceConfig serviceConf, ref IShuttleConfig shuttleConf, LogShuttleParams shuttleParams)
+        public void InitializeParams(IServiceConfig serviceConf, ref IShuttleConfig shuttleConf, LogShuttleParams shuttleParams)
         {
             this.acServiceConfig = serviceConf;
             this.acShuttleConfig = shuttleConf;

@@ -18,7 +18,7 @@ namespace NorteTor
         IServiceConfig acServiceConfig;
         LogShuttleParams acShuttleParams;
         LogLocalParams acLocalParams;
-        public void InitializeParmas(IServiceConfig serviceConf, ref IShuttleConfig shuttleConf, LogShuttleParams shuttleParams)
+        public void InitializeParams(IServiceConfig serviceConf, ref IShuttleConfig shuttleConf, LogShuttleParams shuttleParams)
         {
             acServiceConfig = serviceConf;
             acShuttleConfig = shuttleConf;

@@ -166,7 +166,7 @@ namespace NorteTor.Tests
 
             var restarted = new PullAC1();
             IShuttleConfig config = shuttle;
-            restarted.InitializeParmas(service, ref config, new LogShuttleParams("acuser", "Main"));
+            restarted.InitializeParams(service, ref config, new LogShuttleParams("acuser", "Main"));
             restarted.CleanUp();
             Assert.Equal(new[] { "kept.csv" }, Pulled());
             Assert.Equal("second", File.ReadAllText(Path.Combine(pullFolder, "kept.csv")));
