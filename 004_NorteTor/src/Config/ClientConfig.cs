@@ -17,7 +17,7 @@ namespace NorteTor.Config
             // Proxy values are pre-filled from ZalveTor.exe.config beside the
             // executable, so the proxy getters return those values instead of the running
             // process's own app settings.
-            LoadPoxyValues();
+            LoadProxyValues();
 
         }
 
@@ -26,7 +26,7 @@ namespace NorteTor.Config
         /// missing appSettings element throws here, so the constructor fails. Keys not listed below
         /// are ignored, and a repeated key keeps its last value.
         /// </summary>
-        private void LoadPoxyValues()
+        private void LoadProxyValues()
         {
             string appConfigFile = AppDomain.CurrentDomain.BaseDirectory + "\\ZalveTor.exe.config";
             var xDoc = new XmlDocument();

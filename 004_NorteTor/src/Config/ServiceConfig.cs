@@ -168,13 +168,13 @@ namespace NorteTor.Config
             // The proxy fields are filled here from the file read directly, before any getter
             // runs, so the getters only fall back to ConfigurationManager for proxy keys absent
             // from that file.
-            this.LoadPoxyValues();
+            this.LoadProxyValues();
         }
 
         /// <summary>
-        /// Loads the poxy values.
+        /// Loads the proxy values.
         /// </summary>
-        private void LoadPoxyValues()
+        private void LoadProxyValues()
         {
             // The path is built from the AppDomain base directory, not from ConfigurationManager,
             // so this always reads AtlasConnectService.exe.config beside the running assembly even
