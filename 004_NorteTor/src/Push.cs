@@ -33,9 +33,9 @@ namespace NorteTor
 
             pushClient.InitializeParams(this.acServiceConfig, ref this.acShuttleConfig, this.shuttleParams);
 
-            string searchPttern = GetFileSearchPatttern();
+            string searchPattern = GetFileSearchPattern();
 
-            string[] filePathsForPush = GetFileList(searchPttern); // Searches the directory, sorts and gets list of files for push 
+            string[] filePathsForPush = GetFileList(searchPattern); // Searches the directory, sorts and gets list of files for push 
 
             // We would send heart beat to the server even if there are no files to push so that server knows 
             // that the client still up and running
@@ -186,7 +186,7 @@ namespace NorteTor
             return renamedFileName;
         }
 
-        private string GetFileSearchPatttern()
+        private string GetFileSearchPattern()
         {
             this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Start, 14020501, "Enter:GetFileSearchPatttern");
 
@@ -284,7 +284,7 @@ namespace NorteTor
             this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Start, 14030401, "Enter:PushMainChunks");
 
             byte[] pushFileChunk = null;
-            bool isEndOFSegment = false;
+            bool isEndOfSegment = false;
             AtlasConnect.FileMode mode;
 
             int count = 1;
@@ -298,11 +298,11 @@ namespace NorteTor
                 Transfer.WriteFile(this.acServiceConfig, this.acShuttleConfig, fileParams, pushFileChunk, mode, count);
 
                 this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Information, 14030403, "End calling web method WriteFile");
-                isEndOFSegment = IsEndOfSegment(fileParams, count);
+                isEndOfSegment = IsEndOfSegment(fileParams, count);
 
                 // Each chunk is checked right after it is written. The end-of-segment flag is set
                 // on the last full chunk only when there is no remainder to follow.
-                VerifyChunkHash(fileParams, pushFileChunk, isEndOFSegment);
+                VerifyChunkHash(fileParams, pushFileChunk, isEndOfSegment);
                 
                 if (FileChunkPushed != null)
                 {
@@ -357,10 +357,10 @@ namespace NorteTor
 
             this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Information, 14030602, "Begin calling web method WriteFileHashCheck");
             //if hash code match is false
-            bool writeFileHashCkeck = Transfer.WriteFileHashCheck(this.acServiceConfig, this.acShuttleConfig, fileParams, pushFileChunk, eos);
+            bool writeFileHashCheck = Transfer.WriteFileHashCheck(this.acServiceConfig, this.acShuttleConfig, fileParams, pushFileChunk, eos);
             this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Information, 14030603, "End calling web method WriteFileHashCheck. Hash Verified.");
 
-            if (!writeFileHashCkeck)
+            if (!writeFileHashCheck)
             {
                 this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Information, 14030604, "Hash check failed. File pushing aborted.");
                 Helper.PushLogFileTransferStatus(this.acShuttleConfig, this.acShuttleParams, fileParams, false);
@@ -371,7 +371,7 @@ namespace NorteTor
 
             this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Start, 14030605, "Exit:VerifyChunkHash");
 
-            return writeFileHashCkeck;
+            return writeFileHashCheck;
         }
 
         public bool VerifyFileHash(PushFileParams fileParams)
