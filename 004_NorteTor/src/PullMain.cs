@@ -52,15 +52,15 @@ namespace NorteTor
 
             bool eof = Transfer.GetFile(acServiceConfig,acShuttleConfig,fileName,chunkLoopCount, ref chunkArray,ref remoteFileSize);
             
-            long ChunkArrrayLength = 0;
+            long chunkArrayLength = 0;
             if (chunkArray!=null)
-                ChunkArrrayLength = chunkArray.Length;
+                chunkArrayLength = chunkArray.Length;
 
             acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Information, 14060103,
                 "End Calling web method GetFile" +
                 "; RemoteFileSize:" + remoteFileSize +
                 ";Chunk Count:" + chunkLoopCount +
-                "; Pulled Chunk size:" + ChunkArrrayLength +
+                "; Pulled Chunk size:" + chunkArrayLength +
                 " EOF :" + eof);
 
             acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Stop, 14060104, "Exit : GetChunk");
@@ -126,7 +126,7 @@ namespace NorteTor
         /// </summary>
         public bool ConfirmPull(PullFileParams fileParams)
         {
-            bool o_fileArchived = false;
+            bool fileArchived = false;
 
             acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Start, 14060401, "Enter : ConfirmPull ");
 
@@ -136,8 +136,8 @@ namespace NorteTor
                 try
                 {
                     acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Information, 14060402, "Begin Calling web method ConfirmPull ");
-                    o_fileArchived = Transfer.ConfirmPull(acServiceConfig,acShuttleConfig, fileParams, null, false);
-                    acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Information, 14060403, "End Calling web method ConfirmPull. File archived at Server: " + o_fileArchived);
+                    fileArchived = Transfer.ConfirmPull(acServiceConfig,acShuttleConfig, fileParams, null, false);
+                    acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Information, 14060403, "End Calling web method ConfirmPull. File archived at Server: " + fileArchived);
                     break;
                 }
                 catch (Exception ex)
@@ -151,7 +151,7 @@ namespace NorteTor
                 }
             }
             acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Stop, 14060405, "Exit : ConfirmPull ");
-            return o_fileArchived;
+            return fileArchived;
         }
         public string EncryptDecryptFile(PullFileParams fileParams)
         {
