@@ -63,13 +63,13 @@ namespace NorteTor
 
             this.acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Information, 14070202, "Begin calling web method GetFile ");
 
-            bool _getChunk = Transfer.GetFile(this.acServiceConfig, this.acShuttleConfig, fileName, chunkLoopCount, ref chunkArray, ref remoteFileSize);
+            bool eof = Transfer.GetFile(this.acServiceConfig, this.acShuttleConfig, fileName, chunkLoopCount, ref chunkArray, ref remoteFileSize);
 
             this.acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Information, 14070203, "End calling web method GetFile ");
 
             this.acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Stop, 14070204, "Exit : GetChunk ");
 
-            return _getChunk;
+            return eof;
         }
 
         /// <summary>
@@ -181,22 +181,22 @@ namespace NorteTor
                     {
                         // The registry key holds the last two pulled file names under the install
                         // id plus "1" (newest) and "2" (older).
-                        string _flname = Convert.ToString(oKey.GetValue(this.acShuttleConfig.ClientShuttleInstallId + i.ToString()));
+                        string savedFileName = Convert.ToString(oKey.GetValue(this.acShuttleConfig.ClientShuttleInstallId + i.ToString()));
 
                         // A name without a dot, or whose only dot is its first character, is
                         // skipped, because the extension to restore could not be split off.
-                        if (_flname.IndexOf(".") > 0)
+                        if (savedFileName.IndexOf(".") > 0)
                         {
-                            string _f_name = Path.GetFileNameWithoutExtension(_flname);
-                            string _f_ext = Path.GetExtension(_flname);
+                            string savedBaseName = Path.GetFileNameWithoutExtension(savedFileName);
+                            string savedExtension = Path.GetExtension(savedFileName);
 
                             // The temp file is matched to a remembered name by swapping its
                             // extension for PullTempExt, e.g. "data.csv" matches "data" +
                             // PullTempExt.
-                            if (Path.GetFileName(file) == (_f_name + this.acShuttleConfig.PullTempExt))
+                            if (Path.GetFileName(file) == (savedBaseName + this.acShuttleConfig.PullTempExt))
                             {
                                 // Only the PullTempExt at the end of the path is swapped back.
-                                _fileParams.origFilepath = file.Substring(0, file.Length - this.acShuttleConfig.PullTempExt.Length) + _f_ext;
+                                _fileParams.origFilepath = file.Substring(0, file.Length - this.acShuttleConfig.PullTempExt.Length) + savedExtension;
                                 string _encDecTempFile = EncryptDecryptFile(_fileParams);
                                 RenameFile(_fileParams, _encDecTempFile);
                                 // Once a temp file has been restored from one remembered name, the
