@@ -153,8 +153,8 @@ namespace NorteTor
         public bool ArchiveZeroKbFile(string filePath)
         {
             acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Start, 14040701, "Enter:ArchiveZeroKbFile");
-            string zerospath = acShuttleConfig.PushArchiveDirectory + @"\" + Path.GetFileName(filePath);
-            Utils.ArchiveFile(acShuttleConfig.SectionName, acServiceConfig.ACClientServiceName, zerospath, filePath, Convert.ToString(acShuttleConfig.TempArchiveMode), acShuttleConfig.ThresholdLimitToArchive, acShuttleConfig.PushHoldDownLoop, acServiceConfig.LoopWaitTime);
+            string archivePath = acShuttleConfig.PushArchiveDirectory + @"\" + Path.GetFileName(filePath);
+            Utils.ArchiveFile(acShuttleConfig.SectionName, acServiceConfig.ACClientServiceName, archivePath, filePath, Convert.ToString(acShuttleConfig.TempArchiveMode), acShuttleConfig.ThresholdLimitToArchive, acShuttleConfig.PushHoldDownLoop, acServiceConfig.LoopWaitTime);
             acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Warning, 14040702, filePath + " is a 0 kb file and moved to local archive without pushing.");
             acLocalParams = new LogLocalParams(acShuttleConfig.SectionName + ": " + "\"" + filePath + "\"" + " is a 0 kb file and moved to local archive without pushing.", null, Utils.LogTypes.Normal, Utils.FileTransferMode.File, string.Empty, string.Empty, string.Empty, 0, Utils.Event_Code._9006_ACCLIENT_SERVICE_INFO, Utils.Severity_Level._40_AC_SERVICE);
             Utils.WriteToALog(acLocalParams, acShuttleParams, 2000);
