@@ -244,10 +244,10 @@ namespace NorteTor.Config
                 // until the service restarts.
                 if (this.noProxy == null)
                 {
-                    var o = ConfigurationManager.AppSettings["NO_PROXY"];
+                    var setting = ConfigurationManager.AppSettings["NO_PROXY"];
                     // Missing key means no proxy bypass; a value other than True/False throws on
                     // first access, not at startup.
-                    this.noProxy = Convert.ToBoolean(o == null ? "False" : o);
+                    this.noProxy = Convert.ToBoolean(setting == null ? "False" : setting);
                 }
 
                 return (bool)this.noProxy;
@@ -263,10 +263,10 @@ namespace NorteTor.Config
             {
                 if (this.defaultProxy == null)
                 {
-                    var o = ConfigurationManager.AppSettings["DEFAULT_PROXY"];
+                    var setting = ConfigurationManager.AppSettings["DEFAULT_PROXY"];
                     // Unlike the other two proxy flags, DEFAULT_PROXY defaults to True when
                     // absent.
-                    this.defaultProxy = Convert.ToBoolean(o == null ? "True" : o);
+                    this.defaultProxy = Convert.ToBoolean(setting == null ? "True" : setting);
                 }
 
                 return (bool) this.defaultProxy;
@@ -282,8 +282,8 @@ namespace NorteTor.Config
             {
                 if (this.manualProxy == null)
                 {
-                    var o = ConfigurationManager.AppSettings["MANUAL_PROXY"];
-                    this.manualProxy = Convert.ToBoolean(o == null ? "False" : o);
+                    var setting = ConfigurationManager.AppSettings["MANUAL_PROXY"];
+                    this.manualProxy = Convert.ToBoolean(setting == null ? "False" : setting);
                 }
 
                 return (bool) this.manualProxy;
@@ -299,8 +299,8 @@ namespace NorteTor.Config
             {
                 if (this.proxyAddress == null)
                 {
-                    var o = ConfigurationManager.AppSettings["PROXYADDRESS"];
-                    this.proxyAddress = Convert.ToString(o == null ? "http://server" : o);
+                    var setting = ConfigurationManager.AppSettings["PROXYADDRESS"];
+                    this.proxyAddress = Convert.ToString(setting == null ? "http://server" : setting);
                 }
 
                 return this.proxyAddress;
@@ -316,10 +316,10 @@ namespace NorteTor.Config
             {
                 if (this.proxyPort == null)
                 {
-                    var o = ConfigurationManager.AppSettings["PROXY_PORT"];
+                    var setting = ConfigurationManager.AppSettings["PROXY_PORT"];
                     // Both a missing and an empty key give port 0; non-numeric text throws a
                     // FormatException.
-                    this.proxyPort = Convert.ToInt32(o == null || o.ToString() == string.Empty ? "0" : o);
+                    this.proxyPort = Convert.ToInt32(setting == null || setting.ToString() == string.Empty ? "0" : setting);
                 }
 
                 return (int) this.proxyPort;
@@ -335,10 +335,10 @@ namespace NorteTor.Config
             {
                 if (this.proxyUserName == null)
                 {
-                    var o = ConfigurationManager.AppSettings["PROXY_USERNAME"];
+                    var setting = ConfigurationManager.AppSettings["PROXY_USERNAME"];
                     // Missing key gives an empty string, so callers cannot tell an absent user
                     // name from an empty one.
-                    this.proxyUserName = Convert.ToString(o == null ? string.Empty : o);
+                    this.proxyUserName = Convert.ToString(setting == null ? string.Empty : setting);
                 }
 
                 return this.proxyUserName;
@@ -354,10 +354,10 @@ namespace NorteTor.Config
             {
                 if (this.proxyPassword == null)
                 {
-                    var o = ConfigurationManager.AppSettings["PROXY_PASSWORD"];
+                    var setting = ConfigurationManager.AppSettings["PROXY_PASSWORD"];
                     // Missing key gives an empty string; the value is used as read, with no
                     // decryption unlike AutoUpdatePassword.
-                    this.proxyPassword = Convert.ToString(o == null ? string.Empty : o);
+                    this.proxyPassword = Convert.ToString(setting == null ? string.Empty : setting);
                 }
 
                 return this.proxyPassword;
@@ -377,17 +377,17 @@ namespace NorteTor.Config
             {
                 if (this.shuttles == null)
                 {
-                    var o = ConfigurationManager.AppSettings["SHUTTLES"];
+                    var setting = ConfigurationManager.AppSettings["SHUTTLES"];
                     // SHUTTLES has no default; a missing key throws on every access, since nothing
                     // is cached until a value is found.
-                    if (o == null)
+                    if (setting == null)
                     {
                         throw new ConfigurationErrorsException("Shuttle key not found in the configuration file.");
                     }
 
                     // An empty value is accepted and cached as is; splitting on commas is left to
                     // callers.
-                    this.shuttles = Convert.ToString(o);
+                    this.shuttles = Convert.ToString(setting);
                 }
 
                 return this.shuttles;
@@ -421,10 +421,10 @@ namespace NorteTor.Config
             {
                 if (this.atlasServiceKey == null)
                 {
-                    var o = ConfigurationManager.AppSettings["AtlasServiceKey"];
+                    var setting = ConfigurationManager.AppSettings["AtlasServiceKey"];
                     // A missing key gives an empty string, which makes the service names below
                     // just their prefixes, e.g. "AtlasConnect".
-                    this.atlasServiceKey = Convert.ToString(o == null ? string.Empty : o);
+                    this.atlasServiceKey = Convert.ToString(setting == null ? string.Empty : setting);
                 }
 
                 return this.atlasServiceKey;
@@ -500,11 +500,11 @@ namespace NorteTor.Config
             {
                 if (this.loopWaitTime == null)
                 {
-                    var o = ConfigurationManager.AppSettings["LOOP_WAIT_TIME"];
+                    var setting = ConfigurationManager.AppSettings["LOOP_WAIT_TIME"];
                     // The setting is in seconds and is turned into milliseconds, e.g. 5 gives
                     // 5000; missing gives 2000. Values above 2147483 seconds overflow int silently
                     // in unchecked code.
-                    this.loopWaitTime = Convert.ToInt32(o == null ? "2" : o) * 1000;  // In millisecond
+                    this.loopWaitTime = Convert.ToInt32(setting == null ? "2" : setting) * 1000;  // In millisecond
                 }
 
                 return (int)this.loopWaitTime;
@@ -543,10 +543,10 @@ namespace NorteTor.Config
             {
                 if (this.iheAttachmentFolder == null)
                 {
-                    var o = ConfigurationManager.AppSettings["IHE_AttachmentFolder"];
+                    var setting = ConfigurationManager.AppSettings["IHE_AttachmentFolder"];
                     // Missing key gives the relative folder "Attachment"; an empty value stays
                     // empty.
-                    this.iheAttachmentFolder = Convert.ToString(o == null ? "Attachment" : o);
+                    this.iheAttachmentFolder = Convert.ToString(setting == null ? "Attachment" : setting);
                 }
 
                 return this.iheAttachmentFolder;
@@ -585,10 +585,10 @@ namespace NorteTor.Config
             {
                 if (this.x509ServerCertificate == null)
                 {
-                    var o = ConfigurationManager.AppSettings["X509ServerCertificate"];
+                    var setting = ConfigurationManager.AppSettings["X509ServerCertificate"];
                     // The default certificate name applies only when the key is absent; an empty
                     // value is kept.
-                    this.x509ServerCertificate = Convert.ToString(o == null ? "AC Server Cert" : o);
+                    this.x509ServerCertificate = Convert.ToString(setting == null ? "AC Server Cert" : setting);
                 }
 
                 return this.x509ServerCertificate;
@@ -605,10 +605,10 @@ namespace NorteTor.Config
             {
                 if (this.x509ClientCertificate == null)
                 {
-                    var o = ConfigurationManager.AppSettings["X509ClientCertificate"];
+                    var setting = ConfigurationManager.AppSettings["X509ClientCertificate"];
                     // The default certificate name applies only when the key is absent; an empty
                     // value is kept.
-                    this.x509ClientCertificate = Convert.ToString(o == null ? "AC Client Cert" : o);
+                    this.x509ClientCertificate = Convert.ToString(setting == null ? "AC Client Cert" : setting);
                 }
 
                 return this.x509ClientCertificate;
@@ -672,10 +672,10 @@ namespace NorteTor.Config
             {
                 if (this.diskspaceAlertMargin == null)
                 {
-                    var o = ConfigurationManager.AppSettings["DISKSPACE_ALERTMARGIN"];
+                    var setting = ConfigurationManager.AppSettings["DISKSPACE_ALERTMARGIN"];
                     // Missing key gives 200; non-numeric text throws. The unit is whatever the
                     // caller compares this with.
-                    this.diskspaceAlertMargin = Convert.ToInt64(o == null ? "200" : o);
+                    this.diskspaceAlertMargin = Convert.ToInt64(setting == null ? "200" : setting);
                 }
 
                 return (long)this.diskspaceAlertMargin;
@@ -691,12 +691,12 @@ namespace NorteTor.Config
             {
                 if (this.logBackupDays == null)
                 {
-                    var o = ConfigurationManager.AppSettings["LOG_BKP_DAYS"];
-                    int b;
+                    var setting = ConfigurationManager.AppSettings["LOG_BKP_DAYS"];
+                    int days;
                     // A missing or non-numeric value leaves 0, and negative numbers are kept as
                     // parsed.
-                    Int32.TryParse(o, out b);
-                    this.logBackupDays = b;
+                    Int32.TryParse(setting, out days);
+                    this.logBackupDays = days;
                 }
 
                 return (int)this.logBackupDays;
@@ -754,8 +754,8 @@ namespace NorteTor.Config
             {
                 if (this.autoUpdateUrl == null)
                 {
-                    var o = ConfigurationManager.AppSettings["AUTOUPDATE_URL"];
-                    this.autoUpdateUrl = Convert.ToString(o == null ? "https://updates.example/ACAutoUpdate" : o);
+                    var setting = ConfigurationManager.AppSettings["AUTOUPDATE_URL"];
+                    this.autoUpdateUrl = Convert.ToString(setting == null ? "https://updates.example/ACAutoUpdate" : setting);
                     if (!this.autoUpdateUrl.EndsWith("/"))
                     {
                         this.autoUpdateUrl += "/";
@@ -776,8 +776,8 @@ namespace NorteTor.Config
             {
                 if (this.autoUpdateUserName == null)
                 {
-                    var o = ConfigurationManager.AppSettings["AUTOUPDATE_USERNAME"];
-                    this.autoUpdateUserName = Convert.ToString(o == null ? "updateuser" : o);
+                    var setting = ConfigurationManager.AppSettings["AUTOUPDATE_USERNAME"];
+                    this.autoUpdateUserName = Convert.ToString(setting == null ? "updateuser" : setting);
                 }
 
                 return this.autoUpdateUserName;
@@ -794,10 +794,10 @@ namespace NorteTor.Config
             {
                 if (this.autoUpdatePassword == null)
                 {
-                    var o = ConfigurationManager.AppSettings["AUTOUPDATE_PASSWORD"];
+                    var setting = ConfigurationManager.AppSettings["AUTOUPDATE_PASSWORD"];
                     // The value is stored encrypted; a configured value must also be in encrypted
                     // form because it is always passed to Decrypt.
-                    var decryptValue = Convert.ToString(o == null ? "<ENCRYPTED_DEFAULT_PASSWORD>" : o);
+                    var decryptValue = Convert.ToString(setting == null ? "<ENCRYPTED_DEFAULT_PASSWORD>" : setting);
                     // Any failure of decryption surfaces here on first access, and nothing is
                     // cached in that case.
                     this.autoUpdatePassword = Encryption.Decrypt(decryptValue);
@@ -817,10 +817,10 @@ namespace NorteTor.Config
             {
                 if (this.enableAutoUpdate == null)
                 {
-                    var o = ConfigurationManager.AppSettings["ENABLE_AUTOUPDATE"];
+                    var setting = ConfigurationManager.AppSettings["ENABLE_AUTOUPDATE"];
                     // Auto update is on when the key is absent; a value other than True/False
                     // throws.
-                    this.enableAutoUpdate = Convert.ToBoolean(o == null ? "True" : o);
+                    this.enableAutoUpdate = Convert.ToBoolean(setting == null ? "True" : setting);
                 }
 
                 return (bool)this.enableAutoUpdate;
