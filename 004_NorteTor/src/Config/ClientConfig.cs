@@ -154,8 +154,8 @@ namespace NorteTor.Config
                 if (!this.proxyPort.HasValue)
                 {
                     // A missing or blank value becomes 0, as in the constructor.
-                    var pp= ConfigurationManager.AppSettings["PROXY_PORT"];
-                    this.proxyPort=Convert.ToInt32(pp?.Trim()==string.Empty?"0":pp);
+                    var portSetting= ConfigurationManager.AppSettings["PROXY_PORT"];
+                    this.proxyPort=Convert.ToInt32(portSetting?.Trim()==string.Empty?"0":portSetting);
                 }
 
                 return this.proxyPort.Value;
