@@ -97,14 +97,14 @@ namespace NorteTor
 
         public static DataSet OutboxDirectoryListing(IServiceConfig acServiceConfig, IShuttleConfig acShuttleConfig)
         {
-            DataSet fileArray = null;
+            DataSet fileList = null;
             using (FileTransfer transfer = new FileTransfer())
             {
                 transfer.Proxy = Helper.GetProxy(acServiceConfig, acShuttleConfig);
                 transfer.Url = acShuttleConfig.URL;
-                fileArray = transfer.OutboxDirectoryListing(acShuttleConfig.UserName, acShuttleConfig.Password, string.Empty, acShuttleConfig.PullSearchPattern, acShuttleConfig.RemotePullFolder, acShuttleConfig.ClientShuttleInstallId);
+                fileList = transfer.OutboxDirectoryListing(acShuttleConfig.UserName, acShuttleConfig.Password, string.Empty, acShuttleConfig.PullSearchPattern, acShuttleConfig.RemotePullFolder, acShuttleConfig.ClientShuttleInstallId);
             }
-            return fileArray;
+            return fileList;
         }
 
         public static bool GetFile(IServiceConfig acServiceConfig, IShuttleConfig acShuttleConfig, string fileName, int chunkLoopCount, ref byte[] chunkArray, ref long remoteFileSize)
