@@ -256,7 +256,7 @@ namespace NorteTor
                     acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Information, 14050506, "File pulled successfully: " + fileParams.origFilepath);
                     acShuttleConfig.PullTraceSource.TraceEvent(TraceEventType.Information, 14050507, ">>> End pulling file " + fileParams.origFilepath + "<<<");
                     
-                    Utils.WriteToCSVLogs(acShuttleConfig.SectionName, fileParams.origFilepath, "Pull", Convert.ToInt64(fileParams.originalFileSize), "File pulled successfully");
+                    Utils.WriteToCSVLogs(acShuttleConfig.SectionName, fileParams.origFilepath, "Pull", fileParams.originalFileSize, "File pulled successfully");
                     // Removes leftover temporary files. It runs only on success; a failed attempt
                     // leaves its temp file to be replaced on the next attempt.
                     pullClient.CleanUp();
@@ -407,7 +407,7 @@ namespace NorteTor
                     //opens a filestream and writes chunk to disk
                     using (FileStream fs = new FileStream(fileParams.tempFilePath, fileMode, FileAccess.Write, FileShare.None, 8, FileOptions.WriteThrough))
                     {
-                        fs.Write(chunkArray, 0, Convert.ToInt32(chunkArray.Length));
+                        fs.Write(chunkArray, 0, chunkArray.Length);
                         if (this.FileChunkPulled != null)
                         {
                             // Reports progress as bytes written so far against the remote size.

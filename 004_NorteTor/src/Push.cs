@@ -146,7 +146,7 @@ namespace NorteTor
 
                     this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Information, 14020307, ">>> End pushing file " + fileParams.origFilepath + "<<<");
 
-                    Utils.WriteToCSVLogs(this.acShuttleConfig.SectionName, fileParams.origFilepath, "Push", Convert.ToInt64(fileParams.originalFileSize), "File pushed successfully");
+                    Utils.WriteToCSVLogs(this.acShuttleConfig.SectionName, fileParams.origFilepath, "Push", fileParams.originalFileSize, "File pushed successfully");
 
                     // The temp file is removed only after archiving succeeds. If an earlier step
                     // fails, the temp file stays until the next attempt replaces it.
@@ -291,7 +291,7 @@ namespace NorteTor
 
             for (count = 1; count <= fileParams.chunkLoopCount; count++)
             {
-                pushFileChunk = Helper.GetChunkFromFile(fileParams, this.acShuttleConfig.FileChunkSize, Convert.ToInt64(this.acShuttleConfig.FileChunkSize * (count - 1)));
+                pushFileChunk = Helper.GetChunkFromFile(fileParams, this.acShuttleConfig.FileChunkSize, this.acShuttleConfig.FileChunkSize * (count - 1));
                 mode = count == 1 ? AtlasConnect.FileMode.CreateNew : AtlasConnect.FileMode.Append;
                 this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Information, 14030402, "Beging calling web method WriteFile; Pushing chunk size:" + this.acShuttleConfig.FileChunkSize);
 
@@ -329,7 +329,7 @@ namespace NorteTor
                 // The remainder starts at chunkSize * chunkLoopCount, e.g. offset 2,000,000 in the
                 // example above. If there were no full chunks, this write has to create the remote
                 // file.
-                pushFileChunk = Helper.GetChunkFromFile(fileParams, fileParams.remainderChunk, Convert.ToInt64(this.acShuttleConfig.FileChunkSize * fileParams.chunkLoopCount));
+                pushFileChunk = Helper.GetChunkFromFile(fileParams, fileParams.remainderChunk, this.acShuttleConfig.FileChunkSize * fileParams.chunkLoopCount);
                 AtlasConnect.FileMode mode = fileParams.chunkLoopCount == 0 ? AtlasConnect.FileMode.CreateNew : AtlasConnect.FileMode.Append;
 
                 this.acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Information, 14030502, "Beging calling web method WriteFile; Reminder chunk :" + fileParams.remainderChunk);

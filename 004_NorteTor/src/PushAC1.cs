@@ -67,7 +67,7 @@ namespace NorteTor
             int count = 1;
             for (count = 1; count <= fileParams.chunkLoopCount; count++)
             {
-                pushFileChunk = Helper.GetChunkFromFile(fileParams, acShuttleConfig.FileChunkSize, Convert.ToInt64(acShuttleConfig.FileChunkSize * (count - 1)));
+                pushFileChunk = Helper.GetChunkFromFile(fileParams, acShuttleConfig.FileChunkSize, acShuttleConfig.FileChunkSize * (count - 1));
                 pushFileMode = (count == 1) ? FileMode.Create : FileMode.Append;
                 acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Information, 14040302, "Beging calling web method WriteFile; Pushing chunk size:" + acShuttleConfig.FileChunkSize);
                 Transfer.WriteFile(acServiceConfig, acShuttleConfig, fileParams, pushFileChunk, pushFileMode, count);
@@ -89,7 +89,7 @@ namespace NorteTor
             if (fileParams.remainderChunk > 0)
             {
                 byte[] pushFileChunk = null;
-                pushFileChunk = Helper.GetChunkFromFile(fileParams, fileParams.remainderChunk, Convert.ToInt64(acShuttleConfig.FileChunkSize * fileParams.chunkLoopCount));
+                pushFileChunk = Helper.GetChunkFromFile(fileParams, fileParams.remainderChunk, acShuttleConfig.FileChunkSize * fileParams.chunkLoopCount);
                 FileMode pushFileMode = (fileParams.chunkLoopCount == 0) ? FileMode.Create : FileMode.Append;
                 acShuttleConfig.PushTraceSource.TraceEvent(TraceEventType.Information, 14040402, "Beging calling web method WriteFile; Reminder chunk :" + fileParams.remainderChunk);
                 Transfer.WriteFile(acServiceConfig, acShuttleConfig, fileParams, pushFileChunk, pushFileMode, chunkCount);

@@ -113,7 +113,7 @@ namespace NorteTor
             {
                 transfer.Proxy = Helper.GetProxy(acServiceConfig, acShuttleConfig);
                 transfer.Url = acShuttleConfig.URL;
-                return transfer.GetFile(fileName, Convert.ToInt64(acShuttleConfig.FileChunkSize), acShuttleConfig.UserName, acShuttleConfig.Password, Convert.ToInt64(chunkLoopCount), ref chunkArray, ref remoteFileSize, acShuttleConfig.RemotePullFolder, acShuttleConfig.ClientShuttleInstallId);
+                return transfer.GetFile(fileName, acShuttleConfig.FileChunkSize, acShuttleConfig.UserName, acShuttleConfig.Password, Convert.ToInt64(chunkLoopCount), ref chunkArray, ref remoteFileSize, acShuttleConfig.RemotePullFolder, acShuttleConfig.ClientShuttleInstallId);
             }
         }
 
@@ -123,7 +123,7 @@ namespace NorteTor
             {
                 transfer.Proxy = Helper.GetProxy(acServiceConfig, acShuttleConfig);
                 transfer.Url = acShuttleConfig.URL;
-                return transfer.GetFileHashCheckWithoutArchive(fileParams.fileName, Convert.ToInt64(acShuttleConfig.FileChunkSize), acShuttleConfig.UserName, acShuttleConfig.Password, Convert.ToInt64(chunkLoopCount), chunkHash, acShuttleConfig.RemotePullFolder, acShuttleConfig.ClientShuttleInstallId);
+                return transfer.GetFileHashCheckWithoutArchive(fileParams.fileName, acShuttleConfig.FileChunkSize, acShuttleConfig.UserName, acShuttleConfig.Password, Convert.ToInt64(chunkLoopCount), chunkHash, acShuttleConfig.RemotePullFolder, acShuttleConfig.ClientShuttleInstallId);
             }
         }
 

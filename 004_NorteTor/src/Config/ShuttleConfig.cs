@@ -113,7 +113,7 @@ namespace NorteTor.Config
             // NullReferenceException here.
             foreach (var k in lstProfiles)
 
-                settings.Add((String)k.Attribute("key").Value, (String)k.Attribute("value").Value);
+                settings.Add(k.Attribute("key").Value, k.Attribute("value").Value);
         }
         #region Properties
 
