@@ -300,7 +300,7 @@ namespace NorteTor.Config
                 if (this.proxyAddress == null)
                 {
                     var setting = ConfigurationManager.AppSettings["PROXYADDRESS"];
-                    this.proxyAddress = Convert.ToString(setting == null ? "http://server" : setting);
+                    this.proxyAddress = setting == null ? "http://server" : setting;
                 }
 
                 return this.proxyAddress;
@@ -319,7 +319,7 @@ namespace NorteTor.Config
                     var setting = ConfigurationManager.AppSettings["PROXY_PORT"];
                     // Both a missing and an empty key give port 0; non-numeric text throws a
                     // FormatException.
-                    this.proxyPort = Convert.ToInt32(setting == null || setting.ToString() == string.Empty ? "0" : setting);
+                    this.proxyPort = Convert.ToInt32(setting == null || setting == string.Empty ? "0" : setting);
                 }
 
                 return (int) this.proxyPort;
@@ -338,7 +338,7 @@ namespace NorteTor.Config
                     var setting = ConfigurationManager.AppSettings["PROXY_USERNAME"];
                     // Missing key gives an empty string, so callers cannot tell an absent user
                     // name from an empty one.
-                    this.proxyUserName = Convert.ToString(setting == null ? string.Empty : setting);
+                    this.proxyUserName = setting == null ? string.Empty : setting;
                 }
 
                 return this.proxyUserName;
@@ -357,7 +357,7 @@ namespace NorteTor.Config
                     var setting = ConfigurationManager.AppSettings["PROXY_PASSWORD"];
                     // Missing key gives an empty string; the value is used as read, with no
                     // decryption unlike AutoUpdatePassword.
-                    this.proxyPassword = Convert.ToString(setting == null ? string.Empty : setting);
+                    this.proxyPassword = setting == null ? string.Empty : setting;
                 }
 
                 return this.proxyPassword;
@@ -387,7 +387,7 @@ namespace NorteTor.Config
 
                     // An empty value is accepted and cached as is; splitting on commas is left to
                     // callers.
-                    this.shuttles = Convert.ToString(setting);
+                    this.shuttles = setting;
                 }
 
                 return this.shuttles;
@@ -424,7 +424,7 @@ namespace NorteTor.Config
                     var setting = ConfigurationManager.AppSettings["AtlasServiceKey"];
                     // A missing key gives an empty string, which makes the service names below
                     // just their prefixes, e.g. "AtlasConnect".
-                    this.atlasServiceKey = Convert.ToString(setting == null ? string.Empty : setting);
+                    this.atlasServiceKey = setting == null ? string.Empty : setting;
                 }
 
                 return this.atlasServiceKey;
@@ -546,7 +546,7 @@ namespace NorteTor.Config
                     var setting = ConfigurationManager.AppSettings["IHE_AttachmentFolder"];
                     // Missing key gives the relative folder "Attachment"; an empty value stays
                     // empty.
-                    this.iheAttachmentFolder = Convert.ToString(setting == null ? "Attachment" : setting);
+                    this.iheAttachmentFolder = setting == null ? "Attachment" : setting;
                 }
 
                 return this.iheAttachmentFolder;
@@ -588,7 +588,7 @@ namespace NorteTor.Config
                     var setting = ConfigurationManager.AppSettings["X509ServerCertificate"];
                     // The default certificate name applies only when the key is absent; an empty
                     // value is kept.
-                    this.x509ServerCertificate = Convert.ToString(setting == null ? "AC Server Cert" : setting);
+                    this.x509ServerCertificate = setting == null ? "AC Server Cert" : setting;
                 }
 
                 return this.x509ServerCertificate;
@@ -608,7 +608,7 @@ namespace NorteTor.Config
                     var setting = ConfigurationManager.AppSettings["X509ClientCertificate"];
                     // The default certificate name applies only when the key is absent; an empty
                     // value is kept.
-                    this.x509ClientCertificate = Convert.ToString(setting == null ? "AC Client Cert" : setting);
+                    this.x509ClientCertificate = setting == null ? "AC Client Cert" : setting;
                 }
 
                 return this.x509ClientCertificate;
@@ -755,7 +755,7 @@ namespace NorteTor.Config
                 if (this.autoUpdateUrl == null)
                 {
                     var setting = ConfigurationManager.AppSettings["AUTOUPDATE_URL"];
-                    this.autoUpdateUrl = Convert.ToString(setting == null ? "https://updates.example/ACAutoUpdate" : setting);
+                    this.autoUpdateUrl = setting == null ? "https://updates.example/ACAutoUpdate" : setting;
                     if (!this.autoUpdateUrl.EndsWith("/"))
                     {
                         this.autoUpdateUrl += "/";
@@ -777,7 +777,7 @@ namespace NorteTor.Config
                 if (this.autoUpdateUserName == null)
                 {
                     var setting = ConfigurationManager.AppSettings["AUTOUPDATE_USERNAME"];
-                    this.autoUpdateUserName = Convert.ToString(setting == null ? "updateuser" : setting);
+                    this.autoUpdateUserName = setting == null ? "updateuser" : setting;
                 }
 
                 return this.autoUpdateUserName;
@@ -797,7 +797,7 @@ namespace NorteTor.Config
                     var setting = ConfigurationManager.AppSettings["AUTOUPDATE_PASSWORD"];
                     // The value is stored encrypted; a configured value must also be in encrypted
                     // form because it is always passed to Decrypt.
-                    var decryptValue = Convert.ToString(setting == null ? "<ENCRYPTED_DEFAULT_PASSWORD>" : setting);
+                    var decryptValue = setting == null ? "<ENCRYPTED_DEFAULT_PASSWORD>" : setting;
                     // Any failure of decryption surfaces here on first access, and nothing is
                     // cached in that case.
                     this.autoUpdatePassword = Encryption.Decrypt(decryptValue);

@@ -48,9 +48,9 @@ namespace NorteTor.Config
             {
                 if (this.provideAndRegisterUrl == null)
                 {
-                    // Convert.ToString turns a missing key into null, so the lookup runs again
+                    // A missing key gives null, so the lookup runs again
                     // until the key exists.
-                    this.provideAndRegisterUrl = Convert.ToString(ConfigurationManager.AppSettings["PROVIDE_AND_REGISTER_DOCUMENTSET"]);
+                    this.provideAndRegisterUrl = ConfigurationManager.AppSettings["PROVIDE_AND_REGISTER_DOCUMENTSET"];
                 }
                 return this.provideAndRegisterUrl;
             }
@@ -67,7 +67,7 @@ namespace NorteTor.Config
             {
                 if (this.registryStoredQueryUrl == null)
                 {
-                    this.registryStoredQueryUrl = Convert.ToString(ConfigurationManager.AppSettings["REGISTRY_STORED_QUERY"]);
+                    this.registryStoredQueryUrl = ConfigurationManager.AppSettings["REGISTRY_STORED_QUERY"];
                 }
                 return this.registryStoredQueryUrl;
             }
@@ -84,7 +84,7 @@ namespace NorteTor.Config
             {
                 if (this.retrieveDocumentSetUrl == null)
                 {
-                    this.retrieveDocumentSetUrl = Convert.ToString(ConfigurationManager.AppSettings["RETRIEVE_DOCUMENTSET"]);
+                    this.retrieveDocumentSetUrl = ConfigurationManager.AppSettings["RETRIEVE_DOCUMENTSET"];
                 }
                 return this.retrieveDocumentSetUrl;
             }
