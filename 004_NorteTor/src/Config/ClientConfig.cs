@@ -363,8 +363,7 @@ namespace NorteTor.Config
                     // Missing or unparsable values count as false; TryParse accepts "true" or
                     // "false" in any case.
                     bool val = false;
-                    var str = ConfigurationManager.AppSettings["Activate_IHE_ITI"];
-                    bool.TryParse(str, out val);
+                    bool.TryParse(ConfigurationManager.AppSettings["Activate_IHE_ITI"], out val);
                     this.activateIheITI = val;
 
                 }
@@ -396,8 +395,7 @@ namespace NorteTor.Config
                 if (!this.encryptConfiguration.HasValue)
                 {
                     bool val = false;
-                    var str = ConfigurationManager.AppSettings["ENCRYPT_CONFIGURATION"];
-                    bool.TryParse(str, out val);
+                    bool.TryParse(ConfigurationManager.AppSettings["ENCRYPT_CONFIGURATION"], out val);
                     this.encryptConfiguration = val;
 
                 }
@@ -452,8 +450,7 @@ namespace NorteTor.Config
                 if (!this.enableX509Message.HasValue)
                 {
                     bool val = false;
-                    var str = ConfigurationManager.AppSettings["EnableX509Message"];
-                    bool.TryParse(str, out val);
+                    bool.TryParse(ConfigurationManager.AppSettings["EnableX509Message"], out val);
                     this.enableX509Message = val;
 
                 }
@@ -473,8 +470,7 @@ namespace NorteTor.Config
                 if (!this.enableAtnaLogging.HasValue)
                 {
                     bool val = false;
-                    var str = ConfigurationManager.AppSettings["ENABLE_ATNA_LOGGING"];
-                    bool.TryParse(str, out val);
+                    bool.TryParse(ConfigurationManager.AppSettings["ENABLE_ATNA_LOGGING"], out val);
                     this.enableAtnaLogging = val;
 
                 }
@@ -515,8 +511,7 @@ namespace NorteTor.Config
 
                     // A missing or non-numeric LOG_BKP_DAYS gives 0.
                     int val = 0;
-                    var str = ConfigurationManager.AppSettings["LOG_BKP_DAYS"];
-                    int.TryParse(str, out val);
+                    int.TryParse(ConfigurationManager.AppSettings["LOG_BKP_DAYS"], out val);
                     this.logBackupDays = val;
 
                 }
@@ -572,8 +567,7 @@ namespace NorteTor.Config
                 if (!this.disableWriteClientSystemInfo.HasValue)
                 {
                     bool val = false;
-                    var str = ConfigurationManager.AppSettings["DISABLE_WRITE_CLIENT_SYSTEM_INFO"];
-                    bool.TryParse(str, out val);
+                    bool.TryParse(ConfigurationManager.AppSettings["DISABLE_WRITE_CLIENT_SYSTEM_INFO"], out val);
                     this.disableWriteClientSystemInfo = val;
 
                 }
