@@ -77,7 +77,7 @@ namespace NorteTor
                 transfer.Url = acShuttleConfig.URL;
                 if (isInfiniteTimeOut)
                 {
-                    transfer.Timeout = -1;
+                    transfer.Timeout = System.Threading.Timeout.Infinite;
                 }
                 return transfer.ConfirmPush(fileParams.tempFilePathForEncDec, fileHash, acShuttleConfig.UserName, acShuttleConfig.Password, acShuttleConfig.RemotePushFolder, fileParams.renamedFileName, acShuttleConfig.ClientShuttleInstallId);
             }
@@ -146,7 +146,7 @@ namespace NorteTor
                 transfer.Url = acShuttleConfig.URL;
                 if (isInfiniteTimeOut)
                 {
-                    transfer.Timeout = -1;
+                    transfer.Timeout = System.Threading.Timeout.Infinite;
                 }
                 return transfer.ConfirmPull(fileParams.fileName, fileHash, acShuttleConfig.UserName, acShuttleConfig.Password, acShuttleConfig.RemotePullFolder, installID);
             }
