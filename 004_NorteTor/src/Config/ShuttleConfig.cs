@@ -100,7 +100,7 @@ namespace NorteTor.Config
 
             // The chain is safe on a missing <configuration> or section element, because Elements
             // returns empty sequences rather than null. The ?. operators never change the outcome.
-            var lstProfiles = xml.Elements("configuration")?.Elements(SectionName)?.Elements("add")?.Select(k => k).ToList();
+            var lstProfiles = xml.Elements("configuration")?.Elements(SectionName)?.Elements("add")?.ToList();
 
             // An unknown or empty section is the only case reported with a handled exception.
             // Every other config problem surfaces later, as an exception from a property getter.
@@ -111,9 +111,9 @@ namespace NorteTor.Config
             // their values joined by commas. Repeating a key therefore corrupts that setting
             // instead of overriding it. An <add> element without a key or value attribute throws a
             // NullReferenceException here.
-            foreach (var k in lstProfiles)
+            foreach (var element in lstProfiles)
 
-                settings.Add(k.Attribute("key").Value, k.Attribute("value").Value);
+                settings.Add(element.Attribute("key").Value, element.Attribute("value").Value);
         }
         #region Properties
 
