@@ -202,7 +202,7 @@ Public Class ACController
     ''' Any failure while polling is logged and then ends this process, so a missing or inaccessible
     ''' service closes the tool.
     ''' </summary>
-    Public Sub mobTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles SCTimer.Elapsed
+    Public Sub SCTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles SCTimer.Elapsed
         Try
             GetServiceStatus()
         Catch ex As Exception

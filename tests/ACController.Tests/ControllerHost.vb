@@ -109,7 +109,7 @@ Public Class FormDriver
 
     ''' <summary>One tick of the program's 5-second status timer.</summary>
     Public Sub Tick()
-        Form.mobTimer_Elapsed(Nothing, Nothing)
+        Form.SCTimer_Elapsed(Nothing, Nothing)
     End Sub
 
     ''' <summary>The tooltip, the icon's colour and the menu's Stop, Pause, Continue, Start as "1" (enabled) or "0".</summary>
