@@ -125,23 +125,23 @@ Public Class ACController
         Dim result As New List(Of String)
         Dim nList As New ArrayList
 
-        Dim scope As String = "SELECT ProcessId, ExecutablePath, CommandLine FROM Win32_Process"
-        Using searcher As ManagementObjectSearcher = New ManagementObjectSearcher(scope)
+        Dim query As String = "SELECT ProcessId, ExecutablePath, CommandLine FROM Win32_Process"
+        Using searcher As ManagementObjectSearcher = New ManagementObjectSearcher(query)
             Using results As ManagementObjectCollection = searcher.Get
                 ' WMI reports ProcessId as a boxed UInt32, so it goes through CUInt before CInt to
                 ' match Process.Id. A process that exits between the two snapshots drops out of
                 ' the join.
-                Dim alpha = From p In Process.GetProcesses
+                Dim runningProcesses = From p In Process.GetProcesses
                             Join mo In results.Cast(Of ManagementObject)() On p.Id Equals CInt(CUInt(mo("ProcessId")))
                             Select Process = p, Path = DirectCast(mo("ExecutablePath"), String), CommandLine = DirectCast(mo("CommandLine"), String)
-                For Each item In alpha
+                For Each item In runningProcesses
                     ' Anonymous-type ToString gives "{ Process = ..., Path =
                     ' C:\Tools\ACController.exe, CommandLine = ... }", so the first comma piece
                     ' naming the exe is " Path = C:\Tools\ACController.exe" and the text after "="
                     ' is the path.
-                    For Each proc As String In item.ToString.Split(","c)
-                        If proc.Contains(processName & ".exe") Then
-                            Dim items() As String = proc.Split("="c)
+                    For Each piece As String In item.ToString.Split(","c)
+                        If piece.Contains(processName & ".exe") Then
+                            Dim items() As String = piece.Split("="c)
                             result.Add(items(1).Trim)
                             Exit For
                         End If
