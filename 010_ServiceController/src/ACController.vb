@@ -58,8 +58,7 @@ Public Class ACController
             ' service's source.
             elog.Source = ACClientServiceName
 
-            Dim asm As Assembly = System.Reflection.Assembly.GetExecutingAssembly()
-            AppVersion = asm.GetName().Version
+            AppVersion = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
 
             ' The logger and shuttleParams must be ready before any Start or Stop action, since
             ' both log through them.
@@ -79,9 +78,7 @@ Public Class ACController
                 ' The current copy always matches its own path, so a count above one means another
                 ' copy is running from the same file. A same-named exe in another folder is not
                 ' counted.
-                Dim qr As Integer = (From g In paths Select g).Count
-
-                If qr > 1 AndAlso Not System.Reflection.Assembly.GetEntryAssembly().Location = "Empty" Then
+                If (From g In paths Select g).Count > 1 AndAlso Not System.Reflection.Assembly.GetEntryAssembly().Location = "Empty" Then
                     elog.WriteEntry(System.Reflection.Assembly.GetEntryAssembly().Location & " process already running. Process terminated.", EventLogEntryType.Information, eventId)
                     System.Diagnostics.Process.GetCurrentProcess().Kill()
                 End If
