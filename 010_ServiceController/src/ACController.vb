@@ -217,7 +217,7 @@ Public Class ACController
         Select Case ACServiceController.Status
             Case ServiceProcess.ServiceControllerStatus.Paused
                 SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Paused_server.ico")
-                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Paused"
+                SCNotifyIcon.Text = ACServiceController.DisplayName & " Service Paused"
                 ' Indexes 0 to 3 are Stop, Pause, Continue and Start in the order CreateMenu adds
                 ' them. Reordering the menu breaks every state block here.
                 SCContextMenu.MenuItems(0).Enabled = False
@@ -226,42 +226,42 @@ Public Class ACController
                 SCContextMenu.MenuItems(3).Enabled = False
             Case ServiceProcess.ServiceControllerStatus.Running
                 SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Running_server.ico")
-                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Running"
+                SCNotifyIcon.Text = ACServiceController.DisplayName & " Service Running"
                 SCContextMenu.MenuItems(0).Enabled = True
                 SCContextMenu.MenuItems(1).Enabled = True
                 SCContextMenu.MenuItems(2).Enabled = False
                 SCContextMenu.MenuItems(3).Enabled = False
             Case ServiceProcess.ServiceControllerStatus.Stopped
                 SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Stopped_server.ico")
-                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Stopped"
+                SCNotifyIcon.Text = ACServiceController.DisplayName & " Service Stopped"
                 SCContextMenu.MenuItems(0).Enabled = False
                 SCContextMenu.MenuItems(1).Enabled = False
                 SCContextMenu.MenuItems(2).Enabled = False
                 SCContextMenu.MenuItems(3).Enabled = True
             Case ServiceProcess.ServiceControllerStatus.StartPending
                 SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Paused_server.ico")
-                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Start Pending"
+                SCNotifyIcon.Text = ACServiceController.DisplayName & " Service Start Pending"
                 SCContextMenu.MenuItems(0).Enabled = False
                 SCContextMenu.MenuItems(1).Enabled = False
                 SCContextMenu.MenuItems(2).Enabled = False
                 SCContextMenu.MenuItems(3).Enabled = False
             Case ServiceProcess.ServiceControllerStatus.StopPending
                 SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Paused_server.ico")
-                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Stop Pending"
+                SCNotifyIcon.Text = ACServiceController.DisplayName & " Service Stop Pending"
                 SCContextMenu.MenuItems(0).Enabled = False
                 SCContextMenu.MenuItems(1).Enabled = False
                 SCContextMenu.MenuItems(2).Enabled = False
                 SCContextMenu.MenuItems(3).Enabled = False
             Case ServiceProcess.ServiceControllerStatus.ContinuePending
                 SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Paused_server.ico")
-                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Continue Pending"
+                SCNotifyIcon.Text = ACServiceController.DisplayName & " Service Continue Pending"
                 SCContextMenu.MenuItems(0).Enabled = False
                 SCContextMenu.MenuItems(1).Enabled = False
                 SCContextMenu.MenuItems(2).Enabled = False
                 SCContextMenu.MenuItems(3).Enabled = False
             Case ServiceProcess.ServiceControllerStatus.PausePending
                 SCNotifyIcon.Icon = New System.Drawing.Icon(AppDomain.CurrentDomain.BaseDirectory & "\Paused_server.ico")
-                SCNotifyIcon.Text = ACServiceController.DisplayName.ToString() & " Service Pause Pending"
+                SCNotifyIcon.Text = ACServiceController.DisplayName & " Service Pause Pending"
                 SCContextMenu.MenuItems(0).Enabled = False
                 SCContextMenu.MenuItems(1).Enabled = False
                 SCContextMenu.MenuItems(2).Enabled = False
