@@ -116,7 +116,7 @@ Partial Public Class AtlasCompressService
                 If clientRunning And shuttle.mServiceStopped Then
                     shuttle.mServiceStopped = False
                     shuttle.StartShuttle()
-                ElseIf Not clientRunning And Not shuttle.mServiceStopped AndAlso SafetoStopShuttle(shuttle.mCompressServiceConfig.SectionName) Then
+                ElseIf Not clientRunning And Not shuttle.mServiceStopped AndAlso SafeToStopShuttle(shuttle.mCompressServiceConfig.SectionName) Then
                     shuttle.mServiceStopped = True
                     shuttle.StopShuttle()
                 End If
@@ -132,8 +132,8 @@ Partial Public Class AtlasCompressService
     ''' <summary>
     ''' A shuttle may stop only while its compress state is 0, that is while no compression runs.
     ''' </summary>
-    Private Function SafetoStopShuttle(ByVal shuttle As String) As Boolean
-        If Utils.GetCompressServiceState(shuttle) <> 0 Then
+    Private Function SafeToStopShuttle(ByVal sectionName As String) As Boolean
+        If Utils.GetCompressServiceState(sectionName) <> 0 Then
             Return False
         End If
 
