@@ -19,8 +19,7 @@ Imports System.Data.SqlClient
         ' file is missing, Load throws and no install can run.
         Dim xConfigFile As System.Xml.Linq.XDocument = System.Xml.Linq.XDocument.Load(strConfigFilePath)
         Dim strACKeyList As System.Collections.Generic.IEnumerable(Of System.String) = From strAppSettingsKey As System.Xml.Linq.XElement In xConfigFile.Elements("configuration").Elements("appSettings").Elements("add") Where strAppSettingsKey.Attribute("key").Value = "AtlasServiceKey" Select strAppSettingsKey.Attribute("value").Value.Trim()
-        Dim intCount As Integer = strACKeyList.Count
-        If intCount > 0 Then
+        If strACKeyList.Count > 0 Then
             ' Single throws when AtlasServiceKey appears more than once; with no match the key
             ' stays empty and the plain name is used.
             acServiceKey = strACKeyList.Single
