@@ -215,7 +215,7 @@ Partial Public Class Configuration
     Private Sub txtExceptionMailServer_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkPushFiles.CheckedChanged,
         chkPullFiles.CheckedChanged, chkTransExLog.CheckedChanged, chkDebug.CheckedChanged, chkExcepLog.CheckedChanged, txtTransferUrl.TextChanged, txtPassword.TextChanged,
         txtExceptionMailTo.TextChanged, txtExceptionMailFrom.TextChanged, txtExceptionMailServer.TextChanged, txtXdsTemplate.TextChanged, chkAlwaysSequential.CheckedChanged,
-        optPullDecryptFile.CheckedChanged, optPushDecryptFile.CheckedChanged, optPullEncryptNone.CheckedChanged, optPushEncryptNone.CheckedChanged, cboPushEncyptionLevel.SelectedIndexChanged, cboPullEncyptionLevel.SelectedIndexChanged, chkEncryptConfig.CheckedChanged,
+        optPullDecryptFile.CheckedChanged, optPushDecryptFile.CheckedChanged, optPullEncryptNone.CheckedChanged, optPushEncryptNone.CheckedChanged, cboPushEncryptionLevel.SelectedIndexChanged, cboPullEncryptionLevel.SelectedIndexChanged, chkEncryptConfig.CheckedChanged,
         txtPushHoldDownLoop.TextChanged, txtPushSearchPattern.TextChanged, txtMaxFilesToCompress.TextChanged, txtThresholdLimitToArchive.TextChanged, txtPushFileExpr.TextChanged, txtPushMatchPattern.TextChanged, txtPushDirectory.TextChanged, txtPushInterval.TextChanged,
         txtPullHoldDownLoop.TextChanged, txtPullSearchPattern.TextChanged, txtInterval.TextChanged, txtPullFileExpr.TextChanged, txtPullDir.TextChanged, txtPullExt.TextChanged, txtPullMatchPattern.TextChanged,
         cboRemPushFldr.SelectedIndexChanged, cboRemPullFldr.SelectedIndexChanged, txtRSQUrl.TextChanged, txtRDSUrl.TextChanged, txtPARUrl.TextChanged, txtEmailUserName.TextChanged, txtEmailPassword.TextChanged, txtInstallID.TextChanged, txtSiteID.TextChanged, txtSitePhoneNo.TextChanged, txtPrimSiteContact.TextChanged,
@@ -420,8 +420,8 @@ Partial Public Class Configuration
 
         optPushEncryptNone.Checked = True
         ' -1 leaves no encryption level selected.
-        cboPushEncyptionLevel.SelectedIndex = -1
-        cboPullEncyptionLevel.SelectedIndex = -1
+        cboPushEncryptionLevel.SelectedIndex = -1
+        cboPullEncryptionLevel.SelectedIndex = -1
 
         optPullEncryptNone.Checked = True
         ' Comes after the archive box is cleared. If the index changes, its handler writes the

@@ -33,7 +33,7 @@ Partial Class Configuration
         Me.Label16 = New System.Windows.Forms.Label()
         Me.tbpPullSett = New System.Windows.Forms.TabPage()
         Me.gbPull = New System.Windows.Forms.GroupBox()
-        Me.cboPullEncyptionLevel = New System.Windows.Forms.ComboBox()
+        Me.cboPullEncryptionLevel = New System.Windows.Forms.ComboBox()
         Me.Label26 = New System.Windows.Forms.Label()
         Me.Label23 = New System.Windows.Forms.Label()
         Me.optPullDecryptFile = New System.Windows.Forms.RadioButton()
@@ -63,7 +63,7 @@ Partial Class Configuration
         Me.btnPushArchiveDirectory = New System.Windows.Forms.Button()
         Me.txtPushArchiveDirectory = New System.Windows.Forms.TextBox()
         Me.lblPushArchiveDirectory = New System.Windows.Forms.Label()
-        Me.cboPushEncyptionLevel = New System.Windows.Forms.ComboBox()
+        Me.cboPushEncryptionLevel = New System.Windows.Forms.ComboBox()
         Me.Label25 = New System.Windows.Forms.Label()
         Me.Label24 = New System.Windows.Forms.Label()
         Me.optPushDecryptFile = New System.Windows.Forms.RadioButton()
@@ -416,7 +416,7 @@ Partial Class Configuration
         '
         'gbPull
         '
-        Me.gbPull.Controls.Add(Me.cboPullEncyptionLevel)
+        Me.gbPull.Controls.Add(Me.cboPullEncryptionLevel)
         Me.gbPull.Controls.Add(Me.Label26)
         Me.gbPull.Controls.Add(Me.Label23)
         Me.gbPull.Controls.Add(Me.optPullDecryptFile)
@@ -448,17 +448,17 @@ Partial Class Configuration
         Me.gbPull.TabStop = False
         Me.gbPull.Text = "Pull Settings"
         '
-        'cboPullEncyptionLevel
+        'cboPullEncryptionLevel
         '
-        Me.cboPullEncyptionLevel.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cboPullEncyptionLevel.Enabled = False
-        Me.cboPullEncyptionLevel.FormattingEnabled = True
-        Me.cboPullEncyptionLevel.Items.AddRange(New Object() {"3DES", "AES"})
-        Me.cboPullEncyptionLevel.Location = New System.Drawing.Point(494, 176)
-        Me.cboPullEncyptionLevel.Name = "cboPullEncyptionLevel"
-        Me.cboPullEncyptionLevel.Size = New System.Drawing.Size(121, 21)
-        Me.cboPullEncyptionLevel.TabIndex = 48
-        Me.cboPullEncyptionLevel.Tag = "PULL_ENCRYPTION_LEVEL"
+        Me.cboPullEncryptionLevel.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboPullEncryptionLevel.Enabled = False
+        Me.cboPullEncryptionLevel.FormattingEnabled = True
+        Me.cboPullEncryptionLevel.Items.AddRange(New Object() {"3DES", "AES"})
+        Me.cboPullEncryptionLevel.Location = New System.Drawing.Point(494, 176)
+        Me.cboPullEncryptionLevel.Name = "cboPullEncryptionLevel"
+        Me.cboPullEncryptionLevel.Size = New System.Drawing.Size(121, 21)
+        Me.cboPullEncryptionLevel.TabIndex = 48
+        Me.cboPullEncryptionLevel.Tag = "PULL_ENCRYPTION_LEVEL"
         '
         'Label26
         '
@@ -712,7 +712,7 @@ Partial Class Configuration
         Me.gbPushSettings.Controls.Add(Me.btnPushArchiveDirectory)
         Me.gbPushSettings.Controls.Add(Me.txtPushArchiveDirectory)
         Me.gbPushSettings.Controls.Add(Me.lblPushArchiveDirectory)
-        Me.gbPushSettings.Controls.Add(Me.cboPushEncyptionLevel)
+        Me.gbPushSettings.Controls.Add(Me.cboPushEncryptionLevel)
         Me.gbPushSettings.Controls.Add(Me.Label25)
         Me.gbPushSettings.Controls.Add(Me.Label24)
         Me.gbPushSettings.Controls.Add(Me.optPushDecryptFile)
@@ -780,17 +780,17 @@ Partial Class Configuration
         Me.lblPushArchiveDirectory.TabIndex = 48
         Me.lblPushArchiveDirectory.Text = "Archive Directory"
         '
-        'cboPushEncyptionLevel
+        'cboPushEncryptionLevel
         '
-        Me.cboPushEncyptionLevel.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cboPushEncyptionLevel.Enabled = False
-        Me.cboPushEncyptionLevel.FormattingEnabled = True
-        Me.cboPushEncyptionLevel.Items.AddRange(New Object() {"3DES", "AES"})
-        Me.cboPushEncyptionLevel.Location = New System.Drawing.Point(494, 202)
-        Me.cboPushEncyptionLevel.Name = "cboPushEncyptionLevel"
-        Me.cboPushEncyptionLevel.Size = New System.Drawing.Size(121, 21)
-        Me.cboPushEncyptionLevel.TabIndex = 47
-        Me.cboPushEncyptionLevel.Tag = "PUSH_ENCRYPTION_LEVEL"
+        Me.cboPushEncryptionLevel.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboPushEncryptionLevel.Enabled = False
+        Me.cboPushEncryptionLevel.FormattingEnabled = True
+        Me.cboPushEncryptionLevel.Items.AddRange(New Object() {"3DES", "AES"})
+        Me.cboPushEncryptionLevel.Location = New System.Drawing.Point(494, 202)
+        Me.cboPushEncryptionLevel.Name = "cboPushEncryptionLevel"
+        Me.cboPushEncryptionLevel.Size = New System.Drawing.Size(121, 21)
+        Me.cboPushEncryptionLevel.TabIndex = 47
+        Me.cboPushEncryptionLevel.Tag = "PUSH_ENCRYPTION_LEVEL"
         '
         'Label25
         '

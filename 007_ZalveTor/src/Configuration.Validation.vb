@@ -212,7 +212,7 @@ Partial Public Class Configuration
             End If
             ' The CheckedChanged handler normally preselects a level, so this mainly catches a
             ' list with no items.
-            If optPushEncryptFile.Checked AndAlso cboPushEncyptionLevel.SelectedIndex = -1 Then
+            If optPushEncryptFile.Checked AndAlso cboPushEncryptionLevel.SelectedIndex = -1 Then
                 vPushStatus = False
                 sbPush.AppendLine("Push Settings -> Encryption Level -> Cannot be empty.")
             End If
@@ -261,7 +261,7 @@ Partial Public Class Configuration
                 vPullStatus = False
                 sbPull.AppendLine("Pull Settings -> Rename File Expression -> Cannot be empty. This should be ""$1$2$3""")
             End If
-            If optPullEncryptFile.Checked AndAlso cboPullEncyptionLevel.SelectedIndex = -1 Then
+            If optPullEncryptFile.Checked AndAlso cboPullEncryptionLevel.SelectedIndex = -1 Then
                 vPullStatus = False
                 sbPull.AppendLine("Pull Settings -> Encryption Level -> Cannot be empty.")
             End If
@@ -339,13 +339,13 @@ Partial Public Class Configuration
     ''' </summary>
     Private Sub optPushEncryptFile_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles optPushEncryptFile.CheckedChanged
         If optPushEncryptFile.Checked Then
-            cboPushEncyptionLevel.Enabled = True
-            If cboPushEncyptionLevel.SelectedIndex = -1 Then
-                cboPushEncyptionLevel.SelectedIndex = 0
+            cboPushEncryptionLevel.Enabled = True
+            If cboPushEncryptionLevel.SelectedIndex = -1 Then
+                cboPushEncryptionLevel.SelectedIndex = 0
             End If
         Else
-            cboPushEncyptionLevel.Enabled = False
-            cboPushEncyptionLevel.SelectedIndex = -1
+            cboPushEncryptionLevel.Enabled = False
+            cboPushEncryptionLevel.SelectedIndex = -1
         End If
         DataChanged = True
     End Sub
@@ -356,13 +356,13 @@ Partial Public Class Configuration
     ''' </summary>
     Private Sub optPullEncryptFile_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles optPullEncryptFile.CheckedChanged
         If optPullEncryptFile.Checked Then
-            cboPullEncyptionLevel.Enabled = True
-            If cboPullEncyptionLevel.SelectedIndex = -1 Then
-                cboPullEncyptionLevel.SelectedIndex = 0
+            cboPullEncryptionLevel.Enabled = True
+            If cboPullEncryptionLevel.SelectedIndex = -1 Then
+                cboPullEncryptionLevel.SelectedIndex = 0
             End If
         Else
-            cboPullEncyptionLevel.Enabled = False
-            cboPullEncyptionLevel.SelectedIndex = -1
+            cboPullEncryptionLevel.Enabled = False
+            cboPullEncryptionLevel.SelectedIndex = -1
         End If
         DataChanged = True
     End Sub

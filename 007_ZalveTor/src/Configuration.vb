@@ -45,10 +45,10 @@ Partial Public Class Configuration
     Friend WithEvents optPushDecryptFile As RadioButton
     Friend WithEvents optPushEncryptFile As RadioButton
     Friend WithEvents optPushEncryptNone As RadioButton
-    Friend WithEvents cboPushEncyptionLevel As ComboBox
+    Friend WithEvents cboPushEncryptionLevel As ComboBox
     Friend WithEvents Label25 As Label
     Friend WithEvents Label26 As Label
-    Friend WithEvents cboPullEncyptionLevel As ComboBox
+    Friend WithEvents cboPullEncryptionLevel As ComboBox
     Friend WithEvents btnManageUser As Button
     Friend WithEvents chkEncryptConfig As CheckBox
     Friend WithEvents pnlOtherConfig As Panel

@@ -61,7 +61,7 @@ Partial Class ManualTest
         Me.txtFileExt = New System.Windows.Forms.TextBox()
         Me.label7 = New System.Windows.Forms.Label()
         Me.groupBox2 = New System.Windows.Forms.GroupBox()
-        Me.cboEncyptionLevel = New System.Windows.Forms.ComboBox()
+        Me.cboEncryptionLevel = New System.Windows.Forms.ComboBox()
         Me.Label14 = New System.Windows.Forms.Label()
         Me.optDecryptFile = New System.Windows.Forms.RadioButton()
         Me.optEncryptFile = New System.Windows.Forms.RadioButton()
@@ -522,7 +522,7 @@ Partial Class ManualTest
         '
         'groupBox2
         '
-        Me.groupBox2.Controls.Add(Me.cboEncyptionLevel)
+        Me.groupBox2.Controls.Add(Me.cboEncryptionLevel)
         Me.groupBox2.Controls.Add(Me.Label14)
         Me.groupBox2.Controls.Add(Me.optDecryptFile)
         Me.groupBox2.Controls.Add(Me.optEncryptFile)
@@ -548,19 +548,19 @@ Partial Class ManualTest
         Me.groupBox2.TabStop = False
         Me.groupBox2.Text = "Transfer"
         '
-        'cboEncyptionLevel
+        'cboEncryptionLevel
         '
-        Me.cboEncyptionLevel.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cboEncyptionLevel.Enabled = False
-        Me.cboEncyptionLevel.FlatStyle = System.Windows.Forms.FlatStyle.System
-        Me.cboEncyptionLevel.ForeColor = System.Drawing.SystemColors.WindowText
-        Me.cboEncyptionLevel.FormattingEnabled = True
-        Me.cboEncyptionLevel.Items.AddRange(New Object() {"3DES", "AES"})
-        Me.cboEncyptionLevel.Location = New System.Drawing.Point(136, 157)
-        Me.cboEncyptionLevel.Name = "cboEncyptionLevel"
-        Me.cboEncyptionLevel.Size = New System.Drawing.Size(234, 21)
-        Me.cboEncyptionLevel.TabIndex = 33
-        Me.cboEncyptionLevel.Tag = "ENCRYPTION_LEVEL"
+        Me.cboEncryptionLevel.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboEncryptionLevel.Enabled = False
+        Me.cboEncryptionLevel.FlatStyle = System.Windows.Forms.FlatStyle.System
+        Me.cboEncryptionLevel.ForeColor = System.Drawing.SystemColors.WindowText
+        Me.cboEncryptionLevel.FormattingEnabled = True
+        Me.cboEncryptionLevel.Items.AddRange(New Object() {"3DES", "AES"})
+        Me.cboEncryptionLevel.Location = New System.Drawing.Point(136, 157)
+        Me.cboEncryptionLevel.Name = "cboEncryptionLevel"
+        Me.cboEncryptionLevel.Size = New System.Drawing.Size(234, 21)
+        Me.cboEncryptionLevel.TabIndex = 33
+        Me.cboEncryptionLevel.Tag = "ENCRYPTION_LEVEL"
         '
         'Label14
         '
@@ -1016,7 +1016,7 @@ Partial Class ManualTest
     Friend WithEvents optEncryptFile As System.Windows.Forms.RadioButton
     Friend WithEvents optEncryptNone As System.Windows.Forms.RadioButton
     Private WithEvents Label13 As System.Windows.Forms.Label
-    Private WithEvents cboEncyptionLevel As System.Windows.Forms.ComboBox
+    Private WithEvents cboEncryptionLevel As System.Windows.Forms.ComboBox
     Private WithEvents Label14 As System.Windows.Forms.Label
 
 End Class

@@ -441,9 +441,9 @@ Public Class ManualTest
         ' Encrypt with 3DES sends 1, with AES sends 2, decrypt sends 3, and none sends 0. If the
         ' level matches neither name, no /ENCRDECRLEVEL is added.
         If (optEncryptFile.Checked = True) Then
-            If cboEncyptionLevel.SelectedItem.ToString.ToUpper = "3DES" Then
+            If cboEncryptionLevel.SelectedItem.ToString.ToUpper = "3DES" Then
                 commandHelper.AddCommandArguments("/ENCRDECRLEVEL", "1")
-            ElseIf cboEncyptionLevel.SelectedItem.ToString.ToUpper = "AES" Then
+            ElseIf cboEncryptionLevel.SelectedItem.ToString.ToUpper = "AES" Then
                 commandHelper.AddCommandArguments("/ENCRDECRLEVEL", "2")
             End If
         ElseIf optDecryptFile.Checked = True Then
@@ -1039,13 +1039,13 @@ Public Class ManualTest
 
     Private Sub optEncryptFile_CheckedChanged(sender As Object, e As EventArgs) Handles optEncryptFile.CheckedChanged
         If optEncryptFile.Checked = True Then
-            cboEncyptionLevel.Enabled = True
+            cboEncryptionLevel.Enabled = True
             ' Encrypt defaults to the first level. Leaving it clears the selection, which
             ' LoadExecutionParams reads only while Encrypt is checked.
-            cboEncyptionLevel.SelectedIndex = 0
+            cboEncryptionLevel.SelectedIndex = 0
         Else
-            cboEncyptionLevel.Enabled = False
-            cboEncyptionLevel.SelectedIndex = -1
+            cboEncryptionLevel.Enabled = False
+            cboEncryptionLevel.SelectedIndex = -1
         End If
     End Sub
 
