@@ -95,40 +95,40 @@ Partial Public Class Configuration
         htRecord.Add(lstRequiredConstant(13), "")
 
         Dim apSettingsNode As XmlNode = xDoc.GetElementsByTagName("appSettings")(0)
-        For Each xn1 As XmlNode In apSettingsNode
-            If xn1.LocalName.ToLower = "add" Then
+        For Each settingNode As XmlNode In apSettingsNode
+            If settingNode.LocalName.ToLower = "add" Then
                 Dim xKey As String
-                xKey = xn1.Attributes("key").Value
+                xKey = settingNode.Attributes("key").Value
 
                 ' If a key appears more than once, the last occurrence wins.
                 If xKey = lstRequiredConstant(0) Then
-                    htRecord(lstRequiredConstant(0)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(0)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(1) Then
-                    htRecord(lstRequiredConstant(1)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(1)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(2) Then
-                    htRecord(lstRequiredConstant(2)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(2)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(3) Then
-                    htRecord(lstRequiredConstant(3)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(3)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(4) Then
-                    htRecord(lstRequiredConstant(4)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(4)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(5) Then
-                    htRecord(lstRequiredConstant(5)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(5)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(6) Then
-                    htRecord(lstRequiredConstant(6)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(6)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(7) Then
-                    htRecord(lstRequiredConstant(7)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(7)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(8) Then
-                    htRecord(lstRequiredConstant(8)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(8)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(9) Then
-                    htRecord(lstRequiredConstant(9)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(9)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(10) Then
-                    htRecord(lstRequiredConstant(10)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(10)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(11) Then
-                    htRecord(lstRequiredConstant(11)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(11)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(12) Then
-                    htRecord(lstRequiredConstant(12)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(12)) = settingNode.Attributes("value").Value
                 ElseIf xKey = lstRequiredConstant(13) Then
-                    htRecord(lstRequiredConstant(13)) = xn1.Attributes("value").Value
+                    htRecord(lstRequiredConstant(13)) = settingNode.Attributes("value").Value
                 End If
             End If
         Next
