@@ -223,9 +223,9 @@ GETSHUTTLE:
                             ' Directories must match exactly, including case and any trailing
                             ' backslash, before patterns are compared.
                             If mchild.Attributes("key").Value = "PUSH_DIRECTORY" AndAlso mchild.Attributes("value").Value = Directory Then
-                                For Each mchild1 As XmlNode In mNode.ChildNodes
-                                    If (mchild1.Attributes("key").Value = "PUSH_SEARCH_PATTERN") Then
-                                        Dim mSearchPattern As String = mchild1.Attributes("value").Value
+                                For Each mPatternChild As XmlNode In mNode.ChildNodes
+                                    If (mPatternChild.Attributes("key").Value = "PUSH_SEARCH_PATTERN") Then
+                                        Dim mSearchPattern As String = mPatternChild.Attributes("value").Value
                                         ' Patterns conflict when either side is "*.*" or both
                                         ' match ignoring case. "*.TXT" against "*.txt" conflicts,
                                         ' "*.txt" against "*.xml" does not, and "*.txt" against
@@ -244,9 +244,9 @@ GETSHUTTLE:
                             End If
                         Else
                             If mchild.Attributes("key").Value = "PULL_DIRECTORY" AndAlso mchild.Attributes("value").Value = Directory Then
-                                For Each mchild1 As XmlNode In mNode.ChildNodes
-                                    If (mchild1.Attributes("key").Value = "PULL_SEARCH_PATTERN") Then
-                                        Dim mSearchPattern As String = mchild1.Attributes("value").Value
+                                For Each mPatternChild As XmlNode In mNode.ChildNodes
+                                    If (mPatternChild.Attributes("key").Value = "PULL_SEARCH_PATTERN") Then
+                                        Dim mSearchPattern As String = mPatternChild.Attributes("value").Value
                                         If mSearchPattern = "*.*" Or mSearchPattern.ToUpper = SearchPattern.ToUpper Or SearchPattern = "*.*" Then
 
                                             CheckForDuplicateShuttle = True
