@@ -143,19 +143,19 @@ Partial Public Class Configuration
                         If node.LocalName.ToLower() = "add" Then
                             If (node.Attributes("key").Value() = "SHUTTLES") Then
                                 Dim Shuttles As String() = node.Attributes("value").Value.Split(CChar(","))
-                                Dim Shuttle As String()
+                                Dim KeptShuttles As String()
                                 ' The new array is one entry shorter than the stored list, so the
                                 ' selected name must appear exactly once in SHUTTLES. For example,
                                 ' deleting B from "A,B,C" stores "A,C".
-                                ReDim Shuttle(Shuttles.Length - 2)
+                                ReDim KeptShuttles(Shuttles.Length - 2)
                                 Dim idx As Integer = 0
                                 For Each s As String In Shuttles
                                     If s <> cboShuttles.SelectedItem Then
-                                        Shuttle(idx) = s
+                                        KeptShuttles(idx) = s
                                         idx += 1
                                     End If
                                 Next
-                                node.Attributes("value").Value = Join(Shuttle, ",")
+                                node.Attributes("value").Value = Join(KeptShuttles, ",")
                                 ' Only the first SHUTTLES entry is rewritten.
                                 Exit For
                             End If
@@ -229,18 +229,18 @@ Partial Public Class Configuration
                         cboRemPushFldr.Items.Add("\" & row("USER") & "\OUTBOX")
                     Next row
 
-                    Dim Count1 As Integer
-                    For Count1 = 0 To cboRemPullFldr.Items.Count - 1
-                        If cboRemPullFldr.Items.Item(Count1).ToString = "\" + Trim(txtUserName.Text) + "\OUTBOX" Then
-                            cboRemPullFldr.SelectedIndex = Count1
+                    Dim pullIndex As Integer
+                    For pullIndex = 0 To cboRemPullFldr.Items.Count - 1
+                        If cboRemPullFldr.Items.Item(pullIndex).ToString = "\" + Trim(txtUserName.Text) + "\OUTBOX" Then
+                            cboRemPullFldr.SelectedIndex = pullIndex
                             Exit For
                         End If
                     Next
 
-                    Dim Count2 As Integer
-                    For Count2 = 0 To cboRemPushFldr.Items.Count - 1
-                        If cboRemPushFldr.Items.Item(Count2).ToString = "\" + Trim(txtUserName.Text) + "\INBOX" Then
-                            cboRemPushFldr.SelectedIndex = Count2
+                    Dim pushIndex As Integer
+                    For pushIndex = 0 To cboRemPushFldr.Items.Count - 1
+                        If cboRemPushFldr.Items.Item(pushIndex).ToString = "\" + Trim(txtUserName.Text) + "\INBOX" Then
+                            cboRemPushFldr.SelectedIndex = pushIndex
                             Exit For
                         End If
                     Next
@@ -272,11 +272,11 @@ Partial Public Class Configuration
 
         Try
             Dim appPath As String = AppDomain.CurrentDomain.BaseDirectory + "\" + "ALogViewer.exe"
-            Dim i As New System.Diagnostics.ProcessStartInfo(appPath, "AC")
+            Dim startInfo As New System.Diagnostics.ProcessStartInfo(appPath, "AC")
             ' At most one viewer is started. If a matching process is already running, nothing
             ' happens.
             If Not IsProcessOpen("ALogViewer") Then
-                Process.Start(i)
+                Process.Start(startInfo)
             End If
         Catch ex As Exception
             MessageBox.Show(ex.Message)
