@@ -523,10 +523,9 @@ GOTOMCHILD:
             hour = IIf(time.Hours < 10, "0" & time.Hours, time.Hours)
             meridiem = "AM"
         End If
-        Dim strTime As String = hour & ":" & _
+        Return hour & ":" & _
                                 IIf(time.Minutes < 10, "0" & time.Minutes, time.Minutes) & " " & _
                                 meridiem
-        Return strTime
     End Function
 
     Public Sub ValidateIheITIActivated()

@@ -105,8 +105,7 @@ Partial Public Class Configuration
                                                                                 oTabControl.Text = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
                                                                             Catch ex As Exception
                                                                                 'Exception occur when decrypt text, application will load the original text
-                                                                                Dim Temp As String = oNode.Attributes("value").Value
-                                                                                oTabControl.Text = Temp
+                                                                                oTabControl.Text = oNode.Attributes("value").Value
                                                                             End Try
                                                                         End If
                                                                     End If
@@ -145,8 +144,7 @@ Partial Public Class Configuration
                                                                                 oTabControl.Text = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
                                                                             Catch ex As Exception
                                                                                 'Exception occur when decrypt text, application will load the original text
-                                                                                Dim Temp As String = oNode.Attributes("value").Value
-                                                                                oTabControl.Text = Temp
+                                                                                oTabControl.Text = oNode.Attributes("value").Value
 
                                                                             End Try
                                                                         End If
@@ -178,8 +176,7 @@ Partial Public Class Configuration
                                                                                 oTabControl.checked = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
                                                                             Catch ex As Exception
                                                                                 'Exception occur when decrypt text, application will load the original text
-                                                                                Dim Temp As String = oNode.Attributes("value").Value
-                                                                                oTabControl.checked = Temp
+                                                                                oTabControl.checked = oNode.Attributes("value").Value
                                                                             End Try
                                                                         End If
                                                                     End If
