@@ -6,7 +6,7 @@ Partial Public Class Configuration
     Private Sub HandleConfigFile(ByVal LoadOnly As Boolean, ByVal ShuttleName As String)
         Dim EncryptConfig As Boolean = False
         Dim PushDirectory, PushSearchPattern, PullDirectory, PullSearchPattern As String
-        Dim XDocument As XmlDocument
+        Dim ServiceDocument As XmlDocument
         Dim ELXDocument As XmlDocument
 
         'Init string
@@ -27,13 +27,13 @@ Partial Public Class Configuration
                 ClearValues()
             End If
 
-            XDocument = New XmlDocument
+            ServiceDocument = New XmlDocument
             ELXDocument = New XmlDocument
 
             ' Both files are loaded on load as well as save. A missing or malformed file throws
             ' before any control is touched.
             ELXDocument.Load(Application.StartupPath & "\Atlas.Connectivity.Library.Logging.dll.config")
-            XDocument.Load(Application.StartupPath & "\atlasconnectservice.exe.config")
+            ServiceDocument.Load(Application.StartupPath & "\atlasconnectservice.exe.config")
 
             For Each oControl As Control In Me.Controls
                 'When looking up controls, the TabControl holds the GroupBox/Panel containers with the actual controls
@@ -53,7 +53,7 @@ Partial Public Class Configuration
                                     If Not oTabControl.Tag = "" Then
                                         'Object with Tag setting can be process here
                                         'Lookup for this settings in configuration file
-                                        For Each ShuttleNode As XmlNode In XDocument.GetElementsByTagName(ShuttleName)
+                                        For Each ShuttleNode As XmlNode In ServiceDocument.GetElementsByTagName(ShuttleName)
                                             For Each oNode As XmlNode In ShuttleNode.ChildNodes
                                                 If oNode.LocalName.ToLower = "add" Then
                                                     ' Every "add" element under the shuttle element must
@@ -324,7 +324,7 @@ Partial Public Class Configuration
                                                     ' This requires an appSettings element in the
                                                     ' service config. Without one, indexing returns
                                                     ' Nothing and the loop throws.
-                                                    For Each oNode As XmlNode In XDocument.GetElementsByTagName("appSettings")(0)
+                                                    For Each oNode As XmlNode In ServiceDocument.GetElementsByTagName("appSettings")(0)
                                                         If oNode.LocalName.ToLower = "add" Then
                                                             For Each oTempControlTab As Object In oTabControl.Controls
                                                                 ' Only tagged controls inside the nested group box
@@ -350,7 +350,7 @@ Partial Public Class Configuration
                                                     Next
                                                 Case "System.Windows.Forms.TextBox"
                                                     If oTabControl.Tag <> "" Then
-                                                        For Each oNode As XmlNode In XDocument.GetElementsByTagName("appSettings")(0)
+                                                        For Each oNode As XmlNode In ServiceDocument.GetElementsByTagName("appSettings")(0)
                                                             If oNode.LocalName.ToLower = "add" Then
                                                                 AddmailConfigToELConfig(ELXDocument, LoadOnly, oTabControl.tag.ToString, oTabControl.Text)
                                                             End If
@@ -358,7 +358,7 @@ Partial Public Class Configuration
                                                     End If
                                                 Case "System.Windows.Forms.CheckBox"
                                                     If oTabControl.Tag <> "" Then
-                                                        For Each oNode As XmlNode In XDocument.GetElementsByTagName("appSettings")(0)
+                                                        For Each oNode As XmlNode In ServiceDocument.GetElementsByTagName("appSettings")(0)
                                                             If oNode.LocalName.ToLower = "add" Then
                                                                 AddmailConfigToELConfig(ELXDocument, LoadOnly, oTabControl.tag.ToString, oTabControl.checked.ToString)
                                                             End If
@@ -393,7 +393,7 @@ Partial Public Class Configuration
                                                 ' Checkboxes on pnlOtherConfig are always stored as
                                                 ' plain "True" or "False" and are never encrypted or
                                                 ' decrypted.
-                                                For Each otabnode As XmlNode In XDocument.GetElementsByTagName("appSettings")(0)
+                                                For Each otabnode As XmlNode In ServiceDocument.GetElementsByTagName("appSettings")(0)
                                                     If otabnode.LocalName.ToLower = "add" Then
                                                         If otabnode.Attributes("key").Value = oPanelControl.tag Then
                                                             If LoadOnly = False Then  'Get data from checkbox and update configuration file
@@ -469,7 +469,7 @@ Partial Public Class Configuration
                         ' then every change lives only in the in-memory XmlDocuments. The service
                         ' file is written first, so if the second save fails the first file is
                         ' already changed.
-                        XDocument.Save(Application.StartupPath & "\atlasconnectservice.exe.config")
+                        ServiceDocument.Save(Application.StartupPath & "\atlasconnectservice.exe.config")
                         ELXDocument.Save(Application.StartupPath & "\Atlas.Connectivity.Library.Logging.dll.config")
                     Else
                         ' The tab index must match the pull tab's position in tbcServiceConf. It
