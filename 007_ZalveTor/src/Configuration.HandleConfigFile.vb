@@ -46,11 +46,11 @@ Partial Public Class Configuration
                             ' placed directly on a tab page are ignored.
                             If oGroupBox.GetType.ToString = "System.Windows.Forms.GroupBox" Then
                                 'Loop through controls within groupboxes
-                                For Each oTabControl As Object In oGroupBox.Controls
+                                For Each oGroupControl As Object In oGroupBox.Controls
                                     ' Only controls with a Tag are mapped. The Tag must equal the
                                     ' "key" attribute of an "add" element under the shuttle
                                     ' element.
-                                    If Not oTabControl.Tag = "" Then
+                                    If Not oGroupControl.Tag = "" Then
                                         'Object with Tag setting can be process here
                                         'Lookup for this settings in configuration file
                                         For Each ShuttleNode As XmlNode In ServiceDocument.GetElementsByTagName(ShuttleName)
@@ -59,36 +59,36 @@ Partial Public Class Configuration
                                                     ' Every "add" element under the shuttle element must
                                                     ' carry "key" and "value" attributes. A missing
                                                     ' attribute returns Nothing and the access throws.
-                                                    If oNode.Attributes("key").Value = oTabControl.Tag Then
-                                                        Select Case oTabControl.GetType.ToString
+                                                    If oNode.Attributes("key").Value = oGroupControl.Tag Then
+                                                        Select Case oGroupControl.GetType.ToString
                                                             Case "System.Windows.Forms.TextBox"
                                                                 'Check  the control name to process different textbox
-                                                                If oTabControl.Name = "txtPassword" Then
+                                                                If oGroupControl.Name = "txtPassword" Then
                                                                     If LoadOnly = False Then  'Get data from textbox and update configuration file
 
                                                                         ' The password is always encrypted, whatever
                                                                         ' chkEncryptConfig says. On load, Decrypt below has
                                                                         ' no fallback catch, so a failed decrypt propagates
                                                                         ' out of the whole method.
-                                                                        oNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(oTabControl.Text)
+                                                                        oNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(oGroupControl.Text)
 
                                                                     Else
                                                                         'Load data from configuration to textbox
                                                                         If oNode.Attributes("value").Value <> "" Then
-                                                                            oTabControl.text = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
+                                                                            oGroupControl.text = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
                                                                         Else
-                                                                            oTabControl.text = ""
+                                                                            oGroupControl.text = ""
                                                                         End If
                                                                     End If
-                                                                ElseIf oTabControl.Name = "txtChunkSize" Then
+                                                                ElseIf oGroupControl.Name = "txtChunkSize" Then
                                                                     If LoadOnly = False Then  'Get data from textbox and update configuration file
 
                                                                         If EncryptConfig = True Then
                                                                             'Set textbox value to correct valid data before saving
-                                                                            oNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(Helper.ValidateChunkSize(Trim(oTabControl.Text)))
+                                                                            oNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(Helper.ValidateChunkSize(Trim(oGroupControl.Text)))
                                                                         Else
                                                                             'Set textbox value to correct valid data before saving
-                                                                            oNode.Attributes("value").Value = Helper.ValidateChunkSize(Trim(oTabControl.Text))
+                                                                            oNode.Attributes("value").Value = Helper.ValidateChunkSize(Trim(oGroupControl.Text))
                                                                         End If
                                                                     Else
                                                                         'Load data from configuration to textbox
@@ -102,10 +102,10 @@ Partial Public Class Configuration
                                                                             ' encryption on or off both load. The mode is
                                                                             ' detected per value, not from the checkbox.
                                                                             Try
-                                                                                oTabControl.Text = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
+                                                                                oGroupControl.Text = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
                                                                             Catch ex As Exception
                                                                                 'Exception occur when decrypt text, application will load the original text
-                                                                                oTabControl.Text = oNode.Attributes("value").Value
+                                                                                oGroupControl.Text = oNode.Attributes("value").Value
                                                                             End Try
                                                                         End If
                                                                     End If
@@ -116,9 +116,9 @@ Partial Public Class Configuration
                                                                         ' becomes "C:\In".
                                                                         Dim sTemp As String = String.Empty
                                                                         If EncryptConfig = True Then
-                                                                            sTemp = AtlasConnectEncryption.Encryption.Encrypt(Trim(oTabControl.Text))
+                                                                            sTemp = AtlasConnectEncryption.Encryption.Encrypt(Trim(oGroupControl.Text))
                                                                         Else
-                                                                            sTemp = Trim(oTabControl.Text)
+                                                                            sTemp = Trim(oGroupControl.Text)
                                                                         End If
 
                                                                         oNode.Attributes("value").Value = sTemp
@@ -127,13 +127,13 @@ Partial Public Class Configuration
                                                                         ' encrypted text, because sTemp was encrypted above.
                                                                         ' CheckForDuplicateShuttle then receives encrypted
                                                                         ' strings, not the plain folder and pattern.
-                                                                        If oTabControl.tag = "PUSH_DIRECTORY" Then
+                                                                        If oGroupControl.tag = "PUSH_DIRECTORY" Then
                                                                             PushDirectory = sTemp
-                                                                        ElseIf oTabControl.tag = "PUSH_SEARCH_PATTERN" Then
+                                                                        ElseIf oGroupControl.tag = "PUSH_SEARCH_PATTERN" Then
                                                                             PushSearchPattern = sTemp
-                                                                        ElseIf oTabControl.tag = "PULL_DIRECTORY" Then
+                                                                        ElseIf oGroupControl.tag = "PULL_DIRECTORY" Then
                                                                             PullDirectory = sTemp
-                                                                        ElseIf oTabControl.tag = "PULL_SEARCH_PATTERN" Then
+                                                                        ElseIf oGroupControl.tag = "PULL_SEARCH_PATTERN" Then
                                                                             PullSearchPattern = sTemp
                                                                         End If
                                                                     Else
@@ -141,10 +141,10 @@ Partial Public Class Configuration
                                                                             Continue For
                                                                         Else
                                                                             Try
-                                                                                oTabControl.Text = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
+                                                                                oGroupControl.Text = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
                                                                             Catch ex As Exception
                                                                                 'Exception occur when decrypt text, application will load the original text
-                                                                                oTabControl.Text = oNode.Attributes("value").Value
+                                                                                oGroupControl.Text = oNode.Attributes("value").Value
 
                                                                             End Try
                                                                         End If
@@ -156,14 +156,14 @@ Partial Public Class Configuration
                                                                     If EncryptConfig = True Then
                                                                         ' Checked is converted implicitly to "True" or
                                                                         ' "False" before encryption.
-                                                                        oNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(oTabControl.checked)
+                                                                        oNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(oGroupControl.checked)
                                                                     Else
-                                                                        oNode.Attributes("value").Value = oTabControl.checked
+                                                                        oNode.Attributes("value").Value = oGroupControl.checked
                                                                     End If
                                                                 Else
                                                                     'Load data from configuration to checkbox
                                                                     If oNode.Attributes("value").Value = "" Then
-                                                                        oTabControl.checked = False
+                                                                        oGroupControl.checked = False
                                                                     Else
                                                                         'Load data from configuration to textbox
                                                                         If oNode.Attributes("value").Value.Trim = String.Empty Then
@@ -173,10 +173,10 @@ Partial Public Class Configuration
                                                                                 ' The decrypted string is converted to Boolean. If
                                                                                 ' neither it nor the raw fallback converts, the
                                                                                 ' exception from the catch propagates.
-                                                                                oTabControl.checked = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
+                                                                                oGroupControl.checked = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
                                                                             Catch ex As Exception
                                                                                 'Exception occur when decrypt text, application will load the original text
-                                                                                oTabControl.checked = oNode.Attributes("value").Value
+                                                                                oGroupControl.checked = oNode.Attributes("value").Value
                                                                             End Try
                                                                         End If
                                                                     End If
@@ -185,43 +185,43 @@ Partial Public Class Configuration
                                                                 'No Encrypt process in combobox yet
 
                                                                 'Ensure set to dropdown
-                                                                oTabControl.DropDownStyle = ComboBoxStyle.DropDown
+                                                                oGroupControl.DropDownStyle = ComboBoxStyle.DropDown
 
                                                                 If LoadOnly = False Then
-                                                                    If oTabControl.Tag = "ARCHIVE_MODE" Then
+                                                                    If oGroupControl.Tag = "ARCHIVE_MODE" Then
                                                                         If EncryptConfig = True Then
                                                                             ' Archive mode is stored as the selected index
                                                                             ' number, not the item text.
-                                                                            oNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(oTabControl.SelectedIndex)
+                                                                            oNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(oGroupControl.SelectedIndex)
                                                                         Else
-                                                                            oNode.Attributes("value").Value = oTabControl.SelectedIndex
+                                                                            oNode.Attributes("value").Value = oGroupControl.SelectedIndex
                                                                         End If
                                                                     Else
                                                                         ' An empty remote folder is filled in on the
                                                                         ' combobox itself, so the user sees the default. For
                                                                         ' example, a user name of " abc " gives
                                                                         ' "\abc\OUTBOX" for pull or "\abc\INBOX" for push.
-                                                                        If oTabControl.Text.Length = 0 Then
+                                                                        If oGroupControl.Text.Length = 0 Then
                                                                             'E3 Treat empty Remote Folder as Default Path
-                                                                            If oTabControl.Tag = "REMOTE_PULL_FOLDER" Then
+                                                                            If oGroupControl.Tag = "REMOTE_PULL_FOLDER" Then
 
-                                                                                oTabControl.Text = "\" & Trim(txtUserName.Text) & "\OUTBOX"
+                                                                                oGroupControl.Text = "\" & Trim(txtUserName.Text) & "\OUTBOX"
 
-                                                                            ElseIf oTabControl.Tag = "REMOTE_PUSH_FOLDER" Then
+                                                                            ElseIf oGroupControl.Tag = "REMOTE_PUSH_FOLDER" Then
 
-                                                                                oTabControl.Text = "\" & Trim(txtUserName.Text) & "\INBOX"
+                                                                                oGroupControl.Text = "\" & Trim(txtUserName.Text) & "\INBOX"
 
                                                                             End If
                                                                         End If
 
                                                                         If EncryptConfig = True Then
-                                                                            oNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(oTabControl.Text)
+                                                                            oNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(oGroupControl.Text)
                                                                         Else
-                                                                            oNode.Attributes("value").Value = oTabControl.Text
+                                                                            oNode.Attributes("value").Value = oGroupControl.Text
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If oTabControl.Tag = "ARCHIVE_MODE" Then
+                                                                    If oGroupControl.Tag = "ARCHIVE_MODE" Then
                                                                         If oNode.Attributes("value").Value = "" Then
                                                                             Continue For
                                                                         Else
@@ -229,10 +229,10 @@ Partial Public Class Configuration
                                                                                 ' The string converts to Integer. An index outside
                                                                                 ' the list's range throws, and the fallback in the
                                                                                 ' catch throws out of the method.
-                                                                                oTabControl.SelectedIndex = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
+                                                                                oGroupControl.SelectedIndex = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
                                                                             Catch ex As Exception
                                                                                 'Exception occur when decrypt text, application will load the original text
-                                                                                oTabControl.SelectedIndex = oNode.Attributes("value").Value
+                                                                                oGroupControl.SelectedIndex = oNode.Attributes("value").Value
                                                                             End Try
                                                                         End If
                                                                     Else
@@ -240,10 +240,10 @@ Partial Public Class Configuration
                                                                             Continue For
                                                                         Else
                                                                             Try
-                                                                                oTabControl.Text = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
+                                                                                oGroupControl.Text = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
                                                                             Catch ex As Exception
                                                                                 'Exception occur when decrypt text, application will load the original text
-                                                                                oTabControl.Text = oNode.Attributes("value").Value
+                                                                                oGroupControl.Text = oNode.Attributes("value").Value
                                                                             End Try
                                                                         End If
                                                                     End If
@@ -253,24 +253,24 @@ Partial Public Class Configuration
                                                                 If LoadOnly = False Then  'Get data from checkbox and update configuration file
 
                                                                     If EncryptConfig = True Then
-                                                                        oNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(oTabControl.checked)
+                                                                        oNode.Attributes("value").Value = AtlasConnectEncryption.Encryption.Encrypt(oGroupControl.checked)
                                                                     Else
-                                                                        oNode.Attributes("value").Value = oTabControl.checked
+                                                                        oNode.Attributes("value").Value = oGroupControl.checked
                                                                     End If
                                                                 Else
                                                                     'Load data from configuration to checkbox
                                                                     If oNode.Attributes("value").Value = "" Then
-                                                                        oTabControl.checked = False
+                                                                        oGroupControl.checked = False
                                                                     Else
                                                                         'Load data from configuration to textbox
                                                                         If oNode.Attributes("value").Value.Trim = String.Empty Then
                                                                             Continue For
                                                                         Else
                                                                             Try
-                                                                                oTabControl.checked = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
+                                                                                oGroupControl.checked = AtlasConnectEncryption.Encryption.Decrypt(oNode.Attributes("value").Value)
                                                                             Catch ex As Exception
                                                                                 'Exception occur when decrypt text, application will load the original text
-                                                                                oTabControl.checked = oNode.Attributes("value").Value
+                                                                                oGroupControl.checked = oNode.Attributes("value").Value
                                                                             End Try
                                                                         End If
                                                                     End If
@@ -319,48 +319,48 @@ Partial Public Class Configuration
                                         ' disabled.
                                         If Not IsConfigEncrypted() Then
                                             'Got issue if tried to set enabled of control to false, configuration error will be thrown
-                                            Select Case oTabControl.GetType.ToString
+                                            Select Case oGroupControl.GetType.ToString
                                                 Case "System.Windows.Forms.GroupBox"
                                                     ' This requires an appSettings element in the
                                                     ' service config. Without one, indexing returns
                                                     ' Nothing and the loop throws.
                                                     For Each oNode As XmlNode In ServiceDocument.GetElementsByTagName("appSettings")(0)
                                                         If oNode.LocalName.ToLower = "add" Then
-                                                            For Each oTempControlTab As Object In oTabControl.Controls
+                                                            For Each oInnerControl As Object In oGroupControl.Controls
                                                                 ' Only tagged controls inside the nested group box
                                                                 ' are forwarded, with the value converted to its
                                                                 ' string form, for example "True" or "25".
-                                                                If oTempControlTab.Tag <> "" Then
-                                                                    Select Case oTempControlTab.GetType.ToString
+                                                                If oInnerControl.Tag <> "" Then
+                                                                    Select Case oInnerControl.GetType.ToString
                                                                         Case "System.Windows.Forms.CheckBox"
-                                                                            AddmailConfigToELConfig(ELXDocument, LoadOnly, oTempControlTab.tag.ToString, oTempControlTab.checked.ToString)
+                                                                            AddmailConfigToELConfig(ELXDocument, LoadOnly, oInnerControl.tag.ToString, oInnerControl.checked.ToString)
                                                                         Case "System.Windows.Forms.TextBox"
                                                                             'Check  the control name to process different textbox
-                                                                            If oTempControlTab.Name = "txtEmailPassword" Then
-                                                                                AddmailConfigToELConfig(ELXDocument, LoadOnly, oTempControlTab.tag.ToString, oTempControlTab.Text)
+                                                                            If oInnerControl.Name = "txtEmailPassword" Then
+                                                                                AddmailConfigToELConfig(ELXDocument, LoadOnly, oInnerControl.tag.ToString, oInnerControl.Text)
                                                                             Else
-                                                                                AddmailConfigToELConfig(ELXDocument, LoadOnly, oTempControlTab.tag.ToString, oTempControlTab.Text)
+                                                                                AddmailConfigToELConfig(ELXDocument, LoadOnly, oInnerControl.tag.ToString, oInnerControl.Text)
                                                                             End If
                                                                         Case "System.Windows.Forms.NumericUpDown"
-                                                                            AddmailConfigToELConfig(ELXDocument, LoadOnly, oTempControlTab.tag.ToString, oTempControlTab.Value.ToString)
+                                                                            AddmailConfigToELConfig(ELXDocument, LoadOnly, oInnerControl.tag.ToString, oInnerControl.Value.ToString)
                                                                     End Select
                                                                 End If
                                                             Next
                                                         End If
                                                     Next
                                                 Case "System.Windows.Forms.TextBox"
-                                                    If oTabControl.Tag <> "" Then
+                                                    If oGroupControl.Tag <> "" Then
                                                         For Each oNode As XmlNode In ServiceDocument.GetElementsByTagName("appSettings")(0)
                                                             If oNode.LocalName.ToLower = "add" Then
-                                                                AddmailConfigToELConfig(ELXDocument, LoadOnly, oTabControl.tag.ToString, oTabControl.Text)
+                                                                AddmailConfigToELConfig(ELXDocument, LoadOnly, oGroupControl.tag.ToString, oGroupControl.Text)
                                                             End If
                                                         Next
                                                     End If
                                                 Case "System.Windows.Forms.CheckBox"
-                                                    If oTabControl.Tag <> "" Then
+                                                    If oGroupControl.Tag <> "" Then
                                                         For Each oNode As XmlNode In ServiceDocument.GetElementsByTagName("appSettings")(0)
                                                             If oNode.LocalName.ToLower = "add" Then
-                                                                AddmailConfigToELConfig(ELXDocument, LoadOnly, oTabControl.tag.ToString, oTabControl.checked.ToString)
+                                                                AddmailConfigToELConfig(ELXDocument, LoadOnly, oGroupControl.tag.ToString, oGroupControl.checked.ToString)
                                                             End If
                                                         Next
                                                     End If
@@ -393,18 +393,18 @@ Partial Public Class Configuration
                                                 ' Checkboxes on pnlOtherConfig are always stored as
                                                 ' plain "True" or "False" and are never encrypted or
                                                 ' decrypted.
-                                                For Each otabnode As XmlNode In ServiceDocument.GetElementsByTagName("appSettings")(0)
-                                                    If otabnode.LocalName.ToLower = "add" Then
-                                                        If otabnode.Attributes("key").Value = oPanelControl.tag Then
+                                                For Each oSettingNode As XmlNode In ServiceDocument.GetElementsByTagName("appSettings")(0)
+                                                    If oSettingNode.LocalName.ToLower = "add" Then
+                                                        If oSettingNode.Attributes("key").Value = oPanelControl.tag Then
                                                             If LoadOnly = False Then  'Get data from checkbox and update configuration file
-                                                                otabnode.Attributes("value").Value = oPanelControl.checked
+                                                                oSettingNode.Attributes("value").Value = oPanelControl.checked
                                                             Else  'Load data from configuration to checkbox
-                                                                If otabnode.Attributes("value").Value = "" Then
+                                                                If oSettingNode.Attributes("value").Value = "" Then
                                                                     oPanelControl.checked = False
                                                                 Else
                                                                     ' A stored value that does not convert to Boolean
                                                                     ' throws out of the method.
-                                                                    oPanelControl.checked = otabnode.Attributes("value").Value
+                                                                    oPanelControl.checked = oSettingNode.Attributes("value").Value
                                                                 End If
                                                             End If
                                                         End If
