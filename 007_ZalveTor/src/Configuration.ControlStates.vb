@@ -209,10 +209,10 @@ Partial Public Class Configuration
     End Sub
 
     ''' <summary>
-    ''' Handles many controls despite its name. A control marks the form dirty through this path
+    ''' Handles many controls. A control marks the form dirty through this path
     ''' only if it is listed here, and only while PreventDataChange is False.
     ''' </summary>
-    Private Sub txtExceptionMailServer_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkPushFiles.CheckedChanged,
+    Private Sub Settings_Changed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkPushFiles.CheckedChanged,
         chkPullFiles.CheckedChanged, chkTransExLog.CheckedChanged, chkDebug.CheckedChanged, chkExcepLog.CheckedChanged, txtTransferUrl.TextChanged, txtPassword.TextChanged,
         txtExceptionMailTo.TextChanged, txtExceptionMailFrom.TextChanged, txtExceptionMailServer.TextChanged, txtXdsTemplate.TextChanged, chkAlwaysSequential.CheckedChanged,
         optPullDecryptFile.CheckedChanged, optPushDecryptFile.CheckedChanged, optPullEncryptNone.CheckedChanged, optPushEncryptNone.CheckedChanged, cboPushEncryptionLevel.SelectedIndexChanged, cboPullEncryptionLevel.SelectedIndexChanged, chkEncryptConfig.CheckedChanged,
