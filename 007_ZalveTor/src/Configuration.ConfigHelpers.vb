@@ -140,10 +140,10 @@ Partial Public Class Configuration
                     ' so repeated calls add only one.
                     If mchild.ChildNodes.Count = 0 Then
 
-                        Dim mChildTest As XmlElement = mDoc.CreateElement("listeners")
+                        Dim mListenersNode As XmlElement = mDoc.CreateElement("listeners")
                         If addNode Then
-                            mChildTest.InnerXml = "<add name=""Email Trace Listener""/>"
-                            mchild.AppendChild(mChildTest)
+                            mListenersNode.InnerXml = "<add name=""Email Trace Listener""/>"
+                            mchild.AppendChild(mListenersNode)
                         End If
 
                     Else
