@@ -105,7 +105,7 @@ Public Class Helper
 
 
     'Pull Configuration'
-    Protected Const Config_PullHoldHownLoop As String = "PULL_HOLD_DOWN_LOOP"
+    Protected Const Config_PullHoldDownLoop As String = "PULL_HOLD_DOWN_LOOP"
     Protected Const Config_PullDirectory As String = "PULL_DIRECTORY"
     Protected Const Config_PullTempExt As String = "PULL_TEMP_EXT"
     Protected Const Config_PullTempExtAppend As String = "TEMPORARYEXTENSIONAPPEND"
@@ -161,22 +161,21 @@ Public Class Helper
     ''' </summary>
     Public Shared Function GetApplicationExePath(ByVal processName As String) As String
 
-        Dim pth As String = Nothing
-        Dim compltp As New ArrayList
+        Dim exePath As String = Nothing
         Dim query As String = "SELECT ProcessId, ExecutablePath, CommandLine FROM Win32_Process"
 
         Using searcher As New ManagementObjectSearcher(query)
-            Using vatlasConnectcollection As ManagementObjectCollection = searcher.Get()
+            Using wmiProcesses As ManagementObjectCollection = searcher.Get()
                 Dim processlist = System.Diagnostics.Process.GetProcesses()
                 ' WMI reports ProcessId as an unsigned 32-bit value, so it is converted to Integer
                 ' to join with Process.Id.
-                For Each p As Object In From pr In processlist Join prs As ManagementObject In vatlasConnectcollection.Cast(Of ManagementObject)() On pr.Id Equals CInt(CUInt(prs("ProcessId"))) Select New With {.Process = pr, .Path = CStr(prs("ExecutablePath")), .CommandLine = CStr(prs("CommandLine"))}
+                For Each p As Object In From pr In processlist Join wmiProcess As ManagementObject In wmiProcesses.Cast(Of ManagementObject)() On pr.Id Equals CInt(CUInt(wmiProcess("ProcessId"))) Select New With {.Process = pr, .Path = CStr(wmiProcess("ExecutablePath")), .CommandLine = CStr(wmiProcess("CommandLine"))}
                     ' Splits the anonymous object's ToString text on commas. The value returned is
                     ' the text after the first "=" in the matching segment, so it can carry
                     ' surrounding spaces or braces.
                     For Each s As String In p.ToString().Split(","c)
                         If s.Contains(processName + ".exe") Then
-                            pth = s.Split("="c)(1)
+                            exePath = s.Split("="c)(1)
                             ' Leaves only the inner loop, so a later matching process overwrites
                             ' an earlier one.
                             Exit For
@@ -187,10 +186,10 @@ Public Class Helper
                 Next
             End Using
         End Using
-        If String.IsNullOrWhiteSpace(pth) Then
-            pth = "Empty"
+        If String.IsNullOrWhiteSpace(exePath) Then
+            exePath = "Empty"
         End If
-        Return pth
+        Return exePath
 
     End Function
 
