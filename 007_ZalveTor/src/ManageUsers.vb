@@ -177,7 +177,7 @@ Public Class ManageUsers
         Next
 
         dgvUserLog.DataSource = dt
-        ArrageUserLogGrid()
+        ArrangeUserLogGrid()
 
     End Sub
 
@@ -226,10 +226,10 @@ Public Class ManageUsers
             xMLDoc.Load(Application.StartupPath & "\atlasconnectservice.exe.config")
             ' Item(0) is Nothing when the file has no Users element, so this throws. CreateUser
             ' adds the section first, but loading and editing do not.
-            For Each REG As XmlNode In xMLDoc.GetElementsByTagName("Users").Item(0).ChildNodes
-                If REG.LocalName = "User" Then
+            For Each userNode As XmlNode In xMLDoc.GetElementsByTagName("Users").Item(0).ChildNodes
+                If userNode.LocalName = "User" Then
                     Dim dr As DataRow = dtUser.NewRow
-                    For Each xNode As XmlNode In REG
+                    For Each xNode As XmlNode In userNode
                         If xNode.LocalName = "UserID" Then
                             dr("UserID") = xNode.InnerText
                         ElseIf xNode.LocalName = "UserName" Then
@@ -246,11 +246,11 @@ Public Class ManageUsers
                 End If
             Next
 
-            Dim temp As DataView = dtUser.DefaultView
-            temp.Sort = "UserName ASC"
+            Dim userView As DataView = dtUser.DefaultView
+            userView.Sort = "UserName ASC"
             ' ToTable binds a sorted copy, so dtUser keeps its own rows for the duplicate and
             ' active-user checks.
-            dgvManageUser.DataSource = temp.ToTable
+            dgvManageUser.DataSource = userView.ToTable
 
             For Each row As DataGridViewRow In dgvManageUser.Rows
                 If row.Cells("UserName").Value = userName Then
@@ -319,7 +319,7 @@ Public Class ManageUsers
         End If
     End Sub
 
-    Private Sub ArrageUserLogGrid()
+    Private Sub ArrangeUserLogGrid()
         ' The widths total 441 pixels, inside the 444-pixel grid, so no horizontal scroll bar
         ' appears.
         For indx As Integer = 0 To 2
@@ -339,7 +339,7 @@ Public Class ManageUsers
             ' A change only in letter case skips the duplicate check; DataTable.Select compares
             ' case-insensitively by default and would match the user's own row.
             If Not _User.ToUpper = userName.Trim.ToUpper Then
-                If CheckForDulpicateUser(userName) = True Then
+                If CheckForDuplicateUser(userName) = True Then
                     MsgBox("A user already exists with the same name.")
                     Exit Sub
                 End If
@@ -355,10 +355,10 @@ Public Class ManageUsers
 
             Dim xMLDoc As XmlDocument = New XmlDocument
             xMLDoc.Load(Application.StartupPath & "\atlasconnectservice.exe.config")
-            For Each REG As XmlNode In xMLDoc.GetElementsByTagName("Users").Item(0).ChildNodes
-                If REG.LocalName = "User" Then
+            For Each userNode As XmlNode In xMLDoc.GetElementsByTagName("Users").Item(0).ChildNodes
+                If userNode.LocalName = "User" Then
                     Dim foundUser As Boolean = False
-                    For Each xNode As XmlNode In REG
+                    For Each xNode As XmlNode In userNode
                         If xNode.LocalName = "UserName" Then
                             ' Matching compares ciphertext, so a user is found only if Encrypt
                             ' returns the same text for the same name every time; otherwise
@@ -370,7 +370,7 @@ Public Class ManageUsers
                         End If
                     Next
                     If foundUser = True Then
-                        For Each xNode As XmlNode In REG
+                        For Each xNode As XmlNode In userNode
                             If xNode.LocalName = "UserName" Then
                                 xNode.InnerText = AtlasConnectEncryption.Encryption.Encrypt(userName.Trim)
                             ElseIf xNode.LocalName = "Password" Then
@@ -404,7 +404,7 @@ Public Class ManageUsers
             ' Makes sure the Users section exists before it is read below.
             ValidateUserConfigSection()
 
-            If CheckForDulpicateUser(userName) = True Then
+            If CheckForDuplicateUser(userName) = True Then
                 MsgBox("A user already exists with the same name.")
                 Exit Sub
             End If
@@ -450,16 +450,16 @@ Public Class ManageUsers
             Dim Found As Boolean = False
             Dim xmlDoc As XmlDocument = New XmlDocument
             xmlDoc.Load(Application.StartupPath & "\atlasconnectservice.exe.config")
-            For Each REG As XmlNode In xmlDoc.GetElementsByTagName("Users").Item(0).ChildNodes
-                If REG.LocalName = "User" Then
-                    For Each xNode As XmlNode In REG
+            For Each userNode As XmlNode In xmlDoc.GetElementsByTagName("Users").Item(0).ChildNodes
+                If userNode.LocalName = "User" Then
+                    For Each xNode As XmlNode In userNode
                         If xNode.LocalName = "UserName" Then
                             ' Same ciphertext comparison as in EditUser: a name whose stored
                             ' encryption differs is silently not deleted.
                             If xNode.InnerText = AtlasConnectEncryption.Encryption.Encrypt(userName.Trim) Then
                                 ' The node is removed while ChildNodes is being enumerated, so
                                 ' both loops exit right after the first match.
-                                REG.ParentNode.RemoveChild(REG)
+                                userNode.ParentNode.RemoveChild(userNode)
                                 Found = True
                                 xmlDoc.Save(Application.StartupPath & "\atlasconnectservice.exe.config")
                                 Exit For
@@ -498,7 +498,7 @@ Public Class ManageUsers
         Return result
     End Function
 
-    Private Function CheckForDulpicateUser(ByVal userName As String)
+    Private Function CheckForDuplicateUser(ByVal userName As String)
         Dim result As Boolean = False
         Try
             ' The comparison is case-insensitive (DataTable default), so "Admin" and "admin" count
@@ -539,8 +539,8 @@ Public Class ManageUsers
                 Dim root As XmlNode = xmlDoc.SelectSingleNode("configuration")
                 ' An empty namespace keeps the element matchable by the unprefixed path
                 ' "configuration/Users".
-                Dim xNode1 As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, "Users", "")
-                root.AppendChild(xNode1)
+                Dim usersNode As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, "Users", "")
+                root.AppendChild(usersNode)
                 xmlDoc.Save(Application.StartupPath & "\atlasconnectservice.exe.config")
             End If
         Catch
