@@ -663,8 +663,8 @@ Public Class ManualTest
             Dim configurationchanged As Boolean = False
 
             userName = String.Empty
-            Dim userLog As UserLogin = New UserLogin
-            userLog.ShowDialog()
+            Dim loginForm As UserLogin = New UserLogin
+            loginForm.ShowDialog()
             ' An empty name means the login gave no valid user, and nothing else happens.
             userName = UserLogin.ValidUser
 
@@ -682,10 +682,10 @@ Public Class ManualTest
 
                 If (IsAdministrator = True) Then
                     Dim startupDir As New DirectoryInfo(Application.StartupPath & "\")
-                    Dim FIles = startupDir.GetFiles()
-                    ' The query runs over the FIles array read once, so deleting files inside the
+                    Dim startupFiles = startupDir.GetFiles()
+                    ' The query runs over the startupFiles array read once, so deleting files inside the
                     ' loop does not shift the indices below.
-                    Dim query = From fil As FileInfo In FIles
+                    Dim query = From fil As FileInfo In startupFiles
                                 Where fil.Name.ToLower().StartsWith("atlasconnectservice.exe.config.")
                                 Select fil
                                 Order By fil.CreationTime Descending
@@ -958,14 +958,11 @@ Public Class ManualTest
 
     Private Function SecondsToTime(ByVal dSeconds As Long) As String
         ' Convert Seconds to HH:mm:ss time format
-        Dim ReturnTime As String
 
         ' Adds the seconds to midnight, so values of a day or more wrap. For example, 3725 gives
         ' "01:02:05" and 90000 gives "01:00:00". Callers pass a Double, which is rounded to Long
         ' on the call.
-        ReturnTime = Format(DateAdd("s", dSeconds, "00:00:00"), "HH:mm:ss")
-
-        Return ReturnTime
+        Return Format(DateAdd("s", dSeconds, "00:00:00"), "HH:mm:ss")
 
     End Function
 
@@ -1013,10 +1010,10 @@ Public Class ManualTest
     End Sub
 
     Sub ValidateIHEActivated()
-        Dim issueIHEActivationKey As Boolean
+        Dim iheActivated As Boolean
         ' A missing or unparsable setting counts as False and locks the IHE group.
-        Boolean.TryParse(System.Configuration.ConfigurationManager.AppSettings("Activate_IHE_ITI"), issueIHEActivationKey)
-        If (issueIHEActivationKey = False) Then
+        Boolean.TryParse(System.Configuration.ConfigurationManager.AppSettings("Activate_IHE_ITI"), iheActivated)
+        If (iheActivated = False) Then
             chkEnableIhe.Checked = False
             groupBox6.Enabled = False
         End If
