@@ -192,7 +192,7 @@ Public MustInherit Class CommandBase
         End If
 
         Dim requiredList = From item As DictionaryEntry In RequiredParamItems
-                           Where item.Value = "1"
+                           Where item.Value = Status_Required
                            Select item.Key
 
         Dim invalidParams = From item In requiredList

@@ -56,8 +56,8 @@ Public Class Helper
 
 #Region "Required Parameter"
     ''' <summary>
-    ''' These must match the literal "1" that CommandBase compares against when checking required
-    ''' parameters.
+    ''' The status of each command's parameters: CommandBase compares it with Status_Required when
+    ''' checking required parameters.
     ''' </summary>
     Protected Const Status_Required As String = "1"
     Protected Const Status_Optional As String = "0"

@@ -15,12 +15,12 @@ Public Class ListCommandBehaviour
     ''' </summary>
     Protected Overrides Sub GetRequiredParamItems()
         Dim params As New Hashtable
-        params.Add(Param_Mode, "1")
-        params.Add(Param_Url, "1")
-        params.Add(Param_UserId, "1")
-        params.Add(Param_UserPwd, "1")
-        params.Add(Param_FileExt, "0")
-        params.Add(Param_RemoteFolder, "0")
+        params.Add(Param_Mode, Status_Required)
+        params.Add(Param_Url, Status_Required)
+        params.Add(Param_UserId, Status_Required)
+        params.Add(Param_UserPwd, Status_Required)
+        params.Add(Param_FileExt, Status_Optional)
+        params.Add(Param_RemoteFolder, Status_Optional)
         RequiredParamItems = params
     End Sub
 

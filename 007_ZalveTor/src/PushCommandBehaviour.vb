@@ -26,20 +26,20 @@ Public Class PushCommandBehaviour
         ' The items marked "0" are the ones ValidateOptionalParams fills with defaults when
         ' they are absent. RemoteFolder is marked "1" but is also defaulted there.
         Dim paramList As New Hashtable
-        paramList.Add(Param_Mode, "1")
-        paramList.Add(Param_Url, "1")
-        paramList.Add(Param_UserId, "1")
-        paramList.Add(Param_UserPwd, "1")
-        paramList.Add(Param_FilePath, "1")
-        paramList.Add(Param_ChunkSize, "0")
-        paramList.Add(Param_RemoteFolder, "1")
-        paramList.Add(Param_SearchPattern, "0")
-        paramList.Add(Param_MatchPattern, "0")
-        paramList.Add(Param_RenameExpr, "0")
-        paramList.Add(Param_ArchiveMode, "0")
-        paramList.Add(Param_Compress, "0")
-        paramList.Add(Param_MaxFileCompress, "0")
-        paramList.Add(Param_EncrDecrLevel, "0")
+        paramList.Add(Param_Mode, Status_Required)
+        paramList.Add(Param_Url, Status_Required)
+        paramList.Add(Param_UserId, Status_Required)
+        paramList.Add(Param_UserPwd, Status_Required)
+        paramList.Add(Param_FilePath, Status_Required)
+        paramList.Add(Param_ChunkSize, Status_Optional)
+        paramList.Add(Param_RemoteFolder, Status_Required)
+        paramList.Add(Param_SearchPattern, Status_Optional)
+        paramList.Add(Param_MatchPattern, Status_Optional)
+        paramList.Add(Param_RenameExpr, Status_Optional)
+        paramList.Add(Param_ArchiveMode, Status_Optional)
+        paramList.Add(Param_Compress, Status_Optional)
+        paramList.Add(Param_MaxFileCompress, Status_Optional)
+        paramList.Add(Param_EncrDecrLevel, Status_Optional)
         RequiredParamItems = paramList
     End Sub
 

@@ -14,8 +14,8 @@ Public Class ShuttleCommandBehaviour
     ''' <remarks></remarks>
     Protected Overrides Sub GetRequiredParamItems()
         Dim paramList As New Hashtable
-        paramList.Add(Param_Mode, "1")
-        paramList.Add(Param_Shuttle, "1")
+        paramList.Add(Param_Mode, Status_Required)
+        paramList.Add(Param_Shuttle, Status_Required)
         RequiredParamItems = paramList
     End Sub
 
