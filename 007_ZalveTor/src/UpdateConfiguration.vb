@@ -127,7 +127,7 @@ Public Class UpdateConfiguration
                 If attributeNode.NodeType = XmlNodeType.Element Then
                     If attributeNode.LocalName.ToUpper = "ORDEROFCONFIGS" Then
                         For Each child As XmlNode In attributeNode
-                            Dim temp As XmlNode = child.Clone
+                            Dim childCopy As XmlNode = child.Clone
                             If child.NodeType = XmlNodeType.Element Then
                                 ' A key missing from the old section keeps the template's own
                                 ' value.
@@ -153,13 +153,13 @@ Public Class UpdateConfiguration
                                             End Try
                                         End If
                                     End If
-                                    temp.Attributes("value").Value = value
+                                    childCopy.Attributes("value").Value = value
                                 End If
-                                configNode.AppendChild(configNode.OwnerDocument.ImportNode(temp, True))
+                                configNode.AppendChild(configNode.OwnerDocument.ImportNode(childCopy, True))
                             Else
                                 ' Comments and other non-element nodes in the template are copied
                                 ' unchanged, so they keep their place in the order.
-                                configNode.AppendChild(configNode.OwnerDocument.ImportNode(temp, True))
+                                configNode.AppendChild(configNode.OwnerDocument.ImportNode(childCopy, True))
                             End If
                         Next
                     Else
