@@ -73,10 +73,10 @@ Public Class Shuttle
         ' Compress-before-push and decompress-after-pull reuse the push and pull intervals, given
         ' in seconds. IntervalPush 60 becomes 60000 ms. A direction that is off may have none (0),
         ' and its timers never start.
-        If m_ShuttleConfig.PushFiles Then mTimerCompressBeforePush.Interval = CInt(m_ShuttleConfig.IntervalPush) * 1000
+        If m_ShuttleConfig.PushFiles Then mTimerCompressBeforePush.Interval = m_ShuttleConfig.IntervalPush * 1000
         atlasTraceSource.TraceEvent(TraceEventType.Information, 11020102, "CompressBeforePush Interval time set: " & mTimerCompressBeforePush.Interval)
 
-        If m_ShuttleConfig.PullFiles Then mTimerDecompressAfterPull.Interval = CInt(m_ShuttleConfig.IntervalPull) * 1000
+        If m_ShuttleConfig.PullFiles Then mTimerDecompressAfterPull.Interval = m_ShuttleConfig.IntervalPull * 1000
         atlasTraceSource.TraceEvent(TraceEventType.Information, 11020103, "DecompressAfterPull Interval time set: " & mTimerDecompressAfterPull.Interval)
 
 #End Region
@@ -91,11 +91,11 @@ Public Class Shuttle
         If ValidatePush() AndAlso m_ShuttleConfig.PushFiles Then
             ' The configured interval is in seconds, so 30 becomes 30000 ms. The validated maximum
             ' of 99999 seconds gives 99,999,000 ms, about 27.8 hours.
-            mTimerPush.Interval = CInt(m_ShuttleConfig.IntervalPush) * 1000
+            mTimerPush.Interval = m_ShuttleConfig.IntervalPush * 1000
             atlasTraceSource.TraceEvent(TraceEventType.Information, 10020102, "Push Interval time set: " & mTimerPush.Interval)
         End If
         If ValidatePull() AndAlso m_ShuttleConfig.PullFiles Then
-            mTimerPull.Interval = CInt(m_ShuttleConfig.IntervalPull) * 1000
+            mTimerPull.Interval = m_ShuttleConfig.IntervalPull * 1000
             atlasTraceSource.TraceEvent(TraceEventType.Information, 10020103, "Pull Interval time set: " & mTimerPull.Interval)
         End If
 
