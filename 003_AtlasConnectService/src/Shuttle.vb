@@ -797,13 +797,13 @@ Public Class Shuttle
     End Function
 
     Private Sub GetLoopWaitTime()
-        Dim s As New Xml.XmlDocument
+        Dim configDoc As New Xml.XmlDocument
         Dim AtlasServiceKey As String = ""
         ' Settings come from atlasconnectservice.exe.config in the application base directory. At
         ' least one appSettings element must exist, and every element child of the first one must
         ' carry a key attribute, or this loop throws.
-        s.Load(System.AppDomain.CurrentDomain.BaseDirectory & "\atlasconnectservice.exe.config")
-        Dim dNodeEnum As System.Xml.XmlNodeList = s.GetElementsByTagName("appSettings")
+        configDoc.Load(System.AppDomain.CurrentDomain.BaseDirectory & "\atlasconnectservice.exe.config")
+        Dim dNodeEnum As System.Xml.XmlNodeList = configDoc.GetElementsByTagName("appSettings")
 
         For Each dNode As XmlNode In dNodeEnum(0).ChildNodes
             If dNode.NodeType = Xml.XmlNodeType.Element Then
