@@ -6,7 +6,7 @@ Imports System.Configuration
 Public Class ServiceConfig
     Private mSettings As Specialized.NameValueCollection
     Private mSection, mUserName, mPassword, mShuttleInstallId As String
-    Private mFileChunckSize As Integer
+    Private mFileChunkSize As Integer
     Private mURL As String
     Private mDebugMode As Boolean
     Private mExceptionsMode As Boolean
@@ -86,7 +86,7 @@ Public Class ServiceConfig
     ''' Same Decrypt-then-raw fallback as the other integer settings. No range check is made, so
     ''' zero or a negative value is passed on to the caller as is.
     ''' </summary>
-    Public ReadOnly Property FileChunckSize() As Integer
+    Public ReadOnly Property FileChunkSize() As Integer
         Get
             Try
                 Return CInt(AtlasConnectEncryption.Encryption.Decrypt(mSettings("FILE_CHUNCK_SIZE")))
