@@ -23,7 +23,7 @@ Public Class ServiceConfig
     Private mArchiveMode As String
     Private mCompressBeforePush As Boolean
     Private mEnableXdsbPush As Boolean
-    Private mAlwaysequential As Boolean
+    Private mAlwaysSequential As Boolean
     Private mDecompressAfterPull As Boolean
     Private mEnableXdsbPull As Boolean
     Private mPullDirectory As String
