@@ -55,13 +55,13 @@
 
         ' Retrieve configuration service key
         Dim xDoc As Xml.Linq.XDocument = Xml.Linq.XDocument.Load(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & "\AtlasConnectService.exe.config")
-        Dim iEnum = From c In xDoc.Elements("configuration").Elements("appSettings").Elements("add") _
+        Dim serviceKeys = From c In xDoc.Elements("configuration").Elements("appSettings").Elements("add") _
                     Where c.Attribute("key").Value = "AtlasServiceKey" _
                     Select c.Attribute("value").Value.Trim
         ' The key stays empty when no AtlasServiceKey entry exists, giving plain "AtlasConnect"
         ' names. Two entries make Single throw and the installer fails to construct.
-        If iEnum.Count > 0 Then
-            acServiceKey = iEnum.Single
+        If serviceKeys.Count > 0 Then
+            acServiceKey = serviceKeys.Single
         End If
 
         Dim svcSource As Diagnostics.EventLogInstaller
