@@ -711,8 +711,8 @@ Public Class Shuttle
                 ' The pattern needs a name of word characters, hyphens or asterisks, then a dot,
                 ' then an extension. "*.xml" and "out-*.txt" pass, while "*" and ".xml" fail. Only
                 ' the start is anchored, so text after the first name.ext is not checked.
-                Dim isValidSearchPattern As New Text.RegularExpressions.Regex("^([\w-*]+)(\.)([\w\*]+)", Text.RegularExpressions.RegexOptions.Singleline)
-                Dim match As Text.RegularExpressions.Match = isValidSearchPattern.Match(m_ShuttleConfig.PushSearchPattern.Trim)
+                Dim searchPatternRegex As New Text.RegularExpressions.Regex("^([\w-*]+)(\.)([\w\*]+)", Text.RegularExpressions.RegexOptions.Singleline)
+                Dim match As Text.RegularExpressions.Match = searchPatternRegex.Match(m_ShuttleConfig.PushSearchPattern.Trim)
 
                 If match.Success = False Then
                     ValidationPasses = False
@@ -766,8 +766,8 @@ Public Class Shuttle
                 ValidationPasses = False
                 sb.AppendLine("#Pull Settings -> Search Pattern -> Cannot be empty. ")
             Else
-                Dim isValidSearchPattern As New Text.RegularExpressions.Regex("^([\w-*]+)(\.)([\w\*]+)", Text.RegularExpressions.RegexOptions.Singleline)
-                Dim match As Text.RegularExpressions.Match = isValidSearchPattern.Match(m_ShuttleConfig.PullSearchPattern.Trim)
+                Dim searchPatternRegex As New Text.RegularExpressions.Regex("^([\w-*]+)(\.)([\w\*]+)", Text.RegularExpressions.RegexOptions.Singleline)
+                Dim match As Text.RegularExpressions.Match = searchPatternRegex.Match(m_ShuttleConfig.PullSearchPattern.Trim)
                 If match.Success = False Then
                     ValidationPasses = False
                     sb.AppendLine("#Pull Settings -> Search Pattern -> Invalid search pattern.")
