@@ -113,7 +113,7 @@ Public Class Utils
     ''' <summary>
     ''' Column separator for WriteToCSVLogs; changing it changes the transfer log format.
     ''' </summary>
-    Public Shared transferLogDelimitter As String = ","
+    Public Shared transferLogDelimiter As String = ","
 
     Public Enum EncryptDecrypt
         None
@@ -147,14 +147,14 @@ Public Class Utils
     ''' case is left alone. At most 256 characters of title are read into the 512-character buffer.
     ''' </summary>
     Public Shared Sub ManageWindowState(WindowsMode As WindowVisibilityMode)
-        Dim lpBuffer As String, rtn As Long
+        Dim lpBuffer As String, titleLength As Long
         Dim readerLock As New System.Threading.ReaderWriterLock
         readerLock.AcquireReaderLock(-1)
         Try
             lpBuffer = Space(512)
-            rtn = GetConsoleTitle(lpBuffer, 256)
-            If rtn > 0 Then
-                lpBuffer = Left(lpBuffer, rtn)
+            titleLength = GetConsoleTitle(lpBuffer, 256)
+            If titleLength > 0 Then
+                lpBuffer = Left(lpBuffer, titleLength)
                 If lpBuffer.ToUpper.IndexOf("CMD") <= -1 Then
                     ShowWindow(FindWindow(vbNullString, lpBuffer), WindowsMode)
                 End If
@@ -198,10 +198,10 @@ Public Class Utils
         Dim readerLock As New System.Threading.ReaderWriterLock
         readerLock.AcquireReaderLock(-1)
         Try
-            Dim svcHandle() As ServiceProcess.ServiceController = ServiceProcess.ServiceController.GetServices(MachineName)
+            Dim services() As ServiceProcess.ServiceController = ServiceProcess.ServiceController.GetServices(MachineName)
             Dim i As Integer
-            For i = 0 To svcHandle.Length - 1
-                If svcHandle(i).ServiceName.Equals(ServiceName) Then
+            For i = 0 To services.Length - 1
+                If services(i).ServiceName.Equals(ServiceName) Then
                     foundOne = True
                     Exit For
                 End If
@@ -282,18 +282,18 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
             If EndPiece = 0 Then
                 Return (InString.Split(PathDelimiters(InDelim))(Piece - 1))
             Else
-                Dim strtmp As New StringBuilder
-                Dim tmpArray As String()
+                Dim joinedPieces As New StringBuilder
+                Dim pieces As String()
 
-                tmpArray = InString.Split(PathDelimiters(InDelim))
+                pieces = InString.Split(PathDelimiters(InDelim))
                 For i As Integer = 0 To EndPiece - 1
                     If i = 0 Then
-                        strtmp.Append(tmpArray(i))
+                        joinedPieces.Append(pieces(i))
                     Else
-                        strtmp.Append("\" & tmpArray(i))
+                        joinedPieces.Append("\" & pieces(i))
                     End If
                 Next
-                Return (strtmp.ToString())
+                Return (joinedPieces.ToString())
             End If
         Catch
             Return ""
@@ -404,7 +404,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
     ''' </summary>
     Public Shared Sub WriteToCSVLogs(ByVal shuttle As String, ByVal fileName As String, ByVal transferMode As String, ByVal fileSize As Long, ByVal message As String)
         Dim csvLogMessage As String = Nothing
-        csvLogMessage = String.Format("{0:yyyy/MM/dd HH:mm:ss:fff}", DateTime.Now) & transferLogDelimitter & shuttle & transferLogDelimitter & transferMode & transferLogDelimitter & fileName & transferLogDelimitter & message & transferLogDelimitter & fileSize & "Bytes"
+        csvLogMessage = String.Format("{0:yyyy/MM/dd HH:mm:ss:fff}", DateTime.Now) & transferLogDelimiter & shuttle & transferLogDelimiter & transferMode & transferLogDelimiter & fileName & transferLogDelimiter & message & transferLogDelimiter & fileSize & "Bytes"
         ACLogger.Log().Write(csvLogMessage, Utils.LogCategory.CsvLog, 99, Atlas.Connectivity.Library.Logging.ACLogger.Events.TransferLog, TraceEventType.Information, String.Empty, Nothing)
     End Sub
     ''' <summary>
@@ -802,26 +802,26 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
             atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressTempFileEnd, ">>>>> End decompressing the file" & tempZipFile & " <<<<<")
         End If
     End Sub
-    Private Shared Sub DecompressAfterPull_FromTemp(ByVal DecompressFilename As System.IO.FileInfo, ByVal tempDirectory As String, ByVal DirectoryPath As String, ByVal MatchExpression As String, ByVal FileExpression As String, ByVal ShuttleName As String, ByVal ProcessName As String)
+    Private Shared Sub DecompressAfterPull_FromTemp(ByVal zipFileInfo As System.IO.FileInfo, ByVal tempDirectory As String, ByVal DirectoryPath As String, ByVal MatchExpression As String, ByVal FileExpression As String, ByVal ShuttleName As String, ByVal ProcessName As String)
         Dim atlasTraceSource As New TraceSource(ShuttleName & "_Decompress")
 
         atlasTraceSource.TraceEvent(TraceEventType.Start, ApplicationEventId.ServiceDecompressFromTempBegin, "Enter: DecompressAfterPull_FromTemp")
 
-        If DecompressFilename.Exists Then
+        If zipFileInfo.Exists Then
             ' ExtractToDirectory does not overwrite. If an entry name already exists in
             ' tempDirectory it throws IOException, so each extracted batch has to leave temp
             ' through the move loop below before the next archive is extracted into the same
             ' folder.
-            ZipFile.ExtractToDirectory(DecompressFilename.FullName, tempDirectory)
-            atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFromTempExtract, "Extracted zip file to temp directory:" & DecompressFilename.FullName)
+            ZipFile.ExtractToDirectory(zipFileInfo.FullName, tempDirectory)
+            atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFromTempExtract, "Extracted zip file to temp directory:" & zipFileInfo.FullName)
         End If
 
-        If DecompressFilename.Exists Then
+        If zipFileInfo.Exists Then
             ' The archive is deleted right after extraction, before its contents are moved out of
             ' temp.
-            DecompressFilename.Delete()
-            atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFromTempDeleteZip, "Deleted Zip File: " & DecompressFilename.FullName)
-            DecompressFilename = Nothing
+            zipFileInfo.Delete()
+            atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceDecompressFromTempDeleteZip, "Deleted Zip File: " & zipFileInfo.FullName)
+            zipFileInfo = Nothing
         End If
 
 
@@ -1004,19 +1004,19 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
 
             'Starting pre - queue clean up.
 
-            Dim remainingZeroKbFiles As String()
+            Dim remainingQueuedFiles As String()
 
-            remainingZeroKbFiles = Directory.GetFiles(DirectoryPath, "Queued_*" & TempExt)
+            remainingQueuedFiles = Directory.GetFiles(DirectoryPath, "Queued_*" & TempExt)
 
-            For Each remainingZeroKbFile As String In remainingZeroKbFiles
+            For Each remainingQueuedFile As String In remainingQueuedFiles
 
                 ' Queued_ archives left by an interrupted run are published as .zip if they hold
                 ' at least one entry. Empty or unreadable ones are moved to ACError by
                 ' ValidateZipFile.
-                If ValidateZipFile(remainingZeroKbFile, acErrorFolder, atlasTraceSource) Then
-                    Dim AbofRenamedTempfile As String = remainingZeroKbFile.Replace(TempExt, ".zip")
-                    System.IO.File.Move(remainingZeroKbFile, AbofRenamedTempfile)
-                    atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceCompressQueuedFileRenamed, "Renamed temp file " & remainingZeroKbFile & " to " & AbofRenamedTempfile)
+                If ValidateZipFile(remainingQueuedFile, acErrorFolder, atlasTraceSource) Then
+                    Dim AbofRenamedTempfile As String = remainingQueuedFile.Replace(TempExt, ".zip")
+                    System.IO.File.Move(remainingQueuedFile, AbofRenamedTempfile)
+                    atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceCompressQueuedFileRenamed, "Renamed temp file " & remainingQueuedFile & " to " & AbofRenamedTempfile)
                 End If
             Next
 
@@ -1353,9 +1353,9 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
 
     ''' <summary>
     ''' Same batching as CompressArchive, but only one batch per call. Each message's listed
-    ''' attachments from attachementDirectory go into the archive just before it.
+    ''' attachments from attachmentDirectory go into the archive just before it.
     ''' </summary>
-    Public Shared Sub CompressArchiveWithAttachment(ByVal directoryPath As String, ByVal attachementDirectory As String, ByVal searchPattern As String, ByVal maxFilestoCompress As Integer, ByVal tempExt As String, Optional ByVal acClientServiceName As String = "AtlasConnect")
+    Public Shared Sub CompressArchiveWithAttachment(ByVal directoryPath As String, ByVal attachmentDirectory As String, ByVal searchPattern As String, ByVal maxFilestoCompress As Integer, ByVal tempExt As String, Optional ByVal acClientServiceName As String = "AtlasConnect")
         Dim filesToZip() As String = Nothing
         Dim abofTempZipFile As String = String.Empty
         Dim tempZipFilePath As String = String.Empty
@@ -1379,8 +1379,8 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
         End If
         Try
 
-            Dim attachementFolderInfo As DirectoryInfo = New DirectoryInfo(attachementDirectory)
-            Dim attachmentFolderName As String = attachementFolderInfo.Name
+            Dim attachmentFolderInfo As DirectoryInfo = New DirectoryInfo(attachmentDirectory)
+            Dim attachmentFolderName As String = attachmentFolderInfo.Name
 
 
             Using openZipFile As ZipArchive = ZipFile.Open(tempZipFilePath, ZipArchiveMode.Create)
@@ -1393,10 +1393,10 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                         'Zipping the attachments if they exist
                         If Not attachmentFileListInPrimaryFile Is Nothing Then
                             For Each attachmentFile As String In attachmentFileListInPrimaryFile
-                                Dim attachmentFilePath = attachementDirectory & "\" & attachmentFile
+                                Dim attachmentFilePath = attachmentDirectory & "\" & attachmentFile
                                 ' Attachments that are absent, or whose names lead out of the
                                 ' attachment folder, are skipped without error.
-                                If File.Exists(attachmentFilePath) AndAlso Path.GetFullPath(attachmentFilePath).StartsWith(Path.GetFullPath(attachementDirectory & "\")) Then
+                                If File.Exists(attachmentFilePath) AndAlso Path.GetFullPath(attachmentFilePath).StartsWith(Path.GetFullPath(attachmentDirectory & "\")) Then
                                     ZipFileExtensions.CreateEntryFromFile(openZipFile, attachmentFilePath, Path.GetFileName(attachmentFilePath), Compression.CompressionLevel.Optimal)
                                 End If
                             Next
@@ -1432,8 +1432,8 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                 'Deleting the attachments if they exist
                 If Not attachmentFileListInPrimaryFile Is Nothing Then
                     For Each attachmentFile As String In attachmentFileListInPrimaryFile
-                        Dim attachmentFilePath = attachementDirectory & "\" & attachmentFile
-                        If File.Exists(attachmentFilePath) AndAlso Path.GetFullPath(attachmentFilePath).StartsWith(Path.GetFullPath(attachementDirectory & "\")) Then
+                        Dim attachmentFilePath = attachmentDirectory & "\" & attachmentFile
+                        If File.Exists(attachmentFilePath) AndAlso Path.GetFullPath(attachmentFilePath).StartsWith(Path.GetFullPath(attachmentDirectory & "\")) Then
                             IO.File.Delete(attachmentFilePath)
                         End If
                     Next
@@ -1480,7 +1480,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
     ''' </summary>
     Private Shared Function GetHL7AttachmentFileList(ByVal hl7FilePath As String) As String()
         Dim attachmentFilenames() As String = Nothing
-        Dim hl7MsgRows() As String
+        Dim hl7MshFields() As String
         Dim aboHl7AttachmentCol As Integer = 13 '14th Column
 
         Dim streamReader As StreamReader = New StreamReader(hl7FilePath)
@@ -1491,11 +1491,11 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
 
             If Not hl7MshRow Is Nothing Then
 
-                hl7MsgRows = hl7MshRow.Split(New String() {"|"}, StringSplitOptions.None)
+                hl7MshFields = hl7MshRow.Split(New String() {"|"}, StringSplitOptions.None)
 
-                If hl7MsgRows.Length > aboHl7AttachmentCol Then
+                If hl7MshFields.Length > aboHl7AttachmentCol Then
 
-                    attachmentFilenames = hl7MsgRows(aboHl7AttachmentCol).Split(New String() {"^"}, StringSplitOptions.None)
+                    attachmentFilenames = hl7MshFields(aboHl7AttachmentCol).Split(New String() {"^"}, StringSplitOptions.None)
 
                 Else
                     attachmentFilenames = Nothing
@@ -1811,13 +1811,13 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
         If (configDocument.SelectSingleNode("configuration/Users") Is Nothing) Then
 
             Dim sectionNode As XmlNode = configDocument.CreateNode(XmlNodeType.Element, "section", "")
-            Dim sectionAttr As XmlAttribute = configDocument.CreateAttribute("name")
-            sectionAttr.Value = "Users"
-            sectionNode.Attributes.Append(sectionAttr)
+            Dim nameAttr As XmlAttribute = configDocument.CreateAttribute("name")
+            nameAttr.Value = "Users"
+            sectionNode.Attributes.Append(nameAttr)
 
-            Dim sectionAttr2 As XmlAttribute = configDocument.CreateAttribute("type")
-            sectionAttr2.Value = "System.Configuration.NameValueSectionHandler"
-            sectionNode.Attributes.Append(sectionAttr2)
+            Dim typeAttr As XmlAttribute = configDocument.CreateAttribute("type")
+            typeAttr.Value = "System.Configuration.NameValueSectionHandler"
+            sectionNode.Attributes.Append(typeAttr)
 
             If configDocument.GetElementsByTagName("configSections").Count = 0 Then
                 Dim configSectionsNode As XmlNode = configDocument.CreateNode(XmlNodeType.Element, "configSections", "")
@@ -1908,13 +1908,13 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
         ' no section under configuration is passed over.
         Dim newSections() As String = configDocument.SelectNodes("configuration/appSettings/add").Item(0).Attributes("value").Value.Split(",")
 
-        For Each s As String In newSections
+        For Each shuttleName As String In newSections
 
-            If s <> "" AndAlso configDocument.SelectSingleNode("configuration/" & s) IsNot Nothing Then
-                Dim n As System.Xml.XmlNode = configDocument.SelectSingleNode("configuration/" & s)
+            If shuttleName <> "" AndAlso configDocument.SelectSingleNode("configuration/" & shuttleName) IsNot Nothing Then
+                Dim shuttleNode As System.Xml.XmlNode = configDocument.SelectSingleNode("configuration/" & shuttleName)
                 Dim shuttleDirectory As String = String.Empty
 
-                For Each node As System.Xml.XmlNode In n.ChildNodes
+                For Each node As System.Xml.XmlNode In shuttleNode.ChildNodes
                     Try
                         ' Decryption failures are swallowed, so values already in plain text stay
                         ' as they are. USER_PASSWORD is never decrypted.
@@ -1936,7 +1936,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                 ' A second pass is needed because PUSH_DIRECTORY may follow ARCHIVE_DIRECTORY in
                 ' the section. An empty archive path becomes PUSH_DIRECTORY\Archive, or "\Archive"
                 ' when no push directory is set.
-                For Each node As System.Xml.XmlNode In n.ChildNodes
+                For Each node As System.Xml.XmlNode In shuttleNode.ChildNodes
                     If node.Attributes("key").Value = "ARCHIVE_DIRECTORY" Then
                         If node.Attributes("value").Value.Trim = String.Empty Then
                             node.Attributes("value").Value = shuttleDirectory & "\Archive"
