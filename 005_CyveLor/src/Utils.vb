@@ -149,7 +149,7 @@ Public Class Utils
     Public Shared Sub ManageWindowState(WindowsMode As WindowVisibilityMode)
         Dim lpBuffer As String, titleLength As Long
         Dim readerLock As New System.Threading.ReaderWriterLock
-        readerLock.AcquireReaderLock(-1)
+        readerLock.AcquireReaderLock(Timeout.Infinite)
         Try
             lpBuffer = Space(512)
             titleLength = GetConsoleTitle(lpBuffer, 256)
@@ -196,7 +196,7 @@ Public Class Utils
 
         Dim foundOne As Boolean = False
         Dim readerLock As New System.Threading.ReaderWriterLock
-        readerLock.AcquireReaderLock(-1)
+        readerLock.AcquireReaderLock(Timeout.Infinite)
         Try
             Dim services() As ServiceProcess.ServiceController = ServiceProcess.ServiceController.GetServices(MachineName)
             Dim i As Integer
@@ -221,7 +221,7 @@ Public Class Utils
 
         Using mcService = New ServiceController()
             Dim readerLock As New System.Threading.ReaderWriterLock()
-            readerLock.AcquireReaderLock(-1)
+            readerLock.AcquireReaderLock(Timeout.Infinite)
             mcService.MachineName = MachineName
             mcService.ServiceName = ServiceName
             readerLock.ReleaseReaderLock()
@@ -261,7 +261,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
 
         Dim readerLock As New System.Threading.ReaderWriterLock
         ' Wait infinitely for the writer lock.
-        readerLock.AcquireWriterLock(-1)
+        readerLock.AcquireWriterLock(Timeout.Infinite)
 
         Dim mcService = New ServiceController()
 
