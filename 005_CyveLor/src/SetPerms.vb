@@ -81,7 +81,7 @@ Public Module SetPerms
         Write
     End Enum
 
-    Public Sub SetPermissions(ByRef strPath As String, ByVal strUserName As String, ByVal strPerm As SecurityRights)
+    Public Sub SetPermissions(ByRef strPath As String, ByVal strUserName As String, ByVal rights As SecurityRights)
 
         Dim blnIsFile As Boolean = True, lngAccessRights As Integer, udtEA As EXPLICIT_ACCESS
         'This section determines whether the path supplied is a file or a folder.
@@ -91,11 +91,11 @@ Public Module SetPerms
         End If
 
         'This converts the user supplied enum value to a functional constant
-        Select Case strPerm
+        Select Case rights
             Case SecurityRights.Full_Control
                 lngAccessRights = ALL_ACCESS
             Case SecurityRights.Modify
-                lngAccessRights = CInt((&H1301BF And &HFFFFFFFF))
+                lngAccessRights = &H1301BF And &HFFFFFFFF
             Case SecurityRights.Read_and_Execute
                 lngAccessRights = GENERIC_READ Or GENERIC_EXECUTE
             Case SecurityRights.List_Folder_Contents
@@ -106,9 +106,9 @@ Public Module SetPerms
                     Throw New Exception("Permission argument not applicable to files")
                 End If
             Case SecurityRights.Read
-                lngAccessRights = CInt((GENERIC_READ And &HFFFFFFFF))
+                lngAccessRights = GENERIC_READ And &HFFFFFFFF
             Case SecurityRights.Write
-                lngAccessRights = CInt((GENERIC_WRITE And &HFFFFFFFF))
+                lngAccessRights = GENERIC_WRITE And &HFFFFFFFF
             Case Else
                 Throw New Exception("Invalid permission argument")
         End Select
