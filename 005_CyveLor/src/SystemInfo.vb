@@ -20,12 +20,12 @@ Public Class SystemInfo
     Private m_strSystemType As String
     Private m_strTPM As String
     Private m_strWindowsDir As String
-    Private getIPAddress() As String
+    Private ipAddresses() As String
     Private m_strIPAddress As String
     Private m_strProcessor As String
     Private m_strTIM As String
 
-    Public Function FormattedInfo(Optional ByVal m_ShuttleName As String = "") As String
+    Public Function FormattedInfo(Optional ByVal shuttleName As String = "") As String
         Dim sb As New StringBuilder
         sb.Append("Computer Name: " & m_strComputerName & ControlChars.NewLine)
         sb.Append("IP Address:" & m_strIPAddress & ControlChars.NewLine)
@@ -84,17 +84,17 @@ Public Class SystemInfo
                 For Each mo As ManagementObject In mc.GetInstances()
                     ' Only the first IP-enabled adapter returned by WMI is used.
                     If mo("IPEnabled") = True Then
-                        getIPAddress = mo("IPAddress")
+                        ipAddresses = mo("IPAddress")
                         Exit For
                     End If
                 Next
             End Using
 
             ' The first entry of the adapter's IPAddress array is kept, the IPv4 address where it
-            ' lists one ahead of its IPv6 ones. If no adapter is IP-enabled, getIPAddress stays
+            ' lists one ahead of its IPv6 ones. If no adapter is IP-enabled, ipAddresses stays
             ' Nothing and the Length call raises, which lands in the Catch below.
-            For i As Short = 0 To getIPAddress.Length - 1
-                m_strIPAddress = getIPAddress(i).ToString
+            For i As Short = 0 To ipAddresses.Length - 1
+                m_strIPAddress = ipAddresses(i).ToString
                 Exit For
             Next
         Catch ex As Exception

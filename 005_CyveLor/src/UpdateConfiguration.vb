@@ -36,14 +36,14 @@ Public Class UpdateConfiguration
         ' Only the first ConfigMapping element is read. Its children are handled in document
         ' order, and unknown names are skipped. Each file is loaded, rebuilt and saved on its own,
         ' so a failure part way leaves the earlier files already rewritten.
-        Dim currentConfig As XmlDocument
+        Dim mappingDoc As XmlDocument
         atlasTraceSource.TraceEvent(TraceEventType.Start, 15030201, "Enter: CyveLor.UpdateConfiguration.UpdateConfigWithCurrentVersion")
 
-        currentConfig = New XmlDocument
-        currentConfig.Load(baseDirectory & "\ConfigUpgradeMapping.xml")
+        mappingDoc = New XmlDocument
+        mappingDoc.Load(baseDirectory & "\ConfigUpgradeMapping.xml")
         atlasTraceSource.TraceEvent(TraceEventType.Information, 15030202, "Mapping file loaded into XmlDocument: " & baseDirectory & "\ConfigMapping.xml")
 
-        For Each subConfig As XmlNode In currentConfig.GetElementsByTagName("ConfigMapping")(0).ChildNodes
+        For Each subConfig As XmlNode In mappingDoc.GetElementsByTagName("ConfigMapping")(0).ChildNodes
             Select Case subConfig.LocalName.ToUpper
                 Case "ATLASCONNECTSERVICE"
                     atlasTraceSource.TraceEvent(TraceEventType.Information, 15030203, "Begin Config Upgrade: " & baseDirectory & "\atlasconnectservice.exe.config")
@@ -244,7 +244,7 @@ Public Class UpdateConfiguration
                                 ' When old email settings are present, only the Email Trace
                                 ' Listener is filled from them. Every other listener keeps the
                                 ' values given in the mapping file, not its old ones.
-                                SetLoggingNodeAttributeValueFromoldConfig(orderCopyNode, configNodeCopy, OrderNode.Attributes("name").Value, encryptConfig)
+                                SetLoggingNodeAttributeValueFromOldConfig(orderCopyNode, configNodeCopy, OrderNode.Attributes("name").Value, encryptConfig)
                             End If
                             configNode.AppendChild(configNode.OwnerDocument.ImportNode(orderCopyNode, True))
                         Else
@@ -365,9 +365,9 @@ Public Class UpdateConfiguration
     ''' given path. Values are kept in their stored form. A later duplicate key overwrites an
     ''' earlier one, and a field whose key is absent keeps its previous value.
     ''' </summary>
-    Private Sub GetOldEmailConfig(ByVal baseDirectory As String, Optional ByVal encryptConfig As Boolean = False)
+    Private Sub GetOldEmailConfig(ByVal configFilePath As String, Optional ByVal encryptConfig As Boolean = False)
         Dim configDoc As XmlDocument = New XmlDocument()
-        configDoc.Load(baseDirectory)
+        configDoc.Load(configFilePath)
         For Each subNode As XmlNode In configDoc.GetElementsByTagName("appSettings")(0).ChildNodes
             If subNode.NodeType = XmlNodeType.Element Then
                 Select Case subNode.Attributes("key").Value.ToUpper
@@ -394,7 +394,7 @@ Public Class UpdateConfiguration
         Next
     End Sub
 
-    Private Sub SetLoggingNodeAttributeValueFromoldConfig(ByRef orderCopyNode As XmlNode, ByVal configNode As XmlNode, ByVal key As String, Optional ByVal encryptConfig As Boolean = False)
+    Private Sub SetLoggingNodeAttributeValueFromOldConfig(ByRef orderCopyNode As XmlNode, ByVal configNode As XmlNode, ByVal key As String, Optional ByVal encryptConfig As Boolean = False)
         For Each subNode As XmlNode In configNode.ChildNodes
             If subNode.NodeType = XmlNodeType.Element AndAlso subNode.Attributes("name").Value = key AndAlso subNode.Attributes("name").Value = "Email Trace Listener" Then
                 If encryptConfig Then
