@@ -184,12 +184,6 @@ Public Class Utils
         Return If(InDelim = "\", {"\"c, "/"c}, {CType(InDelim, Char)})
     End Function
     ''' <summary>
-    ''' Short name of CountDelimitedPieces.
-    ''' </summary>
-    Public Shared Function L(ByVal InString As String, ByVal InDelim As String) As Integer
-        Return CountDelimitedPieces(InString, InDelim)
-    End Function
-    ''' <summary>
     ''' ServiceName is matched case-sensitively against the service name, not the display name.
     ''' </summary>
     Public Shared Function WindowsServiceExists(ServiceName As String, Optional MachineName As String = ".") As Boolean
@@ -298,12 +292,6 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
         Catch
             Return ""
         End Try
-    End Function
-    ''' <summary>
-    ''' Short name of GetDelimitedPiece.
-    ''' </summary>
-    Public Shared Function P(ByVal InString As String, ByVal InDelim As String, ByVal Piece As Integer, Optional ByVal EndPiece As Integer = 0) As String
-        Return GetDelimitedPiece(InString, InDelim, Piece, EndPiece)
     End Function
     ''' <summary>
     ''' One message is sent per recipient, each through a new SmtpClient, and nothing is sent unless

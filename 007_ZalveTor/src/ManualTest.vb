@@ -507,7 +507,7 @@ Public Class ManualTest
 
     Private Sub manualClient_FilePulled(ByVal FileLength As Long, ByVal FileName As String, ByVal RemoteFileSize As Long, ByVal StartDatetime As DateTime) Handles manualClient.FileChunkPulled
         Me.ToString()
-        Me.lblTransferStatusBytes.Text = Utils.P(FileLength.ToString("N"), ".", 1, 0) & " of " & Utils.P(RemoteFileSize.ToString("N"), ".", 1, 0)
+        Me.lblTransferStatusBytes.Text = Utils.GetDelimitedPiece(FileLength.ToString("N"), ".", 1, 0) & " of " & Utils.GetDelimitedPiece(RemoteFileSize.ToString("N"), ".", 1, 0)
         Me.lblTransferStatusBytes.Refresh()
         ' This runs outside the Try below, so a failure here reaches the caller instead of being
         ' logged to txtResults.
@@ -536,7 +536,7 @@ Public Class ManualTest
 
                     ' Remaining bytes over bytes per second, for example 1,024,000 bytes left at
                     ' 100 KB/s is 10 s, shown as "00:00:10".
-                    If lSpeed > 0 Then Me.lblETC.Text = SecondsToTime((CLng(Utils.P(RemoteFileSize.ToString("N"), ".", 1, 0)) - CLng(Utils.P(FileLength.ToString("N"), ".", 1, 0))) / (lSpeed * 1024))
+                    If lSpeed > 0 Then Me.lblETC.Text = SecondsToTime((CLng(Utils.GetDelimitedPiece(RemoteFileSize.ToString("N"), ".", 1, 0)) - CLng(Utils.GetDelimitedPiece(FileLength.ToString("N"), ".", 1, 0))) / (lSpeed * 1024))
 
                     Me.lblTransferSpeed.Refresh()
                     Me.lblETC.Refresh()
@@ -552,7 +552,7 @@ Public Class ManualTest
 
     Private Sub manualClient_FilePushed(ByVal CurrentSize As Long, ByVal FileName As String, ByVal LocalFileSize As Long) Handles manualClient.FileChunkPushed
         Me.ToString()
-        Me.lblTransferStatusBytes.Text = Utils.P(CurrentSize.ToString("N"), ".", 1, 0) & " of " & Utils.P(LocalFileSize.ToString("N"), ".", 1, 0)
+        Me.lblTransferStatusBytes.Text = Utils.GetDelimitedPiece(CurrentSize.ToString("N"), ".", 1, 0) & " of " & Utils.GetDelimitedPiece(LocalFileSize.ToString("N"), ".", 1, 0)
         Me.lblTransferStatusBytes.Refresh()
         Me.pgBar.Value = (CurrentSize / LocalFileSize) * 100
         Me.pgBar.Refresh()
@@ -571,7 +571,7 @@ Public Class ManualTest
                     Dim lSpeed As Double = Math.Round(CurrentSize / (timeDiff * 1024), 2)
                     Me.lblTransferSpeed.Text = lSpeed.ToString & " (KB/s) "
 
-                    If lSpeed > 0 Then Me.lblETC.Text = SecondsToTime((CLng(Utils.P(LocalFileSize.ToString("N"), ".", 1, 0)) - CLng(Utils.P(CurrentSize.ToString("N"), ".", 1, 0))) / (lSpeed * 1024))
+                    If lSpeed > 0 Then Me.lblETC.Text = SecondsToTime((CLng(Utils.GetDelimitedPiece(LocalFileSize.ToString("N"), ".", 1, 0)) - CLng(Utils.GetDelimitedPiece(CurrentSize.ToString("N"), ".", 1, 0))) / (lSpeed * 1024))
                     Me.lblTransferSpeed.Refresh()
                     Me.lblETC.Refresh()
                 End If
@@ -978,7 +978,7 @@ Public Class ManualTest
     Private Sub QueryRetrieve_RetrieveDocEvent(ByVal currentSize As Long, ByVal fileName As String, ByVal fileSize As Long)
         txtResults.AppendText(vbCrLf & "Pulling " & fileName)
         Me.ToString()
-        Me.lblTransferStatusBytes.Text = Utils.P(currentSize.ToString("N"), ".", 1, 0) + " of " + Utils.P(fileSize.ToString("N"), ".", 1, 0)
+        Me.lblTransferStatusBytes.Text = Utils.GetDelimitedPiece(currentSize.ToString("N"), ".", 1, 0) + " of " + Utils.GetDelimitedPiece(fileSize.ToString("N"), ".", 1, 0)
         Me.lblTransferStatusBytes.Refresh()
         ' An empty document is shown as complete.
         Me.pgBar.Value = If(fileSize = 0, 100, (currentSize / fileSize) * 100)
@@ -993,9 +993,9 @@ Public Class ManualTest
                 If TransTime <> 0 Then
                     ' Whole seconds and a Long speed mean anything under 1 KB/s becomes 0, and
                     ' then the ETC label is not updated.
-                    Dim lSpeed As Long = CLng(Utils.P(currentSize.ToString("N"), ".", 1, 0)) / (TransTime * 1024)
+                    Dim lSpeed As Long = CLng(Utils.GetDelimitedPiece(currentSize.ToString("N"), ".", 1, 0)) / (TransTime * 1024)
                     Me.lblTransferSpeed.Text = lSpeed.ToString & " (KB/s) "
-                    If lSpeed > 0 Then Me.lblETC.Text = SecondsToTime((CLng(Utils.P(fileSize.ToString("N"), ".", 1, 0)) - CLng(Utils.P(currentSize.ToString("N"), ".", 1, 0))) / (lSpeed * 1024))
+                    If lSpeed > 0 Then Me.lblETC.Text = SecondsToTime((CLng(Utils.GetDelimitedPiece(fileSize.ToString("N"), ".", 1, 0)) - CLng(Utils.GetDelimitedPiece(currentSize.ToString("N"), ".", 1, 0))) / (lSpeed * 1024))
                     Me.lblTransferSpeed.Refresh()
                     Me.lblETC.Refresh()
                 End If
@@ -1004,7 +1004,7 @@ Public Class ManualTest
             txtResults.AppendText(vbCrLf & Utils.GetExceptionString(ex))
         Finally
             ' Added in Finally so the byte total still counts when the speed update above fails.
-            totFilesSize = totFilesSize + CDbl(Utils.P(currentSize.ToString("N"), ".", 1, 0))
+            totFilesSize = totFilesSize + CDbl(Utils.GetDelimitedPiece(currentSize.ToString("N"), ".", 1, 0))
         End Try
 
     End Sub

@@ -106,7 +106,7 @@ Public Class PullCommandBehaviour
     End Sub
 
     Private Sub Pull_OnFileChunkPulled(CurrentSize As Long, FileName As String, OrgFileSize As Long)
-        TotalFileSize += Utils.P(CurrentSize.ToString("N"), ".", 1, 0)
+        TotalFileSize += Utils.GetDelimitedPiece(CurrentSize.ToString("N"), ".", 1, 0)
         OnFileChunkPulled(CurrentSize, FileName, OrgFileSize)
     End Sub
 

@@ -166,9 +166,9 @@ Public Class PushCommandBehaviour
         ' For a single file, the archive folder is always reset to the file's folder plus
         ' "\Archive", even if one was configured.
         GetArchiveDirectory(True)
-        pushFileLocation = P(UserConfig.PushDirectory, "\", _
-                                    L(UserConfig.PushDirectory, "\"), _
-                                    L(UserConfig.PushDirectory, "\") - 1) & "\"
+        pushFileLocation = GetDelimitedPiece(UserConfig.PushDirectory, "\", _
+                                    CountDelimitedPieces(UserConfig.PushDirectory, "\"), _
+                                    CountDelimitedPieces(UserConfig.PushDirectory, "\") - 1) & "\"
         ' Forced to "*.*" so the loop in CompressAndPushFiles picks up the moved file whatever
         ' pattern was configured.
         UserConfig.PushSearchPattern = "*.*"
@@ -178,13 +178,13 @@ Public Class PushCommandBehaviour
         If orgFile.Length = 0 Then
             ZeroKbFileHandler(UserConfig.PushDirectory, UserConfig.PushArchiveDirectory)
         Else
-            Dim prefixFile As String = P(UserConfig.PushDirectory, "\", _
-                                                    L(UserConfig.PushDirectory, "\"), _
+            Dim prefixFile As String = GetDelimitedPiece(UserConfig.PushDirectory, "\", _
+                                                    CountDelimitedPieces(UserConfig.PushDirectory, "\"), _
                                                     0)
 
-            tempDir = P(UserConfig.PushDirectory, "\", _
-                                    L(UserConfig.PushDirectory, "\"), _
-                                    L(UserConfig.PushDirectory, "\") - 1) & "\temp"
+            tempDir = GetDelimitedPiece(UserConfig.PushDirectory, "\", _
+                                    CountDelimitedPieces(UserConfig.PushDirectory, "\"), _
+                                    CountDelimitedPieces(UserConfig.PushDirectory, "\") - 1) & "\temp"
 
             If Not Directory.Exists(tempDir) Then
                 Directory.CreateDirectory(tempDir)
@@ -215,13 +215,13 @@ Public Class PushCommandBehaviour
             If File.ReadAllBytes(item).Length = 0 Then
                 ZeroKbFileHandler(item, UserConfig.PushArchiveDirectory)
             Else
-                Dim prefixFile As String = P(item, "\", _
-                                                    L(item, "\"), _
+                Dim prefixFile As String = GetDelimitedPiece(item, "\", _
+                                                    CountDelimitedPieces(item, "\"), _
                                                     0)
 
-                tempDir = P(item, "\", _
-                                        L(item, "\"), _
-                                        L(item, "\") - 1) & "\temp"
+                tempDir = GetDelimitedPiece(item, "\", _
+                                        CountDelimitedPieces(item, "\"), _
+                                        CountDelimitedPieces(item, "\") - 1) & "\temp"
 
                 If Not Directory.Exists(tempDir) Then
                     Directory.CreateDirectory(tempDir)
@@ -356,7 +356,7 @@ Public Class PushCommandBehaviour
     ''' <remarks></remarks>
     Private Sub Push_OnFileChunkPushed(ByVal CurrentSize As Long, ByVal FileName As String, ByVal OrgFileSize As Long)
         ' Every chunk event adds to TotalFileSize, which WriteStatistics turns into a speed.
-        Me.TotalFileSize += CDbl(P(CurrentSize.ToString("N"), ".", 1, 0))
+        Me.TotalFileSize += CDbl(GetDelimitedPiece(CurrentSize.ToString("N"), ".", 1, 0))
         Me.OnFileChunkPushed(CurrentSize, FileName, OrgFileSize)
     End Sub
 
@@ -376,7 +376,7 @@ Public Class PushCommandBehaviour
     ''' <param name="archiveDirectory">Archive folder of the file</param>
     ''' <remarks></remarks>
     Private Sub ZeroKbFileHandler(ByVal filePath As String, ByVal archiveDirectory As String)
-        Dim archivedPath As String = P(filePath, "\", 0, L(filePath, "\") - 1) & "\ARCHIVE\" & P(filePath, "\", L(filePath, "\"), 0)
+        Dim archivedPath As String = GetDelimitedPiece(filePath, "\", 0, CountDelimitedPieces(filePath, "\") - 1) & "\ARCHIVE\" & GetDelimitedPiece(filePath, "\", CountDelimitedPieces(filePath, "\"), 0)
         'Using Path.GetFileName here instead of function P because for file which doesn't have extension the function P is not working
         archivedPath = archiveDirectory & "\" & System.IO.Path.GetFileName(filePath)
 
