@@ -298,7 +298,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
     ''' the list, sender and server are all given. The subject gets the computer name and the
     ''' "Version=…" part of the assembly full name, element 1 after splitting on ",".
     ''' </summary>
-    Public Shared Sub SendMail(ByVal mSubject As String, ByVal mMess As String, ByVal EmailToList() As String, ByVal EmailFrom As String, ByVal EmailServer As String)
+    Public Shared Sub SendMail(ByVal mailSubject As String, ByVal mailBody As String, ByVal EmailToList() As String, ByVal EmailFrom As String, ByVal EmailServer As String)
         Dim sysInfo As New SystemInfo
         If Not EmailToList Is Nothing And EmailFrom <> "" And EmailServer <> "" Then
             For Each s As String In EmailToList
@@ -308,8 +308,8 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                 Dim msg As New MailMessage(fromAddress, toAddress)
                 With msg
                     Dim assemblyVersion As String = System.Reflection.Assembly.GetExecutingAssembly.FullName.Split(Convert.ToChar(","))(1).Trim
-                    .Subject = mSubject & " " & sysInfo.ComputerName & " " & assemblyVersion
-                    .Body = mMess
+                    .Subject = mailSubject & " " & sysInfo.ComputerName & " " & assemblyVersion
+                    .Body = mailBody
                     .Priority = MailPriority.High
                 End With
                 Dim SmtpServer As New SmtpClient(EmailServer)
@@ -871,8 +871,8 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
         Dim filePath As String
         Dim fileInfo As System.IO.FileInfo = Nothing
         Dim filesToCompress() As String = Nothing
-        Dim zipTempFile As String = String.Empty
-        Dim zipFilePath As String = String.Empty
+        Dim queuedZipName As String = String.Empty
+        Dim tempZipFilePath As String = String.Empty
         Dim abofTempFile As String = String.Empty
         Dim acErrorFolder As String = String.Empty
         Dim atlasTraceSource As New TraceSource(SectionName & "_Compress")
@@ -888,9 +888,9 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
             filesToCompress = GetFileWithExcludeList(DirectoryPath & "\", SearchPattern, excludeExtensions, True, MaxFilestoCompress)
             ' The name is "Queued_" plus the date and HHmmssfff. The cleanup below finds leftovers
             ' by the "Queued_*" prefix together with TempExt.
-            zipTempFile = "Queued_" & Format(Today(), "yyyyMMdd") & "_" & Format(Now(), "HHmmssfff")
-            zipFilePath = DirectoryPath & "\" & zipTempFile & TempExt
-            abofTempFile = DirectoryPath & "\" & zipTempFile & ".zip"
+            queuedZipName = "Queued_" & Format(Today(), "yyyyMMdd") & "_" & Format(Now(), "HHmmssfff")
+            tempZipFilePath = DirectoryPath & "\" & queuedZipName & TempExt
+            abofTempFile = DirectoryPath & "\" & queuedZipName & ".zip"
             acErrorFolder = DirectoryPath & "\" & "ACError\"
 
             ' Compression is skipped when nothing was found, when the pattern itself selects zips,
@@ -904,7 +904,7 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                 atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceCompressFilesSelected, "Total files selected to compress:" & filesToCompress.Length)
                 ' The archive is written under TempExt and gets its .zip name only after this
                 ' Using block has closed it, so a *.zip name appears only on a complete archive.
-                Using openZipFile As ZipArchive = ZipFile.Open(zipFilePath, ZipArchiveMode.Create)
+                Using openZipFile As ZipArchive = ZipFile.Open(tempZipFilePath, ZipArchiveMode.Create)
 
                     For Each filePath In filesToCompress
                         atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceCompressSingleFile, "Begin compressing file:" & filePath)
@@ -957,13 +957,13 @@ Public  Shared Sub WaitForWindowsService(ServiceName As String, StatustoSet As S
                         End If
 
                     Next
-                    atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceCompressFileSaved, "Zip file saved:" & zipFilePath)
+                    atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceCompressFileSaved, "Zip file saved:" & tempZipFilePath)
                 End Using
 
                 'Adding abofTempFile extention and removing original filenamte extension
-                System.IO.File.Move(zipFilePath, abofTempFile)
+                System.IO.File.Move(tempZipFilePath, abofTempFile)
 
-                atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceCompressZipExtension, "Renamed temp zip file " & zipFilePath & " to " & abofTempFile)
+                atlasTraceSource.TraceEvent(TraceEventType.Information, ApplicationEventId.ServiceCompressZipExtension, "Renamed temp zip file " & tempZipFilePath & " to " & abofTempFile)
 
                 For Each filePath In filesToCompress
                     nLoop = 0
