@@ -51,6 +51,8 @@ Public Class ConfigurationFormTests
 
     ''' <summary>Writes the service config: these shuttles (SHUTTLES; configSections declares them and Users), service key "Test", install id ID-1, no proxy, user admin (admin1).</summary>
     Private Shared Sub WriteServiceConfig(ParamArray shuttles As XElement())
+        ' The form's backups are named to the minute and millisecond: one left by an earlier test would fail a save.
+        Array.ForEach(Directory.GetFiles(ZalveTorProgram.Folder, "AtlasConnectService.exe.config.2*"), AddressOf File.Delete)
         Dim settings = {"SHUTTLES", String.Join(",", shuttles.Select(Function(s) s.Name.LocalName)), "AtlasServiceKey", "Test", "SHUTTLE_INSTALL_ID", Encryption.Encrypt("ID-1"),
             "ENCRYPT_CONFIGURATION", "False", "LOOP_WAIT_TIME", "1", "NO_PROXY", "True", "DEFAULT_PROXY", "False", "MANUAL_PROXY", "False",
             "PROXYADDRESS", "", "PROXY_PORT", "", "PROXY_USERNAME", "", "PROXY_PASSWORD", ""}
@@ -88,7 +90,6 @@ Public Class ConfigurationFormTests
     <Fact>
     Public Sub SavingBacksUpAndWritesEveryTaggedFieldEncrypted()
         WriteServiceConfig(Pushing("Lab1"), Pushing("Lab2"))
-        Array.ForEach(Directory.GetFiles(ZalveTorProgram.Folder, "AtlasConnectService.exe.config.2*"), AddressOf File.Delete)
         Using zalvetor As New ZalveTorProgram
             Dim form = zalvetor.Driver
             form.Open(Cfg, "ManualTest")
